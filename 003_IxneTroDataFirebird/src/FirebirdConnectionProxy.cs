@@ -1,0 +1,197 @@
+using System;
+using System.Data;
+using System.Collections;
+using System.Runtime.InteropServices;
+using FirebirdSql.Data.Firebird;
+
+namespace IxneTro.Data.Firebird
+{
+	/// <summary>
+	/// COM-visible wrapper around a provider connection; the fixed Guid is the class identity COM
+	/// clients bind to, so it must not change.
+	/// </summary>
+	[
+	Guid("FAEDECE0-EAAA-487D-B04A-CFE9E6D32BD6")
+	]
+	public class FirebirdConnectionProxy : DbConnectionProxy, IFirebirdConnectionProxy
+	{
+		public FirebirdConnectionProxy()
+		{
+			m_DbConnection = new FirebirdSql.Data.Firebird.FbConnection();
+		}
+
+		public override IDbConnectionEvents EventHandler
+		{
+			get 
+			{
+				return m_EventHandler;
+			}
+			set 
+			{
+				// Reassigning the same sink is a no-op, so its delegates are never attached twice.
+				if (m_EventHandler == value)
+					return;
+
+				// Detach from the old sink before switching, otherwise the connection would keep
+				// raising events through delegates bound for the replaced handler.
+				if (m_EventHandler != null)
+				{	
+					if (m_OnStateChange != null)
+						((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).StateChange -= m_OnStateChange;
+
+					if (m_OnInfoMessage != null)
+						((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).InfoMessage -= (FirebirdSql.Data.Firebird.FbInfoMessageEventHandler)m_OnInfoMessage;
+				}
+				m_EventHandler = value;
+				if (m_EventHandler != null)
+				{
+					// Delegates are created once and reused, so the same instance that was added
+					// can later be removed with -=.
+					if (m_OnStateChange == null)
+						m_OnStateChange = new StateChangeEventHandler(this.DoStateChange);
+					((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).StateChange += m_OnStateChange;
+
+					if (m_OnInfoMessage == null)
+						m_OnInfoMessage = new FirebirdSql.Data.Firebird.FbInfoMessageEventHandler(this.DoInfoMessage);
+					((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).InfoMessage += (FirebirdSql.Data.Firebird.FbInfoMessageEventHandler)m_OnInfoMessage;
+				}
+			}
+		}
+
+		public string DataSource
+		{
+			get
+			{
+				return ((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).DataSource;
+			}
+		}
+
+		public int PacketSize
+		{
+			get
+			{
+				return ((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).PacketSize;
+			}
+		}
+
+		public string ServerVersion
+		{
+			get
+			{
+				return ((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).ServerVersion;
+			}
+		}
+
+		public IDataTableProxy GetSchema(string Name)
+		{
+			// A null or empty name asks for the schema collection list instead of a named
+			// collection.
+			if (Name == null || Name == "")
+				return new DataTableProxy(((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).GetSchema());
+			else
+				return new DataTableProxy(((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).GetSchema(Name));
+		}
+		
+		public IDataTableProxy GetSchemaWithRestrictions(string Name, string[] Restrictions)
+		{
+			return new DataTableProxy(((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).GetSchema(Name, Restrictions));
+		}
+
+		private void DoInfoMessage(object sender, FirebirdSql.Data.Firebird.FbInfoMessageEventArgs e)
+		{
+			if (m_EventHandler != null)
+				m_EventHandler.InfoMessage("", 0, e.Message, e.Errors);
+		}
+
+		/// <summary>
+		/// Splits "key=value;key=value" into a table. Blank segments and segments without a key
+		/// before '=' are skipped. Example: "User=SYSDBA; Database = a.fdb" gives User-&gt;SYSDBA
+		/// and Database-&gt;a.fdb. A repeated key throws, because Hashtable.Add rejects duplicates.
+		/// </summary>
+		private Hashtable ConnectionStringToHashtable(String ConnectionString)
+		{
+			Hashtable Result = new Hashtable();
+			String cs = ConnectionString;
+			String[] kvs = cs.Split(new char[] {';'});
+			foreach (String kv in kvs)
+			{
+				if (kv == null)
+					continue;
+				String k = kv.Trim();
+				if (k.Length == 0)
+					continue;
+				int i = k.IndexOf('=');
+				// An index of -1 means no '=' and 0 means an empty key; both are dropped.
+				if (i < 1)
+					continue;
+				String key = k.Substring(0, i).Trim();
+				// Only the first '=' splits, so a value such as "a=b" stays intact.
+				String value = k.Substring(i+1).Trim();
+				Result.Add(key, value);
+			}
+			return Result;
+		}
+
+		/// <summary>
+		/// Static on the provider, so the parameters come only from the string, not from this
+		/// instance's connection.
+		/// </summary>
+		public void CreateDatabase(String ConnectionString)
+		{
+			FirebirdSql.Data.Firebird.FbConnection.CreateDatabase(ConnectionStringToHashtable(ConnectionString));
+		}
+
+		public void DropDatabase(String ConnectionString)
+		{
+			FirebirdSql.Data.Firebird.FbConnection.DropDatabase(ConnectionStringToHashtable(ConnectionString));
+		}
+
+		public void ClearPool()
+		{
+			// Clears only the pool that holds this proxy's connection.
+			FirebirdSql.Data.Firebird.FbConnection.ClearPool((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection);
+		}
+
+		public void ClearAllPools()
+		{
+			FirebirdSql.Data.Firebird.FbConnection.ClearAllPools();
+		}
+
+		public override IDbTransactionProxy BeginTransaction()
+		{
+			if (m_DbConnection == null)
+				throw new Exception("Connection is not available.");
+			return new FirebirdTransactionProxy(((IDbConnection)m_DbConnection).BeginTransaction());
+		}
+		/// <summary>
+		/// Options is passed straight through as the provider's transaction option flags, with no
+		/// range check.
+		/// </summary>
+		public IDbTransactionProxy BeginTransactionWithOptions(int Options)
+		{
+			if (m_DbConnection == null)
+				throw new Exception("Connection is not available.");
+			return new FirebirdTransactionProxy(((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).BeginTransaction((FirebirdSql.Data.Firebird.FbTransactionOptions)Options));
+		}
+		public IDbTransactionProxy BeginTransactionWithOptionsAndName(int Options, String Name)
+		{
+			if (m_DbConnection == null)
+				throw new Exception("Connection is not available.");
+			return new FirebirdTransactionProxy(((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).BeginTransaction((FirebirdSql.Data.Firebird.FbTransactionOptions)Options, Name));
+		}
+		public IDbTransactionProxy BeginTransactionWithIsoLevelAndName(int IsolationLevel, String Name)
+		{
+			if (m_DbConnection == null)
+				throw new Exception("Connection is not available.");
+			// The integer is cast to System.Data.IsolationLevel, so callers must use that enum's
+			// values.
+			return new FirebirdTransactionProxy(((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).BeginTransaction((IsolationLevel)IsolationLevel, Name));
+		}
+		public IDbTransactionProxy BeginTransactionWithName(String Name)
+		{
+			if (m_DbConnection == null)
+				throw new Exception("Connection is not available.");
+			return new FirebirdTransactionProxy(((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).BeginTransaction(Name));
+		}
+	}
+}

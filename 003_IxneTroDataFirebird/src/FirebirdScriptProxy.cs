@@ -1,0 +1,146 @@
+using System;
+using System.Data;
+using System.Collections.Specialized;
+using FirebirdSql.Data.Firebird;
+using FirebirdSql.Data.Firebird.Isql;
+using System.Runtime.InteropServices;
+using System.IO;
+
+namespace IxneTro.Data.Firebird
+{
+	/// <summary>
+	/// Parses a script into statements and runs them as a batch, optionally on a caller-supplied
+	/// connection.
+	/// </summary>
+	[
+	Guid("167B7299-340F-4590-859F-3EF42F228583")
+	]
+	public class FirebirdScriptProxy : MarshalByRefObject, IFirebirdScriptProxy
+	{
+		public FirebirdScriptProxy()
+		{}
+
+		private IDbConnectionProxy m_Connection = null;
+		private StringCollection m_SqlStatements = null;
+		private IFirebirdScriptEvents m_Events = null;
+
+		public int Parse(String Script)
+		{
+			// Cleared first so a parse that throws leaves no statements from the previous script.
+			m_SqlStatements = null;
+			FbScript scr = new FbScript(new StringReader(Script));
+			// The return value of the provider's parse is passed back unchanged.
+			int RetVal = scr.Parse();
+			m_SqlStatements = scr.Results;
+			return RetVal;
+		}
+		
+		public int GetSqlStatementCount()
+		{
+			if (m_SqlStatements == null)
+				return 0;
+			return m_SqlStatements.Count;
+		}
+		public String GetSqlStatement(int index)
+		{
+			if (m_SqlStatements == null)
+				return "";
+			// Out-of-range or unparsed access returns an empty string rather than throwing.
+			if (index < 0 || index >= m_SqlStatements.Count)
+				return "";
+			return m_SqlStatements[index];
+		}
+		public void Execute()
+		{
+			FbBatchExecution exec = null;
+			// With no connection set, the batch is created without one.
+			if (m_Connection != null)
+				exec = new FbBatchExecution((FirebirdSql.Data.Firebird.FbConnection)m_Connection.Connection);
+			else
+				exec = new FbBatchExecution();
+			
+			// Runs whatever was parsed last; after Clear this is null.
+			exec.SqlStatements = m_SqlStatements;
+			CommandExecutingEventHandler hnd1 = null;
+			CommandExecutedEventHandler hnd2 = null;
+			if (m_Events != null)
+			{
+				hnd1 = new CommandExecutingEventHandler(DoCommandExecuting);
+				hnd2 = new CommandExecutedEventHandler(DoCommandExecuted);
+				exec.CommandExecuting += hnd1;
+				exec.CommandExecuted += hnd2;
+			}
+			// The finally block removes the handlers even when a statement fails, so this batch
+			// object holds no references to the sink.
+			try
+			{
+				exec.Execute();
+			}
+			finally
+			{
+				if (hnd1 != null)
+					exec.CommandExecuting -= hnd1;
+				if (hnd2 != null)
+					exec.CommandExecuted -= hnd2;
+			}
+		}
+		
+		public void Clear()
+		{
+			m_SqlStatements = null;
+		}
+
+		public int GetSqlStatementType(String SqlStatement)
+		{
+			return (int)FbBatchExecution.GetStatementType(SqlStatement);
+		}
+
+		private void DoCommandExecuting(object sender, CommandExecutingEventArgs e)
+		{
+			if (m_Events != null)
+			{
+				IDbCommandProxy cp = null;
+				// The command may be absent for some statements, so the sink can receive null.
+				if (e.SqlCommand != null)
+					cp = new FirebirdCommandProxy(e.SqlCommand);
+				m_Events.CommandExecuting(
+					cp,
+					(int)e.StatementType);
+			}
+		}
+
+		private void DoCommandExecuted(object sender, CommandExecutedEventArgs e)
+		{
+			if (m_Events != null)
+			{
+				IDataReaderProxy drp = null;
+				if (e.DataReader != null)
+					drp = new DataReaderProxy(e.DataReader);
+				m_Events.CommandExecuted(
+					e.CommandText,
+					drp,
+					(int)e.StatementType);
+			}
+		}
+		
+		public IDbConnectionProxy Connection
+		{
+			get {
+				return m_Connection;
+			}
+			set {
+				m_Connection = value;
+			}
+		}
+
+		public IFirebirdScriptEvents Events
+		{
+			get {
+				return m_Events;
+			}
+			set {
+				m_Events = value;
+			}
+		}
+	}
+}

@@ -1,0 +1,36 @@
+Namespace EventModel
+Public Class EventMonitor
+    Public Function GetEventModel() As EventModel
+
+        '=======================================================
+        'Create the shared event model on first use
+        '=======================================================
+        If MainModule.g_objEventModel Is Nothing Then
+
+            MainModule.g_objEventModel = New EventModel
+
+        End If
+
+        Return MainModule.g_objEventModel
+
+    End Function
+End Class
+
+Public Class EventModelFunctions
+    Public Shared Function InitializeReferenceToEventModel() As EventModel
+
+        '=======================================================
+        'Get Event Model Reference
+        '=======================================================
+        Dim objEventMonitor As New EventMonitor
+        Dim objEventModel As EventModel = objEventMonitor.GetEventModel
+        objEventMonitor = Nothing
+
+        '=======================================================
+        'Return component reference
+        '=======================================================
+        Return objEventModel
+
+    End Function
+End Class
+End Namespace
