@@ -125,5 +125,7 @@ namespace IxneTro.Data
 		{
 			m_TableMapping.ColumnMappings.Clear();
 		}
+
+		private DataTableMapping m_TableMapping = null;
 	}
 }

@@ -10,6 +10,8 @@ namespace IxneTro.Data.Odbc
 	/// </summary>
 	public class OdbcCommandBuilderProxy: DbCommandBuilderProxy
 	{
+		private OdbcCommandBuilder m_CommandBuilder = null;
+
 		public OdbcCommandBuilderProxy() : base()
 		{
 			m_CommandBuilder = null;

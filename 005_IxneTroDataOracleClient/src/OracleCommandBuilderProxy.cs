@@ -8,6 +8,8 @@ namespace IxneTro.Data.OracleClient
 /// </summary>
 public class OracleCommandBuilderProxy : DbCommandBuilderProxy
 {
+  private OracleCommandBuilder m_CommandBuilder = null;
+
   public OracleCommandBuilderProxy()
   {
     m_CommandBuilder = null;
