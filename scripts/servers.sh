@@ -6,9 +6,11 @@ set -eu
 cd "$(dirname "$0")/.."
 D=${DB_DIR:-/tmp/enterprise-db}
 SOCK=$D/s.sock
+FB=${FB_DIR:-/tmp/enterprise-fb}
 case "${1:-start}" in
 stop)
     [ -f $D/m.pid ] && kill "$(cat $D/m.pid)" 2>/dev/null || true
+    [ -f $FB/fb.pid ] && kill "$(cat $FB/fb.pid)" 2>/dev/null || true
     exit 0 ;;
 esac
 if ! mariadb-admin --socket=$SOCK ping >/dev/null 2>&1; then
@@ -24,3 +26,20 @@ fi
 for f in $(ls */db/*.sql 2>/dev/null); do
     mariadb --socket=$SOCK -uroot < "$f"
 done
+
+# Firebird 3 (Debian's firebird3.0-server) serves 003's proxies on 127.0.0.1:3050; a running server is
+# reused. SYSDBA's password is FB_PASSWORD (default masterkey); databases and backups go in FB_DIR.
+FB_PASSWORD=${FB_PASSWORD:-masterkey}
+fb_up() { (exec 3<>/dev/tcp/127.0.0.1/3050) 2>/dev/null; }
+mkdir -p $FB /tmp/firebird /run/firebird3.0 /var/lib/firebird/3.0/data
+if ! fb_up; then
+    echo "create or alter user SYSDBA password '$FB_PASSWORD' using plugin Srp; commit;" |
+        isql-fb -q -user SYSDBA /var/lib/firebird/3.0/system/security3.fdb
+    sed -i -E '/^\s*RemoteBindAddress\s*=/d' /etc/firebird/3.0/firebird.conf
+    echo 'RemoteBindAddress = 127.0.0.1' >> /etc/firebird/3.0/firebird.conf
+    chown -R firebird:firebird /tmp/firebird /run/firebird3.0 /var/lib/firebird/3.0
+    setsid setpriv --reuid=firebird --regid=firebird --init-groups /usr/sbin/firebird </dev/null >$FB/firebird.log 2>&1 &
+    echo $! >$FB/fb.pid
+    for i in $(seq 100); do fb_up && break; sleep 0.1; done
+fi
+chown firebird:firebird $FB

@@ -1,7 +1,7 @@
 using System;
 using System.Data.Common;
 using System.Runtime.InteropServices;
-using FirebirdSql.Data.Firebird;
+using FirebirdSql.Data.FirebirdClient;
 
 namespace IxneTro.Data.Firebird
 {
@@ -29,7 +29,7 @@ namespace IxneTro.Data.Firebird
 			set 
 			{
 				// Only a provider data adapter is accepted; any other object fails the cast.
-				m_CommandBuilder.DataAdapter = (FirebirdSql.Data.Firebird.FbDataAdapter)value;
+				m_CommandBuilder.DataAdapter = (FirebirdSql.Data.FirebirdClient.FbDataAdapter)value;
 			}
 		}
 		public override String QuotePrefix
@@ -128,17 +128,18 @@ namespace IxneTro.Data.Firebird
 		}
 
 		/// <summary>
-		/// Column name the builder may use for concurrency checks; passed straight to the provider.
+		/// Column name the builder may use for concurrency checks; the provider has no such setting
+		/// any more, so both accessors throw NotSupportedException.
 		/// </summary>
 		public String TimestampColumnName
 		{
 			get 
 			{
-				return m_CommandBuilder.TimestampColumnName;
+				throw new NotSupportedException();
 			}
 			set
 			{
-				m_CommandBuilder.TimestampColumnName = value;
+				throw new NotSupportedException();
 			}
 		}
 	}

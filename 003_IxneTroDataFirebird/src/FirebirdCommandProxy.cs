@@ -1,7 +1,7 @@
 using System;
 using System.Data;
 using System.Runtime.InteropServices;
-using FirebirdSql.Data.Firebird;
+using FirebirdSql.Data.FirebirdClient;
 
 namespace IxneTro.Data.Firebird
 {
@@ -26,7 +26,7 @@ namespace IxneTro.Data.Firebird
 		{
 			// Fills the command's parameter collection from the server's description of the
 			// statement.
-			FbCommandBuilder.DeriveParameters((FirebirdSql.Data.Firebird.FbCommand)this.m_DbCommand);
+			FbCommandBuilder.DeriveParameters((FirebirdSql.Data.FirebirdClient.FbCommand)this.m_DbCommand);
 		}
 
 		/// <summary>
@@ -36,7 +36,7 @@ namespace IxneTro.Data.Firebird
 		{
 			get
 			{
-				return ((FbCommand)m_DbCommand).CommandPlan;
+				return ((FbCommand)m_DbCommand).GetCommandPlan();
 			}
 		}
 	}

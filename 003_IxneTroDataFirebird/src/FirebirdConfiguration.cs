@@ -1,4 +1,4 @@
-using FirebirdSql.Data.Firebird.Services;
+using FirebirdSql.Data.Services;
 
 namespace IxneTro.Data.Firebird
 {
@@ -12,7 +12,7 @@ namespace IxneTro.Data.Firebird
             // The FbConfiguration instance is created here, and every method below casts m_Service
             // back to it. Replacing m_Service with another service type makes those casts throw
             // InvalidCastException.
-            m_Service = new FbConfiguration();
+            m_Service = new FbConfiguration(null);
         }
 
         // Methods

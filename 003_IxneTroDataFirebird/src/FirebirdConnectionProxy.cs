@@ -1,8 +1,9 @@
 using System;
 using System.Data;
 using System.Collections;
+using System.Collections.Generic;
 using System.Runtime.InteropServices;
-using FirebirdSql.Data.Firebird;
+using FirebirdSql.Data.FirebirdClient;
 
 namespace IxneTro.Data.Firebird
 {
@@ -17,7 +18,7 @@ namespace IxneTro.Data.Firebird
 	{
 		public FirebirdConnectionProxy()
 		{
-			m_DbConnection = new FirebirdSql.Data.Firebird.FbConnection();
+			m_DbConnection = new FirebirdSql.Data.FirebirdClient.FbConnection();
 		}
 
 		public override IDbConnectionEvents EventHandler
@@ -37,10 +38,10 @@ namespace IxneTro.Data.Firebird
 				if (m_EventHandler != null)
 				{	
 					if (m_OnStateChange != null)
-						((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).StateChange -= m_OnStateChange;
+						((FirebirdSql.Data.FirebirdClient.FbConnection)m_DbConnection).StateChange -= m_OnStateChange;
 
 					if (m_OnInfoMessage != null)
-						((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).InfoMessage -= (FirebirdSql.Data.Firebird.FbInfoMessageEventHandler)m_OnInfoMessage;
+						((FirebirdSql.Data.FirebirdClient.FbConnection)m_DbConnection).InfoMessage -= (EventHandler<FirebirdSql.Data.FirebirdClient.FbInfoMessageEventArgs>)m_OnInfoMessage;
 				}
 				m_EventHandler = value;
 				if (m_EventHandler != null)
@@ -49,11 +50,11 @@ namespace IxneTro.Data.Firebird
 					// can later be removed with -=.
 					if (m_OnStateChange == null)
 						m_OnStateChange = new StateChangeEventHandler(this.DoStateChange);
-					((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).StateChange += m_OnStateChange;
+					((FirebirdSql.Data.FirebirdClient.FbConnection)m_DbConnection).StateChange += m_OnStateChange;
 
 					if (m_OnInfoMessage == null)
-						m_OnInfoMessage = new FirebirdSql.Data.Firebird.FbInfoMessageEventHandler(this.DoInfoMessage);
-					((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).InfoMessage += (FirebirdSql.Data.Firebird.FbInfoMessageEventHandler)m_OnInfoMessage;
+						m_OnInfoMessage = new EventHandler<FirebirdSql.Data.FirebirdClient.FbInfoMessageEventArgs>(this.DoInfoMessage);
+					((FirebirdSql.Data.FirebirdClient.FbConnection)m_DbConnection).InfoMessage += (EventHandler<FirebirdSql.Data.FirebirdClient.FbInfoMessageEventArgs>)m_OnInfoMessage;
 				}
 			}
 		}
@@ -62,7 +63,7 @@ namespace IxneTro.Data.Firebird
 		{
 			get
 			{
-				return ((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).DataSource;
+				return ((FirebirdSql.Data.FirebirdClient.FbConnection)m_DbConnection).DataSource;
 			}
 		}
 
@@ -70,7 +71,7 @@ namespace IxneTro.Data.Firebird
 		{
 			get
 			{
-				return ((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).PacketSize;
+				return ((FirebirdSql.Data.FirebirdClient.FbConnection)m_DbConnection).PacketSize;
 			}
 		}
 
@@ -78,7 +79,7 @@ namespace IxneTro.Data.Firebird
 		{
 			get
 			{
-				return ((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).ServerVersion;
+				return ((FirebirdSql.Data.FirebirdClient.FbConnection)m_DbConnection).ServerVersion;
 			}
 		}
 
@@ -87,20 +88,20 @@ namespace IxneTro.Data.Firebird
 			// A null or empty name asks for the schema collection list instead of a named
 			// collection.
 			if (Name == null || Name == "")
-				return new DataTableProxy(((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).GetSchema());
+				return new DataTableProxy(((FirebirdSql.Data.FirebirdClient.FbConnection)m_DbConnection).GetSchema());
 			else
-				return new DataTableProxy(((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).GetSchema(Name));
+				return new DataTableProxy(((FirebirdSql.Data.FirebirdClient.FbConnection)m_DbConnection).GetSchema(Name));
 		}
 		
 		public IDataTableProxy GetSchemaWithRestrictions(string Name, string[] Restrictions)
 		{
-			return new DataTableProxy(((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).GetSchema(Name, Restrictions));
+			return new DataTableProxy(((FirebirdSql.Data.FirebirdClient.FbConnection)m_DbConnection).GetSchema(Name, Restrictions));
 		}
 
-		private void DoInfoMessage(object sender, FirebirdSql.Data.Firebird.FbInfoMessageEventArgs e)
+		private void DoInfoMessage(object sender, FirebirdSql.Data.FirebirdClient.FbInfoMessageEventArgs e)
 		{
 			if (m_EventHandler != null)
-				m_EventHandler.InfoMessage("", 0, e.Message, e.Errors);
+				m_EventHandler.InfoMessage("", 0, e.Message, new List<FbError>(e.Errors));
 		}
 
 		/// <summary>
@@ -133,28 +134,39 @@ namespace IxneTro.Data.Firebird
 		}
 
 		/// <summary>
+		/// The provider takes the parameters back as a connection string.
+		/// </summary>
+		private static String HashtableToConnectionString(Hashtable Values)
+		{
+			FbConnectionStringBuilder Result = new FbConnectionStringBuilder();
+			foreach (DictionaryEntry kv in Values)
+				Result.Add((String)kv.Key, kv.Value);
+			return Result.ToString();
+		}
+
+		/// <summary>
 		/// Static on the provider, so the parameters come only from the string, not from this
 		/// instance's connection.
 		/// </summary>
 		public void CreateDatabase(String ConnectionString)
 		{
-			FirebirdSql.Data.Firebird.FbConnection.CreateDatabase(ConnectionStringToHashtable(ConnectionString));
+			FirebirdSql.Data.FirebirdClient.FbConnection.CreateDatabase(HashtableToConnectionString(ConnectionStringToHashtable(ConnectionString)));
 		}
 
 		public void DropDatabase(String ConnectionString)
 		{
-			FirebirdSql.Data.Firebird.FbConnection.DropDatabase(ConnectionStringToHashtable(ConnectionString));
+			FirebirdSql.Data.FirebirdClient.FbConnection.DropDatabase(HashtableToConnectionString(ConnectionStringToHashtable(ConnectionString)));
 		}
 
 		public void ClearPool()
 		{
 			// Clears only the pool that holds this proxy's connection.
-			FirebirdSql.Data.Firebird.FbConnection.ClearPool((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection);
+			FirebirdSql.Data.FirebirdClient.FbConnection.ClearPool((FirebirdSql.Data.FirebirdClient.FbConnection)m_DbConnection);
 		}
 
 		public void ClearAllPools()
 		{
-			FirebirdSql.Data.Firebird.FbConnection.ClearAllPools();
+			FirebirdSql.Data.FirebirdClient.FbConnection.ClearAllPools();
 		}
 
 		public override IDbTransactionProxy BeginTransaction()
@@ -171,13 +183,13 @@ namespace IxneTro.Data.Firebird
 		{
 			if (m_DbConnection == null)
 				throw new Exception("Connection is not available.");
-			return new FirebirdTransactionProxy(((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).BeginTransaction((FirebirdSql.Data.Firebird.FbTransactionOptions)Options));
+			return new FirebirdTransactionProxy(((FirebirdSql.Data.FirebirdClient.FbConnection)m_DbConnection).BeginTransaction(new FbTransactionOptions { TransactionBehavior = (FbTransactionBehavior)Options }));
 		}
 		public IDbTransactionProxy BeginTransactionWithOptionsAndName(int Options, String Name)
 		{
 			if (m_DbConnection == null)
 				throw new Exception("Connection is not available.");
-			return new FirebirdTransactionProxy(((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).BeginTransaction((FirebirdSql.Data.Firebird.FbTransactionOptions)Options, Name));
+			return new FirebirdTransactionProxy(((FirebirdSql.Data.FirebirdClient.FbConnection)m_DbConnection).BeginTransaction(new FbTransactionOptions { TransactionBehavior = (FbTransactionBehavior)Options }, Name));
 		}
 		public IDbTransactionProxy BeginTransactionWithIsoLevelAndName(int IsolationLevel, String Name)
 		{
@@ -185,13 +197,13 @@ namespace IxneTro.Data.Firebird
 				throw new Exception("Connection is not available.");
 			// The integer is cast to System.Data.IsolationLevel, so callers must use that enum's
 			// values.
-			return new FirebirdTransactionProxy(((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).BeginTransaction((IsolationLevel)IsolationLevel, Name));
+			return new FirebirdTransactionProxy(((FirebirdSql.Data.FirebirdClient.FbConnection)m_DbConnection).BeginTransaction((IsolationLevel)IsolationLevel, Name));
 		}
 		public IDbTransactionProxy BeginTransactionWithName(String Name)
 		{
 			if (m_DbConnection == null)
 				throw new Exception("Connection is not available.");
-			return new FirebirdTransactionProxy(((FirebirdSql.Data.Firebird.FbConnection)m_DbConnection).BeginTransaction(Name));
+			return new FirebirdTransactionProxy(((FirebirdSql.Data.FirebirdClient.FbConnection)m_DbConnection).BeginTransaction(Name));
 		}
 	}
 }

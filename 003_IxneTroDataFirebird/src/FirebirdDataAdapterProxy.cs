@@ -2,7 +2,7 @@ using System;
 using System.Data;
 using System.Data.Common;
 using System.Runtime.InteropServices;
-using FirebirdSql.Data.Firebird;
+using FirebirdSql.Data.FirebirdClient;
 
 namespace IxneTro.Data.Firebird
 {
@@ -36,10 +36,10 @@ namespace IxneTro.Data.Firebird
 						m_DbDataAdapter.FillError -= m_OnFillError;
 
 					if (m_OnRowUpdating != null)
-						((FirebirdSql.Data.Firebird.FbDataAdapter)m_DbDataAdapter).RowUpdating -= (FbRowUpdatingEventHandler)m_OnRowUpdating;
+						((FirebirdSql.Data.FirebirdClient.FbDataAdapter)m_DbDataAdapter).RowUpdating -= (EventHandler<FbRowUpdatingEventArgs>)m_OnRowUpdating;
 					
 					if (m_OnRowUpdated != null)
-						((FirebirdSql.Data.Firebird.FbDataAdapter)m_DbDataAdapter).RowUpdated -= (FbRowUpdatedEventHandler)m_OnRowUpdated;
+						((FirebirdSql.Data.FirebirdClient.FbDataAdapter)m_DbDataAdapter).RowUpdated -= (EventHandler<FbRowUpdatedEventArgs>)m_OnRowUpdated;
 				}
 
 				m_EventHandler = value;
@@ -50,12 +50,12 @@ namespace IxneTro.Data.Firebird
 					m_DbDataAdapter.FillError += m_OnFillError;
 
 					if(m_OnRowUpdating == null)
-						m_OnRowUpdating = new FbRowUpdatingEventHandler(this.DoFirebirdRowUpdating);
-					((FirebirdSql.Data.Firebird.FbDataAdapter)m_DbDataAdapter).RowUpdating += (FbRowUpdatingEventHandler)m_OnRowUpdating;
+						m_OnRowUpdating = new EventHandler<FbRowUpdatingEventArgs>(this.DoFirebirdRowUpdating);
+					((FirebirdSql.Data.FirebirdClient.FbDataAdapter)m_DbDataAdapter).RowUpdating += (EventHandler<FbRowUpdatingEventArgs>)m_OnRowUpdating;
 					
 					if (m_OnRowUpdated == null)
-						m_OnRowUpdated = new FbRowUpdatedEventHandler(this.DoFirebirdRowUpdated);
-					((FirebirdSql.Data.Firebird.FbDataAdapter)m_DbDataAdapter).RowUpdated += (FbRowUpdatedEventHandler)m_OnRowUpdated;
+						m_OnRowUpdated = new EventHandler<FbRowUpdatedEventArgs>(this.DoFirebirdRowUpdated);
+					((FirebirdSql.Data.FirebirdClient.FbDataAdapter)m_DbDataAdapter).RowUpdated += (EventHandler<FbRowUpdatedEventArgs>)m_OnRowUpdated;
 				}
 			}
 		}

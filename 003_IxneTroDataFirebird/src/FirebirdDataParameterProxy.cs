@@ -18,11 +18,11 @@ namespace IxneTro.Data.Firebird
 		{
 			get
 			{
-				return (int)((FirebirdSql.Data.Firebird.FbParameter)m_param).FbDbType;
+				return (int)((FirebirdSql.Data.FirebirdClient.FbParameter)m_param).FbDbType;
 			}
 			set
 			{
-				((FirebirdSql.Data.Firebird.FbParameter)m_param).FbDbType = (FirebirdSql.Data.Firebird.FbDbType)value;
+				((FirebirdSql.Data.FirebirdClient.FbParameter)m_param).FbDbType = (FirebirdSql.Data.FirebirdClient.FbDbType)value;
 			}
 		}
 
@@ -36,7 +36,7 @@ namespace IxneTro.Data.Firebird
 			}
 			set
 			{
-				((FirebirdSql.Data.Firebird.FbParameter)m_param).IsNullable = value;
+				((FirebirdSql.Data.FirebirdClient.FbParameter)m_param).IsNullable = value;
 			}
 		}
 
@@ -47,11 +47,11 @@ namespace IxneTro.Data.Firebird
 		{
 			get
 			{
-				return (int)((FirebirdSql.Data.Firebird.FbParameter)m_param).Charset;
+				return (int)((FirebirdSql.Data.FirebirdClient.FbParameter)m_param).Charset;
 			}
 			set
 			{
-				((FirebirdSql.Data.Firebird.FbParameter)m_param).Charset = (FirebirdSql.Data.Firebird.FbCharset)value;
+				((FirebirdSql.Data.FirebirdClient.FbParameter)m_param).Charset = (FirebirdSql.Data.FirebirdClient.FbCharset)value;
 			}
 		}
 	}

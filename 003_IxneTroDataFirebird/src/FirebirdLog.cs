@@ -1,4 +1,4 @@
-using FirebirdSql.Data.Firebird.Services;
+using FirebirdSql.Data.Services;
 
 namespace IxneTro.Data.Firebird
 {
@@ -11,13 +11,13 @@ namespace IxneTro.Data.Firebird
         {
             // Start casts m_Service back to FbLog, so this constructor must be the one that sets
             // it.
-            m_Service = new FbLog();
+            m_Service = new FbLog(null);
         }
 
         // Methods
         public void Start()
         {
-            ((FbLog)this.m_Service).Start();
+            ((FbLog)this.m_Service).Execute();
         }
     }
 }

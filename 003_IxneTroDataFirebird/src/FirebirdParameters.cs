@@ -1,8 +1,8 @@
 using System;
 using System.Runtime.InteropServices;
-using FirebirdSql.Data.Firebird;
-using FirebirdSql.Data.Firebird.Services;
-using FirebirdSql.Data.Firebird.Isql;
+using FirebirdSql.Data.FirebirdClient;
+using FirebirdSql.Data.Services;
+using FirebirdSql.Data.Isql;
 
 namespace IxneTro.Data.Firebird
 {
@@ -14,16 +14,16 @@ namespace IxneTro.Data.Firebird
 	]
 	public class FirebirdServiceParameters : MarshalByRefObject, IFirebirdServiceParameters
 	{
-		private FbServiceParameters m_Parameters = null;
+		private FbConnectionStringBuilder m_Parameters = null;
 		public FirebirdServiceParameters()
 		{
-			m_Parameters = new FbServiceParameters();
+			m_Parameters = new FbConnectionStringBuilder();
 		}
 
 		/// <summary>
 		/// Wraps the given object directly, so changes made here reach whoever shares it.
 		/// </summary>
-		public FirebirdServiceParameters(FbServiceParameters ServiceParams)
+		public FirebirdServiceParameters(FbConnectionStringBuilder ServiceParams)
 		{
 			m_Parameters = ServiceParams;
 		}
@@ -56,7 +56,7 @@ namespace IxneTro.Data.Firebird
 		{
 			get
 			{
-				return m_Parameters.Dialect;
+				return (byte)m_Parameters.Dialect;
 			}
 			set
 			{
@@ -104,11 +104,11 @@ namespace IxneTro.Data.Firebird
 		{
 			get
 			{
-				return m_Parameters.ServerType;
+				return (int)m_Parameters.ServerType;
 			}
 			set
 			{
-				m_Parameters.ServerType = value;
+				m_Parameters.ServerType = (FbServerType)value;
 			}
 		}
 
@@ -116,11 +116,11 @@ namespace IxneTro.Data.Firebird
 		{
 			get
 			{
-				return m_Parameters.UserName;
+				return m_Parameters.UserID;
 			}
 			set
 			{
-				m_Parameters.UserName = (value != null ? value : "");
+				m_Parameters.UserID = (value != null ? value : "");
 			}
 		}
 
@@ -128,11 +128,11 @@ namespace IxneTro.Data.Firebird
 		{
 			get
 			{
-				return m_Parameters.UserPassword;
+				return m_Parameters.Password;
 			}
 			set
 			{
-				m_Parameters.UserPassword = (value != null ? value : "");
+				m_Parameters.Password = (value != null ? value : "");
 			}
 		}
 

@@ -1,8 +1,8 @@
 using System;
 using System.Data;
 using System.Collections.Specialized;
-using FirebirdSql.Data.Firebird;
-using FirebirdSql.Data.Firebird.Isql;
+using FirebirdSql.Data.FirebirdClient;
+using FirebirdSql.Data.Isql;
 using System.Runtime.InteropServices;
 using System.IO;
 
@@ -21,14 +21,14 @@ namespace IxneTro.Data.Firebird
 		{}
 
 		private IDbConnectionProxy m_Connection = null;
-		private StringCollection m_SqlStatements = null;
+		private FbStatementCollection m_SqlStatements = null;
 		private IFirebirdScriptEvents m_Events = null;
 
 		public int Parse(String Script)
 		{
 			// Cleared first so a parse that throws leaves no statements from the previous script.
 			m_SqlStatements = null;
-			FbScript scr = new FbScript(new StringReader(Script));
+			FbScript scr = new FbScript(Script);
 			// The return value of the provider's parse is passed back unchanged.
 			int RetVal = scr.Parse();
 			m_SqlStatements = scr.Results;
@@ -48,25 +48,25 @@ namespace IxneTro.Data.Firebird
 			// Out-of-range or unparsed access returns an empty string rather than throwing.
 			if (index < 0 || index >= m_SqlStatements.Count)
 				return "";
-			return m_SqlStatements[index];
+			return m_SqlStatements[index].Text;
 		}
 		public void Execute()
 		{
 			FbBatchExecution exec = null;
 			// With no connection set, the batch is created without one.
 			if (m_Connection != null)
-				exec = new FbBatchExecution((FirebirdSql.Data.Firebird.FbConnection)m_Connection.Connection);
+				exec = new FbBatchExecution((FirebirdSql.Data.FirebirdClient.FbConnection)m_Connection.Connection);
 			else
-				exec = new FbBatchExecution();
+				exec = new FbBatchExecution(null);
 			
 			// Runs whatever was parsed last; after Clear this is null.
-			exec.SqlStatements = m_SqlStatements;
-			CommandExecutingEventHandler hnd1 = null;
-			CommandExecutedEventHandler hnd2 = null;
+			exec.Statements.AddRange(m_SqlStatements);
+			EventHandler<CommandExecutingEventArgs> hnd1 = null;
+			EventHandler<CommandExecutedEventArgs> hnd2 = null;
 			if (m_Events != null)
 			{
-				hnd1 = new CommandExecutingEventHandler(DoCommandExecuting);
-				hnd2 = new CommandExecutedEventHandler(DoCommandExecuted);
+				hnd1 = new EventHandler<CommandExecutingEventArgs>(DoCommandExecuting);
+				hnd2 = new EventHandler<CommandExecutedEventArgs>(DoCommandExecuted);
 				exec.CommandExecuting += hnd1;
 				exec.CommandExecuted += hnd2;
 			}
@@ -92,7 +92,9 @@ namespace IxneTro.Data.Firebird
 
 		public int GetSqlStatementType(String SqlStatement)
 		{
-			return (int)FbBatchExecution.GetStatementType(SqlStatement);
+			FbScript scr = new FbScript(SqlStatement);
+			scr.Parse();
+			return (int)scr.Results[0].StatementType;
 		}
 
 		private void DoCommandExecuting(object sender, CommandExecutingEventArgs e)

@@ -1,4 +1,4 @@
-using FirebirdSql.Data.Firebird.Services;
+using FirebirdSql.Data.Services;
 
 namespace IxneTro.Data.Firebird
 {
@@ -11,7 +11,7 @@ namespace IxneTro.Data.Firebird
         {
             // Every member below casts m_Service to FbSecurity, so this assignment has to stay the
             // only one.
-            m_Service = new FbSecurity();
+            m_Service = new FbSecurity(null);
         }
 
         // Properties
@@ -20,7 +20,7 @@ namespace IxneTro.Data.Firebird
             get
             {
                 // The value is read from the wrapped FbSecurity on each access and is not cached.
-                return ((FbSecurity)this.m_Service).UsersDbPath;
+                return ((FbSecurity)this.m_Service).GetUsersDbPath();
             }
         }
 

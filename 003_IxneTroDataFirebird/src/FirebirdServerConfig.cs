@@ -1,4 +1,4 @@
-using FirebirdSql.Data.Firebird.Services;
+using FirebirdSql.Data.Services;
 
 namespace IxneTro.Data.Firebird
 {
@@ -13,7 +13,7 @@ namespace IxneTro.Data.Firebird
         public FirebirdServerConfig(FbServerConfig config)
         {
             // No FbService is created for this wrapper, so m_Service stays whatever the base class
-            // leaves it. Every property reads and writes the given FbServerConfig instead.
+            // leaves it. Every property reads the given FbServerConfig instead.
             m_Config = config;
         }
 
@@ -28,9 +28,8 @@ namespace IxneTro.Data.Firebird
             }
             set
             {
-                // Setters change only the wrapped FbServerConfig object. Nothing in this class
-                // sends the value to the server.
-                m_Config.LockMemSize = value;
+                // The provider's FbServerConfig is read-only, so every setter throws.
+                throw new System.NotSupportedException();
             }
         }
 
@@ -43,8 +42,7 @@ namespace IxneTro.Data.Firebird
             }
             set
             {
-                // The value is stored as given, and no range check is made here.
-                m_Config.LockSemCount = value;
+                throw new System.NotSupportedException();
             }
         }
 
@@ -57,7 +55,7 @@ namespace IxneTro.Data.Firebird
             }
             set
             {
-                m_Config.LockSignal = value;
+                throw new System.NotSupportedException();
             }
         }
 
@@ -70,8 +68,7 @@ namespace IxneTro.Data.Firebird
             }
             set
             {
-                // Values pass through unchanged in both directions.
-                m_Config.EventMemorySize = value;
+                throw new System.NotSupportedException();
             }
         }
 
@@ -84,7 +81,7 @@ namespace IxneTro.Data.Firebird
             }
             set
             {
-                m_Config.PrioritySwitchDelay = value;
+                throw new System.NotSupportedException();
             }
         }
 
@@ -97,9 +94,7 @@ namespace IxneTro.Data.Firebird
             }
             set
             {
-                // MinMemory and MaxMemory are set independently, and nothing here checks their
-                // order against each other.
-                m_Config.MinMemory = value;
+                throw new System.NotSupportedException();
             }
         }
 
@@ -112,8 +107,7 @@ namespace IxneTro.Data.Firebird
             }
             set
             {
-                // No check is made against MinMemory.
-                m_Config.MaxMemory = value;
+                throw new System.NotSupportedException();
             }
         }
 
@@ -126,7 +120,7 @@ namespace IxneTro.Data.Firebird
             }
             set
             {
-                m_Config.LockGrantOrder = value;
+                throw new System.NotSupportedException();
             }
         }
 
@@ -139,9 +133,7 @@ namespace IxneTro.Data.Firebird
             }
             set
             {
-                // The Any* properties are stored separately from their matching Lock* and Event*
-                // values.
-                m_Config.AnyLockMemory = value;
+                throw new System.NotSupportedException();
             }
         }
 
@@ -154,7 +146,7 @@ namespace IxneTro.Data.Firebird
             }
             set
             {
-                m_Config.AnyLockSemaphore = value;
+                throw new System.NotSupportedException();
             }
         }
 
@@ -167,7 +159,7 @@ namespace IxneTro.Data.Firebird
             }
             set
             {
-                m_Config.AnyLockSignal = value;
+                throw new System.NotSupportedException();
             }
         }
 
@@ -180,7 +172,7 @@ namespace IxneTro.Data.Firebird
             }
             set
             {
-                m_Config.AnyEventMemory = value;
+                throw new System.NotSupportedException();
             }
         }
 
@@ -193,7 +185,7 @@ namespace IxneTro.Data.Firebird
             }
             set
             {
-                m_Config.LockHashSlots = value;
+                throw new System.NotSupportedException();
             }
         }
 
@@ -206,8 +198,7 @@ namespace IxneTro.Data.Firebird
             }
             set
             {
-                // The timeout is stored as a plain int, with no unit conversion here.
-                m_Config.DeadlockTimeout = value;
+                throw new System.NotSupportedException();
             }
         }
 
@@ -220,7 +211,7 @@ namespace IxneTro.Data.Firebird
             }
             set
             {
-                m_Config.LockRequireSpins = value;
+                throw new System.NotSupportedException();
             }
         }
 
@@ -233,8 +224,7 @@ namespace IxneTro.Data.Firebird
             }
             set
             {
-                // The value passes through with no conversion.
-                m_Config.ConnectionTimeout = value;
+                throw new System.NotSupportedException();
             }
         }
 
@@ -247,7 +237,7 @@ namespace IxneTro.Data.Firebird
             }
             set
             {
-                m_Config.DummyPacketInterval = value;
+                throw new System.NotSupportedException();
             }
         }
 
@@ -260,7 +250,7 @@ namespace IxneTro.Data.Firebird
             }
             set
             {
-                m_Config.IpcMapSize = value;
+                throw new System.NotSupportedException();
             }
         }
 
@@ -273,8 +263,7 @@ namespace IxneTro.Data.Firebird
             }
             set
             {
-                // This is the last of the pass-through setters.
-                m_Config.DefaultDbCachePages = value;
+                throw new System.NotSupportedException();
             }
         }
     }

@@ -1,6 +1,6 @@
 using System;
-using System.Collections.Specialized;
-using FirebirdSql.Data.Firebird.Services;
+using System.Collections.Generic;
+using FirebirdSql.Data.Services;
 
 namespace IxneTro.Data.Firebird
 {
@@ -12,7 +12,7 @@ namespace IxneTro.Data.Firebird
         public FirebirdServerProperties()
         {
             // Every property below casts m_Service to FbServerProperties.
-            m_Service = new FbServerProperties();
+            m_Service = new FbServerProperties(null);
         }
 
         // Properties
@@ -21,7 +21,7 @@ namespace IxneTro.Data.Firebird
             get
             {
                 // DatabasesInfo is read anew for each property that uses it.
-                return ((FbServerProperties)this.m_Service).DatabasesInfo.ConnectionCount;
+                return ((FbServerProperties)this.m_Service).GetDatabasesInfo().ConnectionCount;
             }
         }
 
@@ -32,7 +32,7 @@ namespace IxneTro.Data.Firebird
             {
                 // StringCollection is not COM-friendly, so its contents are copied into a plain
                 // string array for clients.
-                StringCollection _collection = ((FbServerProperties)this.m_Service).DatabasesInfo.Databases;
+                List<string> _collection = new List<string>(((FbServerProperties)this.m_Service).GetDatabasesInfo().Databases);
                 // An empty collection produces a zero-length array, not null.
                 string[] _obj = new string[_collection.Count];
                 // Each call returns a fresh copy, so clients cannot change the collection.
@@ -46,7 +46,7 @@ namespace IxneTro.Data.Firebird
         {
             get
             {
-                return ((FbServerProperties)this.m_Service).Implementation;
+                return ((FbServerProperties)this.m_Service).GetImplementation();
             }
         }
 
@@ -55,7 +55,7 @@ namespace IxneTro.Data.Firebird
         {
             get
             {
-                return ((FbServerProperties)this.m_Service).LockManager;
+                return ((FbServerProperties)this.m_Service).GetLockManager();
             }
         }
 
@@ -64,7 +64,7 @@ namespace IxneTro.Data.Firebird
         {
             get
             {
-                return ((FbServerProperties)this.m_Service).MessageFile;
+                return ((FbServerProperties)this.m_Service).GetMessageFile();
             }
         }
 
@@ -73,7 +73,7 @@ namespace IxneTro.Data.Firebird
         {
             get
             {
-                return ((FbServerProperties)this.m_Service).RootDirectory;
+                return ((FbServerProperties)this.m_Service).GetRootDirectory();
             }
         }
 
@@ -84,7 +84,7 @@ namespace IxneTro.Data.Firebird
             {
                 // Each access creates a new wrapper around whatever ServerConfig currently
                 // returns.
-                return new FirebirdServerConfig(((FbServerProperties)this.m_Service).ServerConfig);
+                return new FirebirdServerConfig(((FbServerProperties)this.m_Service).GetServerConfig());
             }
         }
 
@@ -93,7 +93,7 @@ namespace IxneTro.Data.Firebird
         {
             get
             {
-                return ((FbServerProperties)this.m_Service).ServerVersion;
+                return ((FbServerProperties)this.m_Service).GetServerVersion();
             }
         }
 

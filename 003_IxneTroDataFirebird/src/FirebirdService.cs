@@ -1,7 +1,8 @@
 using System;
+using System.Collections.Generic;
 using System.Runtime.InteropServices;
-using FirebirdSql.Data.Firebird;
-using FirebirdSql.Data.Firebird.Services;
+using FirebirdSql.Data.FirebirdClient;
+using FirebirdSql.Data.Services;
 
 namespace IxneTro.Data.Firebird
 {
@@ -14,18 +15,30 @@ namespace IxneTro.Data.Firebird
 	]
 	public class FirebirdService : MarshalByRefObject, IFirebirdService
 	{
-		protected FbService m_Service = null;
-		public FirebirdService()
-		{
-		}
+		private FbService m_FbService = null;
+		private FbConnectionStringBuilder m_Parameters = new FbConnectionStringBuilder();
+		private Queue<String> m_Lines = new Queue<String>();
 
 		/// <summary>
-		/// Finalizer closes the service if the caller never did; Close may then run twice.
+		/// The provider takes its parameters as a connection string, so each use hands it the
+		/// current ones; the lines it outputs wait for GetNextLine.
 		/// </summary>
-		~FirebirdService()
+		protected FbService m_Service
 		{
-			if (m_Service != null)
-				m_Service.Close();
+			get
+			{
+				if (m_FbService != null)
+					m_FbService.ConnectionString = m_Parameters.ToString();
+				return m_FbService;
+			}
+			set
+			{
+				m_FbService = value;
+				m_FbService.ServiceOutput += (sender, e) => m_Lines.Enqueue(e.Message);
+			}
+		}
+		public FirebirdService()
+		{
 		}
 
 		public IFirebirdServiceParameters Parameters
@@ -34,13 +47,13 @@ namespace IxneTro.Data.Firebird
 			{
 				// Returns a new wrapper each time, but it shares the live parameter object, so
 				// edits through it take effect.
-				return new FirebirdServiceParameters(m_Service.Parameters);
+				return new FirebirdServiceParameters(m_Parameters);
 			}
 			set 
 			{
 				// The value must be a FirebirdServiceParameters wrapper; its Parameters object is
 				// cast to the provider type.
-				m_Service.Parameters = (FbServiceParameters)value.Parameters;
+				m_Parameters = (FbConnectionStringBuilder)value.Parameters;
 			}
 		}
 		
@@ -70,7 +83,7 @@ namespace IxneTro.Data.Firebird
 		/// </summary>
 		public bool GetNextLine(out String line)
 		{
-			line = m_Service.GetNextLine();
+			line = m_Lines.Count > 0 ? m_Lines.Dequeue() : null;
 			if (line == null)
 			{
 				line = "";
@@ -81,7 +94,7 @@ namespace IxneTro.Data.Firebird
 
 		public void Close()
 		{
-			m_Service.Close();
+			m_Lines.Clear();
 		}
 	}
 
@@ -92,7 +105,7 @@ namespace IxneTro.Data.Firebird
 	{
 		public FirebirdBackup() : base()
 		{
-			m_Service = new FirebirdSql.Data.Firebird.Services.FbBackup();
+			m_Service = new FirebirdSql.Data.Services.FbBackup(null);
 		}
 
 		public int GetBackupFileCount()
@@ -108,15 +121,14 @@ namespace IxneTro.Data.Firebird
 
 		public int GetBackupFileLength(int index)
 		{
-			return ((FbBackupFile)((FbBackup)m_Service).BackupFiles[index]).BackupLength;
+			return ((FbBackupFile)((FbBackup)m_Service).BackupFiles[index]).BackupLength ?? 0;
 		}
 
 		public void AddBackupFile(String Name, int Length)
 		{
 			FbBackupFile fbf;
-			fbf = new FbBackupFile();
-			fbf.BackupFile = Name;
-			fbf.BackupLength = Length;
+			// The server refuses a length of 0: no length goes as null.
+			fbf = new FbBackupFile(Name, Length != 0 ? Length : (int?)null);
 			((FbBackup)m_Service).BackupFiles.Add(fbf);
 		}
 
@@ -178,7 +190,8 @@ namespace IxneTro.Data.Firebird
 
 		public void Start()
 		{
-			((FbBackup)m_Service).Start();
+			// The provider waits for the server to finish only with Verbose on.
+			((FbBackup)m_Service).Execute();
 		}
 	}
 
@@ -189,7 +202,7 @@ namespace IxneTro.Data.Firebird
 	{
 		public FirebirdRestore() : base()
 		{
-			m_Service = new FirebirdSql.Data.Firebird.Services.FbRestore();
+			m_Service = new FirebirdSql.Data.Services.FbRestore(null);
 		}
 
 		public int GetBackupFileCount()
@@ -204,15 +217,14 @@ namespace IxneTro.Data.Firebird
 
 		public int GetBackupFileLength(int index)
 		{
-			return ((FbBackupFile)((FbRestore)m_Service).BackupFiles[index]).BackupLength;
+			return ((FbBackupFile)((FbRestore)m_Service).BackupFiles[index]).BackupLength ?? 0;
 		}
 
 		public void AddBackupFile(String Name, int Length)
 		{
 			FbBackupFile fbf;
-			fbf = new FbBackupFile();
-			fbf.BackupFile = Name;
-			fbf.BackupLength = Length;
+			// The server refuses a length of 0: no length goes as null.
+			fbf = new FbBackupFile(Name, Length != 0 ? Length : (int?)null);
 			((FbRestore)m_Service).BackupFiles.Add(fbf);
 		}
 
@@ -253,7 +265,7 @@ namespace IxneTro.Data.Firebird
 		public int PageBuffers
 		{
 			get {
-				return ((FbRestore)m_Service).PageBuffers;
+				return ((FbRestore)m_Service).PageBuffers ?? 0;
 			}
 			set {
 				((FbRestore)m_Service).PageBuffers = value;
@@ -263,7 +275,7 @@ namespace IxneTro.Data.Firebird
 		public int PageSize
 		{
 			get {
-				return ((FbRestore)m_Service).PageSize;
+				return ((FbRestore)m_Service).PageSize ?? 0;
 			}
 			set {
 				((FbRestore)m_Service).PageSize = value;
@@ -282,7 +294,8 @@ namespace IxneTro.Data.Firebird
 
 		public void Start()
 		{
-			((FbRestore)m_Service).Start();
+			// The provider waits for the server to finish only with Verbose on.
+			((FbRestore)m_Service).Execute();
 		}
 	}
 }

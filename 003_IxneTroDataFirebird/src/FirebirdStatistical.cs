@@ -1,4 +1,4 @@
-using FirebirdSql.Data.Firebird.Services;
+using FirebirdSql.Data.Services;
 
 namespace IxneTro.Data.Firebird
 {
@@ -10,7 +10,7 @@ namespace IxneTro.Data.Firebird
         public FirebirdStatistical()
         {
             // Options and Start both cast m_Service to FbStatistical.
-            m_Service = new FbStatistical();
+            m_Service = new FbStatistical(null);
         }
 
         // Properties
@@ -32,7 +32,7 @@ namespace IxneTro.Data.Firebird
         // Methods
         public void Start()
         {
-            ((FbStatistical)this.m_Service).Start();
+            ((FbStatistical)this.m_Service).Execute();
         }
     }
 }

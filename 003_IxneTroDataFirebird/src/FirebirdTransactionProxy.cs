@@ -1,7 +1,7 @@
 using System;
 using System.Data;
 using System.Runtime.InteropServices;
-using FirebirdSql.Data.Firebird;
+using FirebirdSql.Data.FirebirdClient;
 
 namespace IxneTro.Data.Firebird
 {
@@ -22,22 +22,22 @@ namespace IxneTro.Data.Firebird
 		/// </summary>
 		public void CommitRetaining()
 		{
-			((FirebirdSql.Data.Firebird.FbTransaction)m_DbTransaction).CommitRetaining();
+			((FirebirdSql.Data.FirebirdClient.FbTransaction)m_DbTransaction).CommitRetaining();
 		}
 		/// <summary>
 		/// Rolls back only to the named savepoint created earlier with Save.
 		/// </summary>
 		public void RollbackToSavePoint(String SavePointName)
 		{
-			((FirebirdSql.Data.Firebird.FbTransaction)m_DbTransaction).Rollback(SavePointName);
+			((FirebirdSql.Data.FirebirdClient.FbTransaction)m_DbTransaction).Rollback(SavePointName);
 		}
 		public void RollbackRetaining()
 		{
-			((FirebirdSql.Data.Firebird.FbTransaction)m_DbTransaction).RollbackRetaining();
+			((FirebirdSql.Data.FirebirdClient.FbTransaction)m_DbTransaction).RollbackRetaining();
 		}
 		public void Save(String SavePointName)
 		{
-			((FirebirdSql.Data.Firebird.FbTransaction)m_DbTransaction).Save(SavePointName);
+			((FirebirdSql.Data.FirebirdClient.FbTransaction)m_DbTransaction).Save(SavePointName);
 		}
 	}
 }

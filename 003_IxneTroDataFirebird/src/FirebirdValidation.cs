@@ -1,4 +1,4 @@
-using FirebirdSql.Data.Firebird.Services;
+using FirebirdSql.Data.Services;
 
 namespace IxneTro.Data.Firebird
 {
@@ -10,7 +10,7 @@ namespace IxneTro.Data.Firebird
         public FirebirdValidation()
         {
             // Options and Start both cast m_Service to FbValidation.
-            m_Service = new FbValidation();
+            m_Service = new FbValidation(null);
         }
 
         // Properties
@@ -31,7 +31,7 @@ namespace IxneTro.Data.Firebird
         // Methods
         public void Start()
         {
-            ((FbValidation)this.m_Service).Start();
+            ((FbValidation)this.m_Service).Execute();
         }
     }
 }

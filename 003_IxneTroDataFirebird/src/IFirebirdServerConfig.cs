@@ -3,8 +3,8 @@ using System.Runtime.InteropServices;
 namespace IxneTro.Data.Firebird
 {
     /// <summary>
-    /// This is an IUnknown-based interface, and the property order fixes the vtable slots. Setters
-    /// on the implementation only change a local FbServerConfig object.
+    /// This is an IUnknown-based interface, and the property order fixes the vtable slots. The
+    /// provider's server configuration is read-only: setters on the implementation throw.
     /// </summary>
     [System.Runtime.InteropServices.GuidAttribute("B92DD2D4-BF71-4884-BBE7-1623CFF8836B")]
     [System.Runtime.InteropServices.InterfaceTypeAttribute(ComInterfaceType.InterfaceIsIUnknown)]
