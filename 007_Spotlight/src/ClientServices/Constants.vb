@@ -22,6 +22,7 @@ Public Module Constants
     'ISODate
     '************************************
     Public Const ISODate As String = "yyyy-MM-dd HH:nn:ss"
+    Public Const NullString As String = ""
 
     '******************************************
     'PUBLIC COMPLIANCE RECORD TYPE CONSTANTS

@@ -120,6 +120,14 @@ Namespace ClientServices
             CompanyDetailsNote = 242
             WealthManagerCustomReport = 998
         End Enum
+
+        ''' <summary>
+        ''' Sizes of the varchar columns, for the parameters that fill them.
+        ''' </summary>
+        Public Enum dbVarcharLengths As Integer
+            CHARACTERFIELD50 = 50
+            CHARACTERFIELD255 = 255
+        End Enum
     End Module
 
 

@@ -237,7 +237,7 @@ Public Class SQLFunctions
     End Function
 
 
-    Public Shared Function BuildConnectionString(ByVal UserName As String, ByVal Password As String, ByVal Datasource As String, ByVal Catalog As String, ByVal Provider As String, ByVal PersistSecurityInformation As Boolean) As String
+    Public Shared Function BuildConnectionString(ByVal UserName As String, ByVal Password As String, Optional ByVal Datasource As String = "", Optional ByVal Catalog As String = "", Optional ByVal Provider As String = "", Optional ByVal PersistSecurityInformation As Boolean = False) As String
 
 
         '=======================================================
@@ -584,7 +584,7 @@ Public Class SQLFunctions
 
     End Function
 
-    Public Shared Function HasData(ByVal DataSet As DataSet, ByVal TableIndex As Integer) As Boolean
+    Public Shared Function HasData(ByVal DataSet As DataSet, Optional ByVal TableIndex As Integer = 0) As Boolean
 
 
         Dim blnHasData As Boolean = False

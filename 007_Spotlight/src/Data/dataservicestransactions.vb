@@ -375,7 +375,7 @@ Namespace Data
 			End Try
 		End Function
 
-		Protected Function GetDataSet(ByVal DatabaseToken As String, ByVal QueryType As CommandType, ByVal CommandText As String, ByVal CommandParameters() As System.Data.IDbDataParameter, ByVal TableName As String) As DataSet
+		Protected Function GetDataSet(ByVal DatabaseToken As String, ByVal QueryType As CommandType, ByVal CommandText As String, Optional ByVal CommandParameters() As System.Data.IDbDataParameter = Nothing, Optional ByVal TableName As String = "") As DataSet
 
 			' This overload always runs on a new DataHelper for DatabaseToken, outside any shared
 			' transaction, even when UseTransactions is True.
@@ -547,7 +547,7 @@ Namespace Data
 
 		End Function
 
-		Protected Function UpdateData(ByVal DatabaseToken As String, ByVal QueryType As CommandType, ByVal CommandText As String, ByVal CommandParameters() As System.Data.IDbDataParameter) As Boolean
+		Protected Function UpdateData(ByVal DatabaseToken As String, ByVal QueryType As CommandType, ByVal CommandText As String, Optional ByVal CommandParameters() As System.Data.IDbDataParameter = Nothing) As Boolean
 
 			' This always runs outside any shared transaction, on a DataHelper built from
 			' DatabaseToken.

@@ -1,4 +1,16 @@
 Namespace EventModel
+''' <summary>
+''' The notifications shared by the whole program: CallEvent raises NotificationEvent, and the
+''' controllers that handle it log the trace and error messages or follow the changes.
+''' </summary>
+Public Class EventModel
+    Public Event NotificationEvent As EventModelEventHandler
+
+    Public Sub CallEvent(ByVal EventType As Events, ByVal Sender As Object, ByVal Message As String)
+        RaiseEvent NotificationEvent(Sender, New EventModelEventArgs(EventType, Message))
+    End Sub
+End Class
+
 Public Class EventMonitor
     Public Function GetEventModel() As EventModel
 

@@ -19,7 +19,7 @@ Namespace XMLife
 
         Private m_blnLogTrace As Boolean
         Private m_strToken As String
-        Private m_objXMLPartyNode As Xml.XmlNode
+        Private m_objXMLPartyNode As System.Xml.XmlNode
         Private m_enumClassMode As Enums.ClassMode
 
         Private ReadOnly Property Token() As String
@@ -43,11 +43,11 @@ Namespace XMLife
             End Set
         End Property
 
-        Private Property XMLPartyNode() As Xml.XmlNode
+        Private Property XMLPartyNode() As System.Xml.XmlNode
             Get
                 Return m_objXMLPartyNode
             End Get
-            Set(ByVal Value As Xml.XmlNode)
+            Set(ByVal Value As System.Xml.XmlNode)
                 m_objXMLPartyNode = Value
             End Set
         End Property
@@ -67,32 +67,32 @@ Namespace XMLife
                         intPropertyValue = .AddressTypeID
                         ' AddressTypeCode and AddressCountryTC are read from their "tc" attribute,
                         ' not their text.
-                        SetValue(Of Integer)(intPropertyValue, Me.DataTransaction, XMLNode, "AddressTypeCode", "tc", "Address Type")
+                        SetValue(intPropertyValue, Me.DataTransaction, XMLNode, "AddressTypeCode", "tc", "Address Type")
                         .AddressTypeID = intPropertyValue
                     End If
                     If HasElement(XMLNode, "Line1") Then
                         strPropertyValue = .Line1
-                        SetValue(Of String)(strPropertyValue, XMLNode, "Line1")
+                        SetValue(strPropertyValue, XMLNode, "Line1")
                         .Line1 = strPropertyValue
                     End If
                     If HasElement(XMLNode, "Line2") Then
                         strPropertyValue = .Line2
-                        SetValue(Of String)(strPropertyValue, XMLNode, "Line2")
+                        SetValue(strPropertyValue, XMLNode, "Line2")
                         .Line2 = strPropertyValue
                     End If
                     If HasElement(XMLNode, "Line3") Then
                         strPropertyValue = .Line3
-                        SetValue(Of String)(strPropertyValue, XMLNode, "Line3")
+                        SetValue(strPropertyValue, XMLNode, "Line3")
                         .Line3 = strPropertyValue
                     End If
                     If HasElement(XMLNode, "City") Then
                         strPropertyValue = .Suburb
-                        SetValue(Of String)(strPropertyValue, XMLNode, "City")
+                        SetValue(strPropertyValue, XMLNode, "City")
                         .Suburb = strPropertyValue
                     End If
                     If HasElement(XMLNode, "Zip") Then
                         strPropertyValue = .PostalCode
-                        SetValue(Of String)(strPropertyValue, XMLNode, "Zip")
+                        SetValue(strPropertyValue, XMLNode, "Zip")
                         .PostalCode = strPropertyValue
                     End If
                     If HasElement(XMLNode, "AddressCountryTC", "tc") Then
@@ -102,7 +102,7 @@ Namespace XMLife
                     End If
                     If HasElement(XMLNode, "PrefAddr") Then
                         blnPropertyValue = .MailMerge
-                        SetValue(Of Boolean)(blnPropertyValue, XMLNode, "PrefAddr")
+                        SetValue(blnPropertyValue, XMLNode, "PrefAddr")
                         .MailMerge = blnPropertyValue
                     End If
                     ' The function returns True or throws; it never returns False.
@@ -121,7 +121,7 @@ Namespace XMLife
         ''' "Address_42", which SetProperties strips again when matching, so both must change
         ''' together.
         ''' </summary>
-        Public Sub WriteXMLifE(ByVal Client As Spotlight.ClientServices.Client.Client, ByRef XMLifeWriter As Xml.XmlTextWriter)
+        Public Sub WriteXMLifE(ByVal Client As Spotlight.ClientServices.Client.Client, ByRef XMLifeWriter As System.Xml.XmlTextWriter)
             Try
                 For Each Address As Spotlight.ClientServices.Client.Address In Client.Addresses
                     With Address
@@ -223,7 +223,7 @@ Namespace XMLife
         ''' Non-transactional constructor: DataTransaction then returns Nothing, so the address type
         ''' and country lookups receive Nothing.
         ''' </summary>
-        Public Sub New(ByVal Token As String, ByVal ClassMode As Enums.ClassMode, ByVal XMLPartyNode As Xml.XmlNode, ByVal LogTrace As Boolean)
+        Public Sub New(ByVal Token As String, ByVal ClassMode As Enums.ClassMode, ByVal XMLPartyNode As System.Xml.XmlNode, ByVal LogTrace As Boolean)
             Me.m_strToken = Token
             Me.m_enumClassMode = ClassMode
             Me.m_objXMLPartyNode = XMLPartyNode
@@ -258,7 +258,7 @@ Namespace XMLife
         ''' DataTransaction returns Nothing until then. A Nothing transaction fails here on the
         ''' Token read.
         ''' </summary>
-        Public Sub New(ByVal DataTransaction As Data.DataTransaction, ByVal ClassMode As Enums.ClassMode, ByVal XMLPartyNode As Xml.XmlNode)
+        Public Sub New(ByVal DataTransaction As Data.DataTransaction, ByVal ClassMode As Enums.ClassMode, ByVal XMLPartyNode As System.Xml.XmlNode)
             Me.m_blnUseTransactions = True
             Me.m_objDataTransaction = DataTransaction
             Me.m_enumClassMode = ClassMode

@@ -276,7 +276,7 @@ Namespace XMLife
         End Function
         'This method validates the correctness of the CLID that has been passed
         Private Sub ValidateTypeOfCLID()
-            Dim aobjParameters(0) As Data.IDbDataParameter
+            Dim aobjParameters(0) As System.Data.IDbDataParameter
             Dim objHelper As Data.DataHelper 'Variable to hold the data helper object.
             Dim blnMatch As Boolean
             Dim strError As String

@@ -39,7 +39,7 @@ Namespace XMLife
                         If (.IDDocumentNumber.Trim.Length > 0) Then
                             XMLifEWriter.WriteStartElement("IDReferenceType")
                             ' XmlConvert.ToString(4) yields the text "4".
-                            XMLifEWriter.WriteAttributeString("tc", Xml.XmlConvert.ToString(4))
+                            XMLifEWriter.WriteAttributeString("tc", System.Xml.XmlConvert.ToString(4))
                             XMLifEWriter.WriteString("National id doc (SA)")
                             XMLifEWriter.WriteEndElement()
 

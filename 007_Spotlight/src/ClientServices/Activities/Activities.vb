@@ -354,7 +354,7 @@ Namespace ClientServices.Activities
                 If UserRate <> 0 Then
                     dcmUserRate = UserRate
                 Else
-                    With SQLFunctions()
+                    With SQLFunctions
                         Dim strSQL As String = "SELECT userrate From T_UsersGroups WHERE usergroup_clid = " & Data.SQLFunctions.PrepareGUIDForSP(User_Clid)
                         Dim objDataSet As DataSet = GetDataSet(Token, CommandType.Text, strSQL, Nothing, "")
                         If Data.SQLFunctions.HasData(objDataSet, 0) Then
@@ -390,7 +390,7 @@ Namespace ClientServices.Activities
                 If MileageRate <> 0 Then
                     dcmMileageRate = MileageRate
                 Else
-                    With SQLFunctions()
+                    With SQLFunctions
                         Dim strSQL As String = "SELECT MileageRate From T_UsersGroups WHERE usergroup_clid = " & Data.SQLFunctions.PrepareGUIDForSP(User_Clid)
                         Dim objDataSet As DataSet = GetDataSet(Token, CommandType.Text, strSQL, Nothing, "MileageRate")
                         If Not objDataSet Is Nothing Then
@@ -451,7 +451,7 @@ Namespace ClientServices.Activities
                 Dim strUserRate As String = GetUserRate(UserRate, User_Clid).ToString
                 Dim strMileageRate As String = GetMileageRate(MileageRate, User_Clid).ToString
 
-                With SQLFunctions()
+                With SQLFunctions
                     ' The count must equal the number of parameters filled below, 28 here at
                     ' indices 0 to 27. Adding a parameter means changing both.
                     InitializeIDbDataParamters(28)
@@ -604,7 +604,7 @@ Namespace ClientServices.Activities
                 Dim strUserRate As String = GetUserRate(UserRate, User_Clid).ToString
                 Dim strMileageRate As String = GetMileageRate(MileageRate, User_Clid).ToString
 
-                With SQLFunctions()
+                With SQLFunctions
                     ' 29 parameters: the same 28 as the insert with @Activity_ID added first.
                     ' Every other index is therefore one higher than in CreateActivity.
                     InitializeIDbDataParamters(29)
@@ -660,7 +660,7 @@ Namespace ClientServices.Activities
         Public Function GetActivity(ByVal Activity_ID As String) As DataSet
             Dim objDataSet As DataSet = Nothing
             Try
-                With SQLFunctions()
+                With SQLFunctions
                     InitializeIDbDataParamters(1)
                     Select Case ProviderType
                         Case Data.ProviderType.SQL
@@ -678,7 +678,7 @@ Namespace ClientServices.Activities
         Public Function GetActivityByType(ByVal ActivityType_ID As Integer) As DataSet
             Dim objDataSet As DataSet = Nothing
             Try
-                With SQLFunctions()
+                With SQLFunctions
                     InitializeIDbDataParamters(1)
                     Select Case ProviderType
                         Case Data.ProviderType.SQL
@@ -701,7 +701,7 @@ Namespace ClientServices.Activities
 
             Dim objDataSet As DataSet = Nothing
             Try
-                With SQLFunctions()
+                With SQLFunctions
                     InitializeIDbDataParamters(3)
                     Select Case ProviderType
                         Case Data.ProviderType.SQL
@@ -723,7 +723,7 @@ Namespace ClientServices.Activities
 
             Dim objDataSet As DataSet = Nothing
             Try
-                With SQLFunctions()
+                With SQLFunctions
                     InitializeIDbDataParamters(3)
                     Select Case ProviderType
                         Case Data.ProviderType.SQL
@@ -746,7 +746,7 @@ Namespace ClientServices.Activities
 
             Dim objDataSet As DataSet = Nothing
             Try
-                With SQLFunctions()
+                With SQLFunctions
                     InitializeIDbDataParamters(3)
                     Select Case ProviderType
                         Case Data.ProviderType.SQL
@@ -768,7 +768,7 @@ Namespace ClientServices.Activities
 
             Dim objDataSet As DataSet = Nothing
             Try
-                With SQLFunctions()
+                With SQLFunctions
                     InitializeIDbDataParamters(3)
                     Select Case ProviderType
                         Case Data.ProviderType.SQL
@@ -827,7 +827,7 @@ Namespace ClientServices.Activities
 
             Dim objDataSet As DataSet = Nothing
             Try
-                With SQLFunctions()
+                With SQLFunctions
                     InitializeIDbDataParamters(3)
                     Select Case ProviderType
                         Case Data.ProviderType.SQL
@@ -849,7 +849,7 @@ Namespace ClientServices.Activities
 
             Dim objDataSet As DataSet = Nothing
             Try
-                With SQLFunctions()
+                With SQLFunctions
                     InitializeIDbDataParamters(3)
                     Select Case ProviderType
                         Case Data.ProviderType.SQL
@@ -876,7 +876,7 @@ Namespace ClientServices.Activities
         Public Function CreateActivityLink(ByRef ActivityLink_ID As String, ByVal Activity_ID As String, ByVal LinkTable As String, ByVal LinkIDField As String) As Boolean
             Dim blnReturnCode As Boolean = False
             Try
-                With SQLFunctions()
+                With SQLFunctions
                     InitializeIDbDataParamters(3)
                     Select Case ProviderType
                         Case Data.ProviderType.SQL
@@ -921,7 +921,7 @@ Namespace ClientServices.Activities
         Public Function GetActivityLink(ByVal ActivityLink_ID As String) As DataSet
             Dim objDataSet As DataSet = Nothing
             Try
-                With SQLFunctions()
+                With SQLFunctions
                     InitializeIDbDataParamters(1)
                     Select Case ProviderType
                         Case Data.ProviderType.SQL
@@ -942,7 +942,7 @@ Namespace ClientServices.Activities
         Public Function UpdateActivityLink(ByVal ActivityLink_ID As String, ByVal Activity_ID As String, ByVal LinkTable As String, ByVal LinkIDField As String) As Boolean
             Dim blnReturnCode As Boolean = False
             Try
-                With SQLFunctions()
+                With SQLFunctions
                     InitializeIDbDataParamters(4)
                     Select Case ProviderType
                         Case Data.ProviderType.SQL
@@ -970,7 +970,7 @@ Namespace ClientServices.Activities
         Private Function SetPropertyValues(ByVal objDataSet As DataSet) As Boolean
             Dim blnReturnCode As Boolean = False
             Try
-                With SQLFunctions()
+                With SQLFunctions
 
                     m_strUser_Clid = SQLFunctions.GetFieldValue(objDataSet, "User_Clid")
                     m_strCLID = SQLFunctions.GetFieldValue(objDataSet, "CLID")

@@ -25,6 +25,9 @@ Partial Public Class Client
     Private m_blnWebEnabled As Boolean
     Private m_strClientTypeDesc As String
     Private m_lngLanguage_ID As Long
+    Private m_colAddresses As Addresses
+    Private m_colBanks As Banks
+    Private m_colPhones As Phones
 
 #End Region
 
