@@ -2,6 +2,7 @@
 # Starts the replacement database servers on 127.0.0.1 and loads every part's database script
 # (NNN_*/db/*.sql, as root), or stops them: scripts/servers.sh start|stop
 # MariaDB stands in for SQL Server (Spotlight) and serves the ODBC proxies; a running server is reused.
+# DB_DIR and DB_PORT (default /tmp/enterprise-db, 3306) let a second server run beside the first.
 set -eu
 cd "$(dirname "$0")/.."
 D=${DB_DIR:-/tmp/enterprise-db}
@@ -18,7 +19,7 @@ if ! mariadb-admin --socket=$SOCK ping >/dev/null 2>&1; then
     mariadb-install-db --no-defaults --user=mysql --datadir=$D/data --auth-root-authentication-method=normal \
         --skip-test-db --lower-case-table-names=1 >$D/install.log 2>&1
     setsid /usr/sbin/mariadbd --no-defaults --user=mysql --datadir=$D/data --socket=$SOCK --pid-file=$D/m.pid \
-        --bind-address=127.0.0.1 --port=3306 --skip-name-resolve --lower-case-table-names=1 \
+        --bind-address=127.0.0.1 --port=${DB_PORT:-3306} --skip-name-resolve --lower-case-table-names=1 \
         --character-set-server=utf8mb4 --collation-server=utf8mb4_general_ci \
         --sql-mode=MSSQL,STRICT_TRANS_TABLES </dev/null >$D/mariadbd.log 2>&1 &
     for i in $(seq 100); do mariadb-admin --socket=$SOCK ping >/dev/null 2>&1 && break; sleep 0.1; done
