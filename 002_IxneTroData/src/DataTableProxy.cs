@@ -778,7 +778,7 @@ namespace IxneTro.Data
 		/// </summary>
 		public IUniqueConstraintProxy AddUniqueConstraint(System.String Name, System.String columnNames, bool isPrimaryKey)
 		{
-			UniqueConstraint Item = new UniqueConstraint(Name, columnNames.Split(';'), isPrimaryKey);
+			UniqueConstraint Item = new UniqueConstraint(Name, Utils.StringToColumns(m_Table, columnNames), isPrimaryKey);
 			m_Table.Constraints.Add(Item);
 			return new UniqueConstraintProxy(Item);
 		}
@@ -790,8 +790,8 @@ namespace IxneTro.Data
 		public IForeignKeyConstraintProxy AddForeignKeyConstraint(System.String Name, System.String parentTableName, System.String parentColumnNames,
 			System.String childColumnNames, System.Int32 acceptRejectRule, System.Int32 deleteRule, System.Int32 updateRule)
 		{
-			ForeignKeyConstraint Item = new ForeignKeyConstraint(Name, parentTableName, parentColumnNames.Split(';'), childColumnNames.Split(';'),
-				(AcceptRejectRule)acceptRejectRule, (Rule)deleteRule, (Rule)updateRule);
+			ForeignKeyConstraint Item = new ForeignKeyConstraint(Name, Utils.StringToColumns(m_Table.DataSet.Tables[parentTableName], parentColumnNames), Utils.StringToColumns(m_Table, childColumnNames));
+			Item.AcceptRejectRule = (AcceptRejectRule)acceptRejectRule; Item.DeleteRule = (Rule)deleteRule; Item.UpdateRule = (Rule)updateRule;
 			m_Table.Constraints.Add(Item);
 			return new ForeignKeyConstraintProxy(Item);
 		}
@@ -938,7 +938,7 @@ namespace IxneTro.Data
 			if (m_EventHandler != null)
 			{
 				object ProposedValue = e.ProposedValue;
-				m_EventHandler.ColumnChanging(e.Column.ColumnName, ref ProposedValue, e.Row);
+				m_EventHandler.ColumnChanged(e.Column.ColumnName, ref ProposedValue, e.Row);
 				e.ProposedValue = ProposedValue;
 			}
 		}
@@ -989,7 +989,7 @@ namespace IxneTro.Data
 				string ElemName = "";
 				if (e.Element != null && e.Element is Constraint)
 					ElemName = ((Constraint)e.Element).ConstraintName;
-				m_EventHandler.ColumnsChanged((int)e.Action, ElemName);
+				m_EventHandler.ConstraintsChanged((int)e.Action, ElemName);
 			}
 		}
 
@@ -1000,7 +1000,7 @@ namespace IxneTro.Data
 				string ElemName = "";
 				if (e.Element != null && e.Element is DataRelation)
 					ElemName = ((DataRelation)e.Element).RelationName;
-				m_EventHandler.ColumnsChanged((int)e.Action, ElemName);
+				m_EventHandler.ChildRelationsChanged((int)e.Action, ElemName);
 			}
 		}
 
@@ -1011,7 +1011,7 @@ namespace IxneTro.Data
 				string ElemName = "";
 				if (e.Element != null && e.Element is DataRelation)
 					ElemName = ((DataRelation)e.Element).RelationName;
-				m_EventHandler.ColumnsChanged((int)e.Action, ElemName);
+				m_EventHandler.ParentRelationsChanged((int)e.Action, ElemName);
 			}
 		}
 		#endregion
