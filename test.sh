@@ -3,6 +3,8 @@
 # Ends with "N passed, N failed" and a non-zero exit code when anything failed.
 set -u
 cd "$(dirname "$0")"
+# 007's event viewer window needs a display: without one, the run goes on under Xvfb.
+if [ -z "${DISPLAY:-}" ] && command -v xvfb-run >/dev/null; then exec xvfb-run -a bash "$PWD/$(basename "$0")" "$@"; fi
 export MONO_IOMAP=all
 bash scripts/servers.sh start || { echo "0 passed, 1 failed (servers did not start)"; exit 1; }
 dotnet build Enterprise.slnx -nologo -v q || { echo "0 passed, 1 failed (build)"; exit 1; }

@@ -38,13 +38,14 @@ Namespace Configuration
 
                 strCodeBaseFileName = objAssemblyName.CodeBase & ".custom.config"
                 ' GetDirectoryName turns the URI's forward slashes into backslashes and leaves a
-                ' "file:\" prefix, which is removed next.
+                ' "file:\" prefix, which is removed next (under Mono the slashes stay and the prefix is
+                ' "file:").
                 strFileName = Path.GetDirectoryName(strCodeBaseFileName)
 
                 ' * ----------------------------------------------------------------------
                 ' * Replace the file:\ part of the Directory structure name
                 ' * ----------------------------------------------------------------------
-                strFileName = strFileName.Replace("file:\", "")
+                strFileName = strFileName.Replace("file:\", "").Replace("file:", "")
 
                 strFileName = strFileName & "\" & Path.GetFileName(strCodeBaseFileName)
 

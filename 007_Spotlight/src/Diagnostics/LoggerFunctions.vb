@@ -164,13 +164,13 @@ Namespace Diagnostics
 
                 strCodeBaseFileName = objAssemblyName.CodeBase & ".log"
                 ' GetDirectoryName turns the URI separators into backslashes, leaving a "file:\"
-                ' prefix that is stripped next.
+                ' prefix that is stripped next (under Mono the slashes stay and the prefix is "file:").
                 strFileName = System.IO.Path.GetDirectoryName(strCodeBaseFileName)
 
                 ' * ----------------------------------------------------------------------
                 ' * Replace the file:\ part of the Directory structure name
                 ' * ----------------------------------------------------------------------
-                strFileName = strFileName.Replace("file:\", "")
+                strFileName = strFileName.Replace("file:\", "").Replace("file:", "")
 
                 strFileName = strFileName & "\" & System.IO.Path.GetFileName(strCodeBaseFileName)
 
