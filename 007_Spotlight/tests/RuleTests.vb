@@ -60,7 +60,10 @@ Public Class LoggerRules
         Dim objLogger As Logger = Program.StartLogging("", LogDestinationTypes.FileSystem)
         Dim objAssembly As Reflection.Assembly = GetType(LoggerRules).Assembly
         Dim objManager As New ExceptionManager(objAssembly, objLogger)
-        Assert.Equal(LogDestinationTypes.TestWindow, objLogger.Destination)
+        objManager.HandleException(New FileNotFoundException("rule gone"), ExceptionStackLevel.Summary)
+        Dim objWindow As frmEventLog = Application.OpenForms.OfType(Of frmEventLog).Single()
+        Assert.EndsWith(">> System.IO.FileNotFoundException: rule gone", objWindow.Controls(0).Text)
+        objWindow.Close()
         Assert.Equal(Path.GetDirectoryName(objAssembly.Location) & "\Spotlight.Tests.dll.log", objLogger.Filename)
     End Sub
 
