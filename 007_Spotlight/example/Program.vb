@@ -91,7 +91,7 @@ Public Module Program
         Dim strCommand As String = If(args.Length > 0, args(0), "")
         Select Case strCommand
             Case "log"
-                StartLogging(args(1), LogDestinationTypes.FileSystem Or LogDestinationTypes.WindowsSystemEventLog)
+                StartLogging(args(1), LogDestinationTypes.Log Or LogDestinationTypes.SystemEventLog)
                 Dim colSenders As New Dictionary(Of String, Component)
                 For Each strItem As String In args.Skip(2)
                     Dim strParts() As String = strItem.Split(New Char() {":"c}, 2)
@@ -103,7 +103,7 @@ Public Module Program
                     Console.WriteLine("event log, " & objEntry.Source & ": " & objEntry.Message)
                 Next
             Case "window"
-                StartLogging("", LogDestinationTypes.TestWindow)
+                StartLogging("", LogDestinationTypes.Window)
                 Dim objSender As New Component
                 For Each strText As String In args.Skip(1)
                     LoggerFunctions.TraceLog(objSender, strText)
@@ -116,7 +116,7 @@ Public Module Program
                 Dim objIcon As Icon = ResourceMananger.GetIcon(args(1), "Bitmap")
                 Console.WriteLine("icon as bitmap " & objBitmap.Width & "x" & objBitmap.Height & ", bitmap as icon " & objIcon.Width & "x" & objIcon.Height)
             Case "error"
-                Dim objManager As New Spotlight.Exception.ExceptionManager(GetType(Program).Assembly, StartLogging(args(1), LogDestinationTypes.FileSystem), args(1))
+                Dim objManager As New Spotlight.Exception.ExceptionManager(GetType(Program).Assembly, StartLogging(args(1), LogDestinationTypes.Log), args(1))
                 objManager.HandleException(MessageBoxIcon.Error, New FileNotFoundException("no client file"), args(2), args(3), Spotlight.Exception.ExceptionStackLevel.Summary)
                 Console.Write(File.ReadAllText(args(1)))
             Case "args"

@@ -60,7 +60,7 @@ Public Class JobTests
     Public Sub S26_LogsToFileViewerAndEventLogOncePerSender()
         Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", "local:" & TempPath("events"))
         Dim strFile As String = TempPath("s26.log")
-        Program.StartLogging(strFile, LogDestinationTypes.FileSystem Or LogDestinationTypes.TestWindow Or LogDestinationTypes.WindowsSystemEventLog)
+        Program.StartLogging(strFile, LogDestinationTypes.Log Or LogDestinationTypes.Window Or LogDestinationTypes.SystemEventLog)
         Dim objA As New Program.Component, objB As New Program.Component
         LoggerFunctions.TraceLog(objA, "s26 saved")
         LoggerFunctions.TraceLog(objB, "s26 saved")
@@ -102,7 +102,7 @@ Public Class JobTests
     Public Sub S28_ExceptionManagerLogsAndShowsTheTextFromItsResources()
         Dim strResources As String = TempPath("s28.resources"), strLog As String = TempPath("s28.log")
         Program.WriteResources(strResources)
-        Dim objManager As New ExceptionManager(GetType(Program).Assembly, Program.StartLogging(strLog, LogDestinationTypes.FileSystem), strLog)
+        Dim objManager As New ExceptionManager(GetType(Program).Assembly, Program.StartLogging(strLog, LogDestinationTypes.Log), strLog)
         Dim strShown As String = Answer(Sub() objManager.HandleException(MessageBoxIcon.Error, New FileNotFoundException("no client file"), strResources, "NotFound", ExceptionStackLevel.Summary))
         Assert.Equal("Spotlight Error|The client could not be found.", strShown)
         Assert.Equal({"System.IO.FileNotFoundException: no client file"}, Logged(strLog))

@@ -15,7 +15,7 @@ Public Class LoggerRules
 
     <Fact>
     Public Sub AClosedViewerIsReplacedByTheNextMessage()
-        Program.StartLogging("", LogDestinationTypes.TestWindow)
+        Program.StartLogging("", LogDestinationTypes.Window)
         Dim objSender As New Program.Component
         LoggerFunctions.TraceLog(objSender, "rule first")
         Dim objFirst As frmEventLog = Application.OpenForms.OfType(Of frmEventLog).Single()
@@ -30,7 +30,7 @@ Public Class LoggerRules
     <Fact>
     Public Sub TraceIsLoggedOnlyWhileLogTraceButErrorsAlways()
         Dim strFile As String = TempPath("trace.log")
-        Program.StartLogging(strFile, LogDestinationTypes.FileSystem)
+        Program.StartLogging(strFile, LogDestinationTypes.Log)
         Dim objQuiet As New Program.Component With {.LogTrace = False}
         LoggerFunctions.TraceLog(objQuiet, "rule hidden")
         LoggerFunctions.ErrorLog(objQuiet, "rule failed")
@@ -39,7 +39,7 @@ Public Class LoggerRules
 
     <Fact>
     Public Sub AFailingDestinationIsRethrownAsAPlainException()
-        Dim objLogger As Logger = Program.StartLogging(TempPath("no/such/folder.log"), LogDestinationTypes.FileSystem)
+        Dim objLogger As Logger = Program.StartLogging(TempPath("no/such/folder.log"), LogDestinationTypes.Log)
         Dim objError As System.Exception = Assert.Throws(Of System.Exception)(Sub() objLogger.DoLog("rule lost"))
         Assert.Contains("DirectoryNotFoundException", objError.Message)
     End Sub
@@ -57,7 +57,7 @@ Public Class LoggerRules
 
     <Fact>
     Public Sub WithoutAFileNameExceptionsGoToTheViewerAndTheFileBesideTheAssembly()
-        Dim objLogger As Logger = Program.StartLogging("", LogDestinationTypes.FileSystem)
+        Dim objLogger As Logger = Program.StartLogging("", LogDestinationTypes.Log)
         Dim objAssembly As Reflection.Assembly = GetType(LoggerRules).Assembly
         Dim objManager As New ExceptionManager(objAssembly, objLogger)
         objManager.HandleException(New FileNotFoundException("rule gone"), ExceptionStackLevel.Summary)
@@ -73,7 +73,7 @@ Public Class ExceptionRules
 
     <Fact>
     Public Sub StackLevelsChooseHowMuchIsLogged()
-        Dim objLogger As Logger = Program.StartLogging(TempPath("levels.log"), LogDestinationTypes.FileSystem)
+        Dim objLogger As Logger = Program.StartLogging(TempPath("levels.log"), LogDestinationTypes.Log)
         Dim objManager As New ExceptionManager(GetType(Program).Assembly, objLogger, objLogger.Filename)
         Dim objError As System.Exception = Nothing
         Try
@@ -97,7 +97,7 @@ Public Class ExceptionRules
     Public Sub TheUserSeesTheGivenTextOrAnUnspecifiedError()
         Dim strResources As String = TempPath("rules.resources"), strLog As String = TempPath("shown.log")
         Program.WriteResources(strResources)
-        Dim objManager As New ExceptionManager(GetType(Program).Assembly, Program.StartLogging(strLog, LogDestinationTypes.FileSystem), strLog)
+        Dim objManager As New ExceptionManager(GetType(Program).Assembly, Program.StartLogging(strLog, LogDestinationTypes.Log), strLog)
         Dim objError As New FileNotFoundException("gone")
         Assert.Equal("Spotlight Error|Please try again.", Answer(Sub() objManager.HandleException(objError, ExceptionStackLevel.Summary, MessageBoxIcon.Warning, "Please try again.")))
         Assert.Equal("Spotlight Error|Unspecified system error", Answer(Sub() objManager.HandleException(MessageBoxIcon.Error, objError, strResources, "NoSuchText")))

@@ -9,12 +9,6 @@ Namespace Diagnostics
         Debugger = &H4
         Window = &H8
         SystemEventLog = &H10
-        ' The names that Logger uses for the same flags.
-        MessageBox = Display
-        FileSystem = [Log]
-        Console = Debugger
-        TestWindow = Window
-        WindowsSystemEventLog = SystemEventLog
     End Enum
 
 End Namespace

@@ -169,7 +169,7 @@ Namespace Diagnostics
                 ' * ----------------------------------------------------------------------
                 ' * 7/10/2003 - Implemented MSgBox log mode
                 ' * ----------------------------------------------------------------------
-                If (m_intDisplayMode And LogDestinationTypes.MessageBox) = CType(LogDestinationTypes.MessageBox, Int16) Then
+                If (m_intDisplayMode And LogDestinationTypes.Display) = CType(LogDestinationTypes.Display, Int16) Then
                     ' m_strHeader cannot be Nothing here, since the constructor and Header both
                     ' set it through Trim.
                     If m_strHeader.Trim = "" Then
@@ -181,7 +181,7 @@ Namespace Diagnostics
                     MessageBox.Show(m_strMessage, m_strHeader, MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
                 ' * ----------------------------------------------------------------------
-                If (m_intDisplayMode And LogDestinationTypes.FileSystem) = CType(LogDestinationTypes.FileSystem, Int16) Then
+                If (m_intDisplayMode And LogDestinationTypes.Log) = CType(LogDestinationTypes.Log, Int16) Then
                     ' * ----------------------------------------------------------------------
                     ' * 7/11/2003 - Implemented log to File from a 
                     ' * Message path check of each Message Logged
@@ -195,13 +195,13 @@ Namespace Diagnostics
                 ' * 7/10/2003 - Implemented Console log option for Logging
                 ' * 7/11/2003 - Changed for log to Console
                 ' * ----------------------------------------------------------------------
-                If (m_intDisplayMode And LogDestinationTypes.Console) = CType(LogDestinationTypes.Console, Int16) Then
+                If (m_intDisplayMode And LogDestinationTypes.Debugger) = CType(LogDestinationTypes.Debugger, Int16) Then
                     ' Debug.WriteLine goes to the debug listeners, not the console. It is compiled
                     ' in only when this library is built with DEBUG defined.
                     Debug.WriteLine(m_strMessage)
                 End If
                 ' * ----------------------------------------------------------------------
-                If (m_intDisplayMode And LogDestinationTypes.TestWindow) = CType(LogDestinationTypes.TestWindow, Int16) Then
+                If (m_intDisplayMode And LogDestinationTypes.Window) = CType(LogDestinationTypes.Window, Int16) Then
                     ' * ----------------------------------------------------------------------
                     ' * Check if the singleton instance exists and if not create it
                     ' * ----------------------------------------------------------------------
@@ -222,7 +222,7 @@ Namespace Diagnostics
                 ' * ----------------------------------------------------------------------
                 ' * 7/17/2003 - Implemented Windows System Event Logging
                 ' * ----------------------------------------------------------------------
-                If (m_intDisplayMode And LogDestinationTypes.WindowsSystemEventLog) = CType(LogDestinationTypes.WindowsSystemEventLog, Int16) Then
+                If (m_intDisplayMode And LogDestinationTypes.SystemEventLog) = CType(LogDestinationTypes.SystemEventLog, Int16) Then
                     ' Entries from this path are always logged as Error with ID 0 under the entry
                     ' assembly's name. GetEntryAssembly returns Nothing when there is no managed
                     ' entry point, and the write then fails.
@@ -273,7 +273,7 @@ Namespace Diagnostics
                 ' * ----------------------------------------------------------------------
                 ' * 7/17/2003 - Implemented Windows System Event Logging
                 ' * ----------------------------------------------------------------------
-                If (m_intDisplayMode And LogDestinationTypes.WindowsSystemEventLog) = CType(LogDestinationTypes.WindowsSystemEventLog, Int16) Then
+                If (m_intDisplayMode And LogDestinationTypes.SystemEventLog) = CType(LogDestinationTypes.SystemEventLog, Int16) Then
                     LoggerFunctions.LogWindowsSystemsEvent _
                              (SenderAssembly, _
                              Me.m_strMessage, _
@@ -307,7 +307,7 @@ Namespace Diagnostics
         ''' </summary>
         Public Sub New()
 
-            Me.m_intDisplayMode = LogDestinationTypes.Console
+            Me.m_intDisplayMode = LogDestinationTypes.Debugger
             Me.m_strMessage = ""
             Me.m_strHeader = ""
 
