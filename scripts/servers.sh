@@ -27,6 +27,11 @@ fi
 for f in $(ls */db/*.sql 2>/dev/null); do
     mariadb --socket=$SOCK -uroot < "$f"
 done
+# Spotlight (007) logs in through the ODBC data source "spotlight" on this server (named
+# spotlight-<port> when DB_PORT is not 3306).
+DSN=spotlight; [ "${DB_PORT:-3306}" = 3306 ] || DSN=spotlight-$DB_PORT
+printf '[%s]\nDriver=MariaDB Unicode\nServer=127.0.0.1\nPort=%s\nDatabase=spotlight\nOPTION=2\n' $DSN ${DB_PORT:-3306} |
+    odbcinst -i -s -l -r >/dev/null
 
 # Firebird 3 (Debian's firebird3.0-server) serves 003's proxies on 127.0.0.1:3050; a running server is
 # reused. SYSDBA's password is FB_PASSWORD (default masterkey); databases and backups go in FB_DIR.

@@ -3,6 +3,8 @@ Imports System.Data.Common
 Imports System.Data.Odbc
 Imports System.Data.OleDb
 Imports System.Data.SqlClient
+Imports System.Data.SqlTypes
+Imports System.Text.RegularExpressions
 Imports Spotlight.Security
 Imports Spotlight.EventModel
 Imports Spotlight.Diagnostics
@@ -20,9 +22,9 @@ Public Class DataHelper
 
     ''' <summary>
     ''' This is the key used to decrypt '#' tokens. It must match the key the tokens were encrypted
-    ''' with, or every encrypted token fails in the constructor.
+    ''' with, or every encrypted token fails in the constructor; SecurityServices encrypts with it.
     ''' </summary>
-    Private Const SL_TokenKey As String = "YOUR_TOKEN_KEY"
+    Friend Const SL_TokenKey As String = "YOUR_TOKEN_KEY"
     '----------------------------------------------------------------------------
     Private m_objEventModel As Spotlight.EventModel.EventModel
     Private m_objIDbConnection As IDbConnection
@@ -139,6 +141,9 @@ Public Class DataHelper
     End Property
     Public ReadOnly Property ProviderType() As ProviderType
         Get
+            ' An ODBC connection reports SQL: callers fill their SqlClient parameters only under SQL,
+            ' and AssignParamtersToCommand carries them over to the ODBC command.
+            If m_enumProviderType = ProviderType.ODBC Then Return ProviderType.SQL
             Return m_enumProviderType
         End Get
     End Property
@@ -254,10 +259,10 @@ Public Class DataHelper
         strPart3 = Me.GetPartOfToken(Me.EncryptedToken, 0)
         Dim arr1 As String() = strPart3.Split(";"c)
         If arr1.Length <> 0 Then
-            ' The user name must be the fourth ';'-separated entry of the connection string. The
-            ' text between its first and second '=' is returned. For "Provider=p;Data
-            ' Source=s;Initial Catalog=c;User ID=u", the result is "u".
-            strPart3 = arr1(3).ToString
+            ' The user name is the ';'-separated entry that starts "user id=" or "uid=" (as
+            ' SQLFunctions.BuildConnectionString writes them). The text between its first and
+            ' second '=' is returned: for "dsn=d;uid=u;pwd=p;" the result is "u".
+            strPart3 = If(Array.Find(arr1, Function(e) e.Trim.ToLower.StartsWith("user id=") OrElse e.Trim.ToLower.StartsWith("uid=")), "")
             If strPart3.Trim.Length > 0 Then
                 Dim arr2 As String() = strPart3.Split("="c)
                 If arr2.Length <> 0 Then
@@ -289,7 +294,7 @@ Public Class DataHelper
                 'Make an internal copy
                 strProvider = m_strCheckedToken
                 ' This parsing must stay in step with GetConnectionObject, which repeats it to
-                ' choose the connection class. If one changes without the other, ProviderType
+                ' choose the connection class. If one changes without the other, the provider type
                 ' would no longer describe the connection actually created. The ODBC test strips
                 ' spaces and upper-cases first, so "dsn =" and "Driver= {" also match.
                 If strProvider.Replace(" ", "").ToUpper.IndexOf("DSN=", 0) >= 0 Or strProvider.Replace(" ", "").ToUpper.IndexOf("DRIVER={", 0) >= 0 Then
@@ -522,7 +527,42 @@ Public Class DataHelper
     ''' <remarks></remarks>
     Private Sub AssignParamtersToCommand(ByVal CommandParameters() As IDbDataParameter, ByRef IDBCommand As IDbCommand)
 
-        If Not CommandParameters Is Nothing Then
+        If TypeOf IDBCommand Is OdbcCommand Then
+            ' Mono's OdbcCommand sends CommandText as it stands and binds '?' markers by position.
+            ' So a procedure goes as {call name(?,...)} with the parameters in array order, T-SQL
+            ' "EXEC name args" as {call name(args)}, "IF cond SELECT ... ELSE SELECT ..." as a
+            ' compound statement, and each @name of a parameter in text SQL becomes '?' with that
+            ' parameter bound in marker order. Each SqlParameter is copied into an ODBC parameter by
+            ' name, direction and value (not DbType); SqlTypes nulls go as DBNull.
+            Dim objParameters As New List(Of IDbDataParameter)
+            Dim strText As String = IDBCommand.CommandText.Trim
+            Dim objExec As Match = Regex.Match(strText, "^EXEC(UTE)?\s+([\w.]+)\s*(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+            Dim objIf As Match = Regex.Match(strText, "^IF\s+(.+?)\s+(SELECT\s.+?)\s+ELSE\s+(SELECT\s.+)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+            If IDBCommand.CommandType = CommandType.StoredProcedure Then
+                If Not CommandParameters Is Nothing Then objParameters.AddRange(CommandParameters)
+                strText = "{call " & strText & "(" & String.Join(",", objParameters.Select(Function(p) "?")) & ")}"
+            ElseIf objExec.Success Then
+                strText = "{call " & objExec.Groups(2).Value & "(" & objExec.Groups(3).Value & ")}"
+            ElseIf objIf.Success Then
+                strText = "BEGIN NOT ATOMIC IF " & objIf.Groups(1).Value & " THEN " & objIf.Groups(2).Value & "; ELSE " & objIf.Groups(3).Value & "; END IF; END"
+            End If
+            If IDBCommand.CommandType = CommandType.Text AndAlso Not CommandParameters Is Nothing Then
+                strText = Regex.Replace(strText, "@\w+", Function(m)
+                    Dim objNamed As IDbDataParameter = Array.Find(CommandParameters, Function(p) Not p Is Nothing AndAlso String.Compare(p.ParameterName, m.Value, True) = 0)
+                    If objNamed Is Nothing Then Return m.Value
+                    objParameters.Add(objNamed)
+                    Return "?"
+                End Function)
+            End If
+            IDBCommand.CommandText = strText
+            For Each lcparam As IDbDataParameter In objParameters
+                Dim objOdbcParameter As IDbDataParameter = IDBCommand.CreateParameter()
+                objOdbcParameter.ParameterName = lcparam.ParameterName
+                objOdbcParameter.Direction = lcparam.Direction
+                objOdbcParameter.Value = If(TypeOf lcparam.Value Is INullable AndAlso CType(lcparam.Value, INullable).IsNull, DBNull.Value, lcparam.Value)
+                IDBCommand.Parameters.Add(objOdbcParameter)
+            Next
+        ElseIf Not CommandParameters Is Nothing Then
             For Each lcparam As IDbDataParameter In CommandParameters
                 ' The caller's parameter objects are added as they are, not copied. SqlClient and
                 ' OleDb refuse a parameter that is already held by another command's collection,
@@ -782,6 +822,16 @@ Public Class DataHelper
             Throw New System.Exception(ex.ToString)
         End Try
         Return blnSuccess
+    End Function
+
+    ''' <summary>
+    ''' This method will execute a Command, without parameters, againest the DatabaseToken
+    ''' </summary>
+    ''' <param name="QueryType">System.Data.CommandType,specifying SQL or StoredProcedure query</param>
+    ''' <param name="CommandText">SQL statement or StoredProcedure name</param>
+    ''' <returns>Boolean indicating the success/failure of function.</returns>
+    Public Function GetDataSet(ByVal QueryType As CommandType, ByVal CommandText As String) As Boolean
+        Return Me.GetDataSet(QueryType, CommandText, Nothing)
     End Function
 
     ''' <summary>

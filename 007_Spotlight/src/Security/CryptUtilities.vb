@@ -59,7 +59,7 @@ Public NotInheritable Class CryptUtilities
       Temp = RC4Box(N)
       RC4Box(N) = RC4Box(J)
       RC4Box(J) = Temp
-      T = (RC4Box(N) + RC4Box(J)) Mod 256
+      T = (CInt(RC4Box(N)) + RC4Box(J)) Mod 256
       c2 = RC4Box(T)
       Cipher = Cipher & Chr(Asc(Mid(InputString, p, 1)) Xor c2)
     Next p

@@ -1,0 +1,274 @@
+-- Spotlight's database on MariaDB, the replacement for the SQL Server the code was written for.
+-- scripts/servers.sh loads it as root on every start, so it is re-runnable: it drops and recreates
+-- only the database spotlight and its login spot. The server runs with sql_mode MSSQL (brackets),
+-- lower_case_table_names=1 and utf8mb4_general_ci, so the given SQL runs as written.
+-- Layout: 1 database and login, 2 SQL Server compatibility objects, 3 tables, 4 lookup tables,
+-- 5 rows for the test login, 6 procedures by job. Later work appends its own numbered section at
+-- the end (its tables, rows and procedures together); see 007_Spotlight/README.md.
+
+-- ==== 1. Database and login ======================================================================
+DROP DATABASE IF EXISTS spotlight;
+CREATE DATABASE spotlight;
+DROP USER IF EXISTS spot;
+CREATE USER spot IDENTIFIED BY 'spotpass';
+GRANT SELECT, INSERT, UPDATE, DELETE, EXECUTE ON spotlight.* TO spot;
+USE spotlight;
+
+-- ==== 2. SQL Server compatibility objects ========================================================
+-- SUSER_SNAME(): the login name of the session. sysobjects/syscolumns (ids pair tables with their
+-- columns) and sysusers (the database's users) answer the given SQL's catalogue probes; names
+-- compare without case, as on SQL Server.
+CREATE FUNCTION SUser_SName() RETURNS VARCHAR(128) RETURN SUBSTRING_INDEX(SESSION_USER(), '@', 1);
+CREATE VIEW sysobjects AS SELECT TABLE_NAME AS name, CRC32(LOWER(TABLE_NAME)) AS id
+    FROM information_schema.TABLES WHERE TABLE_SCHEMA = 'spotlight';
+CREATE VIEW syscolumns AS SELECT COLUMN_NAME AS name, CRC32(LOWER(TABLE_NAME)) AS id
+    FROM information_schema.COLUMNS WHERE TABLE_SCHEMA = 'spotlight';
+CREATE VIEW sysusers AS SELECT DISTINCT CONVERT(User USING utf8mb4) COLLATE utf8mb4_general_ci AS name
+    FROM mysql.db WHERE Db = 'spotlight';
+-- sp_helplogins: the server's logins matching a LIKE pattern (all of them for NULL).
+CREATE PROCEDURE sp_helplogins(LoginNamePattern VARCHAR(255))
+    SELECT DISTINCT User AS LoginName FROM mysql.user WHERE User <> ''
+    AND (LoginNamePattern IS NULL OR CONVERT(User USING utf8mb4) COLLATE utf8mb4_general_ci LIKE LoginNamePattern) ORDER BY User;
+
+-- ==== 3. Tables ==================================================================================
+-- Keys are GUIDs as text (CHAR(36)); flags are BIT(1), which come back as Boolean.
+CREATE TABLE T_Client (
+    CLID CHAR(36) NOT NULL PRIMARY KEY, Name VARCHAR(50), DisplayName VARCHAR(255), RefNum VARCHAR(50),
+    RecordType_ID INT, ClientType_ID INT, fCompany BIT(1) DEFAULT 0, fDelete BIT(1) DEFAULT 0,
+    fPrimaryRecord BIT(1) DEFAULT 0, ClientCode VARCHAR(50), fCommRecipient BIT(1) DEFAULT 0,
+    UserGroup_CLID CHAR(36), ClientCurrency VARCHAR(3), WebEnabled BIT(1) DEFAULT 0, Rem_CLID VARCHAR(20));
+CREATE TABLE T_Contact (
+    CLID CHAR(36) NOT NULL PRIMARY KEY, Initials VARCHAR(6), First1 VARCHAR(25), First2 VARCHAR(25),
+    First3 VARCHAR(25), KnownAs VARCHAR(30), MaidenName VARCHAR(30), DOB DATETIME, ID VARCHAR(20),
+    SexType_ID INT, Language_ID INT, ReportName VARCHAR(50), PreferredMail_ID INT, Salutation VARCHAR(100),
+    Nationality_ID INT, Religion_ID INT, SmokerType_ID INT, SmokerDateStopped DATETIME, TobaccoType_ID INT,
+    TobaccoCount INT, Title_ID INT, RetAge TINYINT UNSIGNED, LastContact DATETIME, NextContact DATETIME,
+    ReviewDate DATETIME, ReasonContact TEXT, ReasonReview TEXT, LastUpdateDate DATETIME, LeadSource_ID INT,
+    Race_ID INT, TelephoneBanking BIT(1) DEFAULT 0, InternetBanking BIT(1) DEFAULT 0,
+    OffshoreBanking BIT(1) DEFAULT 0, Avocation1 VARCHAR(100), Avocation2 VARCHAR(100),
+    Avocation3 VARCHAR(100), Avocation4 VARCHAR(100), Married BIT(1) DEFAULT 0, Marital_ID INT,
+    WeddingDate DATETIME, Separated BIT(1) DEFAULT 0, VerifedHomeAffairsIDError DATETIME);
+CREATE TABLE T_ClientCo (
+    CLID CHAR(36) NOT NULL PRIMARY KEY, CoYrs TINYINT UNSIGNED, Division VARCHAR(50), Department VARCHAR(50),
+    Pos_ID VARCHAR(50), Training VARCHAR(50), Grade VARCHAR(10), SalaryRev DATETIME, TaxNo VARCHAR(20),
+    TaxOffice VARCHAR(30), Occupation VARCHAR(100), Education_ID INT, fStateEmployee BIT(1) DEFAULT 0,
+    WorkgroupNo VARCHAR(50), MarketSegment_ID INT, WorksiteName VARCHAR(50), Suburb VARCHAR(50),
+    NicheDescription VARCHAR(50));
+CREATE TABLE T_CO (
+    CLID CHAR(36) NOT NULL PRIMARY KEY, Established DATETIME, CoType_ID INT, TradeName VARCHAR(50),
+    RegistrationNo VARCHAR(50), VatNo VARCHAR(25), Nature TEXT, AssociateCo VARCHAR(50), CloseRet INT,
+    AbbrevName VARCHAR(25), Competitor TEXT, FYE VARCHAR(6), Payroll DECIMAL(19,4), Employees INT,
+    TradeUnion INT);
+CREATE TABLE T_UsersGroups (
+    UserGroup_CLID CHAR(36) NOT NULL PRIMARY KEY, Parent_CLID CHAR(36), IsUser BIT(1) DEFAULT 0,
+    LoginName VARCHAR(128), CreationDate DATETIME, LastContractNo VARCHAR(50), BrokerNo VARCHAR(50),
+    BrokerStatus VARCHAR(50), CommencementDate DATETIME, TerminationDate DATETIME,
+    TerminationReason VARCHAR(255), DisplayName VARCHAR(255), UserGroupType_ID INT,
+    CommissionPerc DECIMAL(9,4), TrailCommissionPerc DECIMAL(9,4), LapsePercent DECIMAL(9,4),
+    MainFrameLogin VARCHAR(50), userrate DECIMAL(19,4), MileageRate DECIMAL(19,4));
+-- Values per record type that cs3_GetMasterData reads by column name.
+CREATE TABLE T_MasterData (RecordType_ID INT NOT NULL PRIMARY KEY, ClientType_ID INT, ClientCurrency VARCHAR(3));
+-- Both directions of a relationship are rows: CLID relates to Related_CLID as Relationship_ID.
+CREATE TABLE T_ClientRelationship (
+    ClientRelationship_ID INT AUTO_INCREMENT PRIMARY KEY, CLID CHAR(36) NOT NULL,
+    Related_CLID CHAR(36) NOT NULL, Relationship_ID INT NOT NULL);
+CREATE TABLE T_ClientDefaults (CLID CHAR(36) NOT NULL PRIMARY KEY, RiskPreference_ID INT);
+-- Assumptions: rows with CLID NULL are the global set that a new client gets a copy of; PlanType
+-- NULL holds the general ones, 0 to 6 those of each plan type.
+CREATE TABLE T_ClientAssumptions (
+    ClientAssumption_ID INT AUTO_INCREMENT PRIMARY KEY, CLID CHAR(36), PlanType TINYINT,
+    AssumptionType VARCHAR(50) NOT NULL, Value DECIMAL(19,4));
+CREATE TABLE T_Address (
+    Address_ID CHAR(36) NOT NULL PRIMARY KEY, CLID CHAR(36) NOT NULL, AddType_ID INT, szLine_1 VARCHAR(30),
+    szLine_2 VARCHAR(30), szLine_3 VARCHAR(30), szSuburb VARCHAR(25), szPostalCode VARCHAR(25),
+    fMailMerge BIT(1) DEFAULT 0, OccupationDate DATETIME, Country_ID VARCHAR(36), State VARCHAR(255));
+CREATE TABLE T_ClientPhone (
+    ClientPhone_ID CHAR(36) NOT NULL PRIMARY KEY, CLID CHAR(36) NOT NULL, PhoneType_ID INT,
+    szPhoneCode VARCHAR(30), szPhoneNo VARCHAR(100), szExt VARCHAR(30), Country_ID VARCHAR(36));
+CREATE TABLE T_PhoneLog (
+    PhoneLog_ID CHAR(36) NOT NULL PRIMARY KEY, CLID CHAR(36) NOT NULL, Activity_ID VARCHAR(36),
+    LogType_ID TINYINT, User_ID VARCHAR(36), dtDate DATETIME, Phone VARCHAR(100), Duration DATETIME,
+    Subject VARCHAR(255), Note TEXT, Result VARCHAR(255), DataChanged BIT(1) DEFAULT 0, LeadStatus_ID INT);
+CREATE TABLE T_Bank (
+    PKBank_ID CHAR(36) NOT NULL PRIMARY KEY, CLID CHAR(36) NOT NULL, Bank_ID INT, Branch VARCHAR(30),
+    BranchCode VARCHAR(20), AccountNo VARCHAR(20), Type VARCHAR(30), Description TEXT,
+    SubProductCode VARCHAR(50), Balance DECIMAL(19,4), AvailBalance DECIMAL(19,4), ODLimit DECIMAL(19,4),
+    MinBalance DECIMAL(19,4), AccruedIntrest DECIMAL(19,4), DRIntrestRate DECIMAL(19,4),
+    CRIntrestRate DECIMAL(19,4), CardType_ID INT, MinPayDue DECIMAL(19,4), ExtCRBalance DECIMAL(19,4),
+    AvailExtCR DECIMAL(19,4), PayDueDate DATETIME, PaymentType_ID VARCHAR(36));
+-- Third-party (OLife) codes for rows of local lookup tables; a local table TL_Name keys the row by
+-- NameGUID_ID.
+CREATE TABLE LUM_LookupMapping (
+    Lookup_ID INT AUTO_INCREMENT PRIMARY KEY, ThirdParty VARCHAR(50), ThirdPartyLookupTable VARCHAR(50),
+    ThirdPartyLookupID VARCHAR(50), ThirdPartyLookupDescription VARCHAR(100), LocalLookupTable VARCHAR(50),
+    LocalLookupTableGUID VARCHAR(50));
+
+-- ==== 4. Lookup tables (LookUp.GetLookup): key, F0 the text ======================================
+CREATE TABLE TL_AssetTransactionType (TransactionType_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_AssetTransactionType VALUES (1, 'Purchase'), (2, 'Sale');
+CREATE TABLE TL_AssetType (AssetType_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_AssetType VALUES (1, 'Property'), (2, 'Shares'), (3, 'Cash');
+CREATE TABLE TL_Sector (Sector_ID VARCHAR(10) PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_Sector VALUES ('BNK', 'Banks'), ('MIN', 'Mining');
+CREATE TABLE TL_MajorSector (MajorSector_ID VARCHAR(10) PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_MajorSector VALUES ('FIN', 'Financials'), ('RES', 'Resources');
+CREATE TABLE TL_Currency (CurrencyCode CHAR(3) PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_Currency VALUES ('ZAR', 'South African rand'), ('GBP', 'Pound sterling'), ('USD', 'US dollar');
+CREATE TABLE TL_AccountStatus (AccountStatus_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_AccountStatus VALUES (1, 'Open'), (2, 'Closed');
+CREATE TABLE TL_TermType (TermType_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_TermType VALUES (1, 'Short term'), (2, 'Long term');
+CREATE TABLE TL_CardType (CardType_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_CardType VALUES (1, 'Visa'), (2, 'MasterCard');
+CREATE TABLE TL_PhoneType (PhoneType_ID INT PRIMARY KEY, PhoneTypeGUID_ID CHAR(36), F0 VARCHAR(100));
+INSERT INTO TL_PhoneType VALUES (1, 'b1000000-0000-4000-8000-000000000001', 'E-mail'),
+    (2, 'b1000000-0000-4000-8000-000000000002', 'Home'), (3, 'b1000000-0000-4000-8000-000000000003', 'Work'),
+    (4, 'b1000000-0000-4000-8000-000000000004', 'Mobile');
+CREATE TABLE TL_TobaccoType (TobaccoType_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_TobaccoType VALUES (1, 'Cigarettes'), (2, 'Cigars'), (3, 'Pipe');
+CREATE TABLE TL_Occ (Occ_ID CHAR(36) PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_Occ VALUES ('b2000000-0000-4000-8000-000000000001', 'Accountant'), ('b2000000-0000-4000-8000-000000000002', 'Teacher');
+CREATE TABLE T_Instrument (Instrument_ID CHAR(36) PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO T_Instrument VALUES ('b3000000-0000-4000-8000-000000000001', 'Unit trust'), ('b3000000-0000-4000-8000-000000000002', 'Endowment');
+CREATE TABLE TL_NotesType (NotesType_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_NotesType VALUES (1, 'General'), (2, 'Meeting');
+CREATE TABLE TL_DocType (DocumentType_ID CHAR(36) PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_DocType VALUES ('b4000000-0000-4000-8000-000000000001', 'Letter'), ('b4000000-0000-4000-8000-000000000002', 'Contract');
+CREATE TABLE TL_Race (Race_ID INT PRIMARY KEY, RaceGUID_ID CHAR(36), F0 VARCHAR(100));
+INSERT INTO TL_Race VALUES (1, 'b5000000-0000-4000-8000-000000000001', 'Not stated'), (2, 'b5000000-0000-4000-8000-000000000002', 'Other');
+CREATE TABLE TL_PreferredMail (PreferredMail_Id INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_PreferredMail VALUES (1, 'Post'), (2, 'E-mail');
+CREATE TABLE TL_Marital (Marital_ID INT PRIMARY KEY, MaritalGUID_ID CHAR(36), F0 VARCHAR(100));
+INSERT INTO TL_Marital VALUES (1, 'b6000000-0000-4000-8000-000000000001', 'Single'),
+    (2, 'b6000000-0000-4000-8000-000000000002', 'Married'), (3, 'b6000000-0000-4000-8000-000000000003', 'Divorced');
+CREATE TABLE TL_Religion (Religion_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_Religion VALUES (1, 'Not stated'), (2, 'Other');
+CREATE TABLE TL_Institution (Institution_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_Institution VALUES (1, 'Life office'), (2, 'Asset manager');
+CREATE TABLE TL_ContribFreq (ContribFreq_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_ContribFreq VALUES (1, 'Monthly'), (2, 'Quarterly'), (3, 'Annually');
+CREATE TABLE TL_Bank (Bank_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_Bank VALUES (1, 'First Bank'), (2, 'Second Bank');
+CREATE TABLE TL_PolicyStatus (PolicyStatus_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_PolicyStatus VALUES (1, 'In force'), (2, 'Lapsed');
+CREATE TABLE TL_CommissionType (CommissionType_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_CommissionType VALUES (1, 'Initial'), (2, 'Trail');
+CREATE TABLE TL_BudgetType (BudgetType_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_BudgetType VALUES (1, 'Income'), (2, 'Expense');
+CREATE TABLE TL_PersonalityType (PersonalityType_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_PersonalityType VALUES (1, 'Analytical'), (2, 'Driver');
+CREATE TABLE TL_SexType (SexType_ID INT PRIMARY KEY, SexTypeGUID_ID CHAR(36), F0 VARCHAR(100));
+INSERT INTO TL_SexType VALUES (1, 'b7000000-0000-4000-8000-000000000001', 'Male'), (2, 'b7000000-0000-4000-8000-000000000002', 'Female');
+CREATE TABLE TL_LeadSource (LeadSource_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_LeadSource VALUES (1, 'Referral'), (2, 'Advertisement');
+CREATE TABLE TL_Title (Title_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_Title VALUES (1, 'Mr'), (2, 'Mrs'), (3, 'Ms'), (4, 'Dr');
+CREATE TABLE TL_ActivityType (ActivityType_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_ActivityType VALUES (1, 'Call'), (2, 'Meeting');
+CREATE TABLE TL_SmokerType (SmokerType_ID INT PRIMARY KEY, SmokerTypeGUID_ID CHAR(36), F0 VARCHAR(100));
+INSERT INTO TL_SmokerType VALUES (1, 'b8000000-0000-4000-8000-000000000001', 'Non-smoker'), (2, 'b8000000-0000-4000-8000-000000000002', 'Smoker');
+CREATE TABLE TL_Nationality (Nationality_ID INT PRIMARY KEY, NationalityGUID_ID CHAR(36), F0 VARCHAR(100));
+INSERT INTO TL_Nationality VALUES (1, 'b9000000-0000-4000-8000-000000000001', 'South African'), (2, 'b9000000-0000-4000-8000-000000000002', 'British');
+CREATE TABLE TL_Language (Language_ID INT PRIMARY KEY, LanguageGUID_ID CHAR(36), F0 VARCHAR(100));
+INSERT INTO TL_Language VALUES (1, 'ba000000-0000-4000-8000-000000000001', 'English'), (2, 'ba000000-0000-4000-8000-000000000002', 'Afrikaans');
+CREATE TABLE TL_BenefitType (BenefitType_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_BenefitType VALUES (1, 'Death'), (2, 'Disability');
+CREATE TABLE TL_BankAccountTypes (BankAccountType_ID CHAR(36) PRIMARY KEY, F0 VARCHAR(100), Rem_BankAccountType_ID VARCHAR(20));
+INSERT INTO TL_BankAccountTypes VALUES ('bb000000-0000-4000-8000-000000000001', 'Cheque', 'CHQ'), ('bb000000-0000-4000-8000-000000000002', 'Savings', 'SAV');
+CREATE TABLE TL_AddType (AddType_ID INT PRIMARY KEY, AddTypeGUID_ID CHAR(36), F0 VARCHAR(100));
+INSERT INTO TL_AddType VALUES (1, 'bc000000-0000-4000-8000-000000000001', 'Residential'),
+    (2, 'bc000000-0000-4000-8000-000000000002', 'Postal'), (3, 'bc000000-0000-4000-8000-000000000003', 'Business');
+CREATE TABLE TL_ClientType (ClientType_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_ClientType VALUES (1, 'CLIENT'), (2, 'PROSPECT');
+CREATE TABLE TL_RecordType (RecordType_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_RecordType VALUES (1, 'Client'), (7, 'Practice'), (11, 'Archive'), (15, 'User'), (16, 'Group');
+CREATE TABLE TL_UserDefCat (UserDefCat VARCHAR(50) PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_UserDefCat VALUES ('A', 'Category A'), ('B', 'Category B');
+CREATE TABLE TL_CoType (CoType_ID INT PRIMARY KEY, CoTypeGUID_ID CHAR(36), F0 VARCHAR(100));
+INSERT INTO TL_CoType VALUES (1, 'bd000000-0000-4000-8000-000000000001', 'Private company'),
+    (2, 'bd000000-0000-4000-8000-000000000002', 'Close corporation'), (3, 'bd000000-0000-4000-8000-000000000003', 'Trust');
+CREATE TABLE TL_Pos (Pos_ID CHAR(36) PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_Pos VALUES ('be000000-0000-4000-8000-000000000001', 'Manager'), ('be000000-0000-4000-8000-000000000002', 'Clerk');
+CREATE TABLE TL_Country (Country_ID CHAR(36) PRIMARY KEY, TelephoneCode VARCHAR(10), F0 VARCHAR(100));
+INSERT INTO TL_Country VALUES ('bf000000-0000-4000-8000-000000000001', '27', 'South Africa'),
+    ('bf000000-0000-4000-8000-000000000002', '44', 'United Kingdom');
+CREATE TABLE TL_PaymentType (PaymentType_ID CHAR(36) PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_PaymentType VALUES ('c1000000-0000-4000-8000-000000000001', 'Debit order'), ('c1000000-0000-4000-8000-000000000002', 'Cash');
+CREATE TABLE TL_CoverType (CoverType_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_CoverType VALUES (1, 'Life'), (2, 'Dread disease');
+CREATE TABLE TL_AnnuitySource (AnnuitySource_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_AnnuitySource VALUES (1, 'Pension fund'), (2, 'Retirement annuity');
+CREATE TABLE LD_LType (LEAD_TYP_CD VARCHAR(2) PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO LD_LType VALUES ('1', 'Maturity'), ('2', 'Claim');
+CREATE TABLE LD_LStatus (ACTIVITY_CD VARCHAR(2) PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO LD_LStatus VALUES ('1', 'Open'), ('2', 'Completed');
+CREATE TABLE LD_LBusinessUnit (BUS_UNT_CD VARCHAR(2) PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO LD_LBusinessUnit VALUES ('1', 'Retail'), ('2', 'Corporate');
+CREATE TABLE LD_LNewBusinessUnit (NUB_BUS_UNT_CD VARCHAR(2) PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO LD_LNewBusinessUnit VALUES ('1', 'Retail'), ('2', 'Corporate');
+CREATE TABLE LD_LNewBusinessType (NUB_TYP_CD VARCHAR(2) PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO LD_LNewBusinessType VALUES ('1', 'New'), ('2', 'Replacement');
+CREATE TABLE LD_LPolicyType (POL_TYP_CD VARCHAR(2) PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO LD_LPolicyType VALUES ('1', 'Life'), ('2', 'Investment');
+CREATE TABLE TL_RiskPreference (RiskPreference_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_RiskPreference VALUES (1, 'Conservative'), (2, 'Moderate'), (3, 'Aggressive');
+CREATE TABLE TL_Education (Education_ID INT PRIMARY KEY, EducationGUID_ID CHAR(36), F0 VARCHAR(100));
+INSERT INTO TL_Education VALUES (1, 'c2000000-0000-4000-8000-000000000001', 'School'), (2, 'c2000000-0000-4000-8000-000000000002', 'Degree');
+CREATE TABLE TL_Avocations (Avocation_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_Avocations VALUES (1, 'Diving'), (2, 'Flying');
+-- Relationship types pair up, odd with the even one above it (Client.GetSecondRelationship).
+CREATE TABLE TL_RelationshipType (RelationshipType_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_RelationshipType VALUES (1, 'Spouse of'), (2, 'Spouse of'), (3, 'Parent of'), (4, 'Child of');
+CREATE TABLE TL_LogEventType (LogEventType_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_LogEventType VALUES (1, 'Login'), (2, 'Logout');
+CREATE TABLE TL_FeeYear (FeeYear_ID INT PRIMARY KEY, F0 VARCHAR(100));
+INSERT INTO TL_FeeYear VALUES (1, '2023'), (2, '2024');
+INSERT INTO LUM_LookupMapping (ThirdParty, ThirdPartyLookupTable, ThirdPartyLookupID, ThirdPartyLookupDescription, LocalLookupTable, LocalLookupTableGUID) VALUES
+    ('OLife', 'Gender Type', '1', 'Male', 'TL_SexType', 'b7000000-0000-4000-8000-000000000001'),
+    ('OLife', 'Gender Type', '2', 'Female', 'TL_SexType', 'b7000000-0000-4000-8000-000000000002'),
+    ('OLife', 'Marital Status', '1', 'Married', 'TL_Marital', 'b6000000-0000-4000-8000-000000000002'),
+    ('OLife', 'Marital Status', '2', 'Single', 'TL_Marital', 'b6000000-0000-4000-8000-000000000001'),
+    ('OLife', 'Nation', '27', 'South Africa', 'TL_Nationality', 'b9000000-0000-4000-8000-000000000001'),
+    ('OLife', 'Client Languages', '1', 'English', 'TL_Language', 'ba000000-0000-4000-8000-000000000001'),
+    ('OLife', 'Educational Level', '5', 'Degree', 'TL_Education', 'c2000000-0000-4000-8000-000000000002'),
+    ('OLife', 'Ethnic Type', '0', 'Unknown', 'TL_Race', 'b5000000-0000-4000-8000-000000000001'),
+    ('OLife', 'Smoker Status', '1', 'Never smoked', 'TL_SmokerType', 'b8000000-0000-4000-8000-000000000001'),
+    ('OLife', 'Organization Form', '2', 'Private company', 'TL_CoType', 'bd000000-0000-4000-8000-000000000001'),
+    ('OLife', 'Address Type', '1', 'Residence', 'TL_AddType', 'bc000000-0000-4000-8000-000000000001'),
+    ('OLife', 'Address Type', '2', 'Mailing', 'TL_AddType', 'bc000000-0000-4000-8000-000000000002'),
+    ('OLife', 'Email Type', '1', 'Business', 'TL_PhoneType', 'b1000000-0000-4000-8000-000000000001'),
+    ('OLife', 'Phone Type', '1', 'Home', 'TL_PhoneType', 'b1000000-0000-4000-8000-000000000002'),
+    ('OLife', 'Phone Type', '12', 'Mobile', 'TL_PhoneType', 'b1000000-0000-4000-8000-000000000004'),
+    ('OLife', 'Bank Account Type', '1', 'Checking', 'TL_BankAccountTypes', 'bb000000-0000-4000-8000-000000000001'),
+    ('Olife', 'NicheMarket', '3', 'Public sector', NULL, NULL),
+    ('Olife', 'MarketSegment', '2', 'Middle market', NULL, NULL);
+
+-- ==== 5. The test login: user spot in group Head Office ==========================================
+INSERT INTO T_UsersGroups (UserGroup_CLID, Parent_CLID, IsUser, LoginName, CreationDate, BrokerNo, DisplayName, UserGroupType_ID, MainFrameLogin) VALUES
+    ('a0000000-0000-4000-8000-000000000001', NULL, 0, NULL, '2024-01-01', NULL, 'Head Office', 2, NULL),
+    ('a0000000-0000-4000-8000-000000000002', 'a0000000-0000-4000-8000-000000000001', 1, 'spot', '2024-01-01', 'B001', 'Sam Spot', 1, 'SPOT01');
+INSERT INTO T_Client (CLID, Name, DisplayName, RecordType_ID, UserGroup_CLID) VALUES
+    ('a0000000-0000-4000-8000-000000000001', 'Head Office', 'Head Office', 16, 'a0000000-0000-4000-8000-000000000001'),
+    ('a0000000-0000-4000-8000-000000000002', 'Spot', 'Sam Spot', 15, 'a0000000-0000-4000-8000-000000000001');
+INSERT INTO T_Contact (CLID, First1, ReportName) VALUES
+    ('a0000000-0000-4000-8000-000000000001', NULL, 'Head Office'), ('a0000000-0000-4000-8000-000000000002', 'Sam', 'Sam Spot');
+INSERT INTO T_MasterData VALUES (1, 1, 'ZAR'), (2, 2, 'GBP');
+INSERT INTO T_ClientAssumptions (CLID, PlanType, AssumptionType, Value) VALUES
+    (NULL, NULL, 'Inflation', 6), (NULL, NULL, 'RetirementAge', 65), (NULL, 0, 'Growth', 10), (NULL, 1, 'Growth', 9),
+    (NULL, 2, 'Growth', 8), (NULL, 3, 'Growth', 8), (NULL, 4, 'Growth', 7), (NULL, 5, 'Growth', 6), (NULL, 6, 'Growth', 5);
+
+-- ==== 6. Procedures, by job ======================================================================
+DELIMITER //
+
+-- S2: SQLFunctions.GetMasterFieldValue sends EXEC cs3_GetMasterData 'Column', '''RecordType'''
+-- (the record type quoted as an SQL literal); the value is bound as a parameter.
+CREATE PROCEDURE cs3_GetMasterData(FieldType VARCHAR(255), RecordType VARCHAR(255))
+BEGIN
+    SET @cs3_RecordType = TRIM(BOTH '''' FROM RecordType);
+    SET @cs3_Sql = CONCAT('SELECT `', REPLACE(FieldType, '`', '``'), '` FROM T_MasterData WHERE RecordType_ID = ?');
+    PREPARE cs3_Stmt FROM @cs3_Sql;
+    EXECUTE cs3_Stmt USING @cs3_RecordType;
+    DEALLOCATE PREPARE cs3_Stmt;
+END //
+
+DELIMITER ;
