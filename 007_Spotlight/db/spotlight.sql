@@ -4,7 +4,8 @@
 -- lower_case_table_names=1 and utf8mb4_general_ci, so the given SQL runs as written.
 -- Layout: 1 database and login, 2 SQL Server compatibility objects, 3 tables, 4 lookup tables,
 -- 5 rows for the test login, 6 procedures by job. Later work appends its own numbered section at
--- the end (its tables, rows and procedures together); see 007_Spotlight/README.md.
+-- the end of the file: its tables and rows, then its procedures between DELIMITER // and
+-- DELIMITER ;, each declaring its parameters in the order the callers pass them.
 
 -- ==== 1. Database and login ======================================================================
 DROP DATABASE IF EXISTS spotlight;
@@ -270,5 +271,288 @@ BEGIN
     EXECUTE cs3_Stmt USING @cs3_RecordType;
     DEALLOCATE PREPARE cs3_Stmt;
 END //
+
+-- S3: find and list clients. NULL filters are left out; a NULL group is the login's group.
+CREATE PROCEDURE cs4_GetSpecifiedClients(RecordTypes VARCHAR(255), Include BOOLEAN, GroupID VARCHAR(255),
+    CLID VARCHAR(255), DisplayName VARCHAR(255), RefNumber VARCHAR(50), ClientCode VARCHAR(50))
+    SELECT c.Name, c.DisplayName, c.RefNum AS ReferenceNumber, c.RecordType_ID AS RecordType,
+        c.ClientType_ID AS ClientType, t.F0 AS ClientTypeDesc, c.fCompany, c.fDelete, c.fPrimaryRecord,
+        c.ClientCode, c.fCommRecipient, c.UserGroup_CLID, c.ClientCurrency, c.WebEnabled, c.CLID, c.Rem_CLID
+    FROM T_Client c LEFT JOIN TL_ClientType t ON c.ClientType_ID = t.ClientType_ID
+    WHERE c.fDelete <> 1
+        AND c.UserGroup_CLID = COALESCE(GroupID, (SELECT Parent_CLID FROM T_UsersGroups WHERE LoginName = SUser_SName()))
+        AND (RecordTypes IS NULL OR (INSTR(RecordTypes, CONCAT('~', c.RecordType_ID, '~')) > 0) = (Include <> 0))
+        AND (CLID IS NULL OR c.CLID = CLID)
+        AND (DisplayName IS NULL OR c.DisplayName LIKE CONCAT('%', DisplayName, '%'))
+        AND (RefNumber IS NULL OR c.RefNum LIKE RefNumber) AND (ClientCode IS NULL OR c.ClientCode LIKE ClientCode)
+    ORDER BY c.Name //
+CREATE PROCEDURE cs4_SearchIndividual(UserGroupCLID VARCHAR(255), FirstName VARCHAR(255), Surname VARCHAR(255),
+    DOBStart DATETIME, DOBEnd DATETIME)
+    SELECT c.*, k.First1, k.Initials, k.DOB FROM T_Client c INNER JOIN T_Contact k ON c.CLID = k.CLID
+    WHERE c.fCompany = 0 AND c.fDelete <> 1 AND NOT c.RecordType_ID IN (7, 15, 16) AND c.UserGroup_CLID = UserGroupCLID
+        AND (FirstName IS NULL OR k.First1 LIKE CONCAT(FirstName, '%'))
+        AND (Surname IS NULL OR c.Name LIKE CONCAT(Surname, '%'))
+        AND (DOBStart IS NULL OR k.DOB >= DOBStart) AND (DOBEnd IS NULL OR k.DOB < DOBEnd + INTERVAL 1 DAY)
+    ORDER BY c.Name, k.First1 //
+CREATE PROCEDURE cs4_SearchCompany(UserGroupCLID VARCHAR(255), Name VARCHAR(255))
+    SELECT c.* FROM T_Client c
+    WHERE c.fCompany = 1 AND c.fDelete <> 1 AND c.UserGroup_CLID = UserGroupCLID
+        AND (Name IS NULL OR c.Name LIKE CONCAT(Name, '%'))
+    ORDER BY c.Name //
+
+-- S4, S5: maintain individuals and companies. A given key is used; without one a GUID is made.
+CREATE PROCEDURE cs4_ValidateUsergroupCLID(Usergroup_CLID VARCHAR(255))
+    SELECT UserGroup_CLID FROM T_UsersGroups WHERE T_UsersGroups.UserGroup_CLID = Usergroup_CLID //
+CREATE PROCEDURE cs4_InsertIndividual(CLID VARCHAR(50), Surname VARCHAR(50), Initials VARCHAR(6), First1 VARCHAR(25),
+    KnownAs VARCHAR(30), Title INT, Gender INT, Language INT, PrefferedMail INT, DateOfBirth DATETIME,
+    RetirementAge TINYINT UNSIGNED, RecordType INT, ClientType INT, PrimaryRecord BOOLEAN, UserGroupCLID VARCHAR(255),
+    First2 VARCHAR(25), First3 VARCHAR(25), MaidenName VARCHAR(30), ReferenceNumber VARCHAR(50), ClientCode VARCHAR(50),
+    CommRecipient BOOLEAN, ClientCurrency VARCHAR(3), IDDocumentNumber VARCHAR(20), ReportName VARCHAR(50),
+    Salutation VARCHAR(100), SmokerType INT, SmokerDateStopped DATETIME, TobaccoType_ID INT, TobaccoCount INT,
+    LastContact DATETIME, NextContact DATETIME, ReviewDate DATETIME, ReasonContact VARCHAR(16), ReasonReview VARCHAR(16),
+    LastUpdateDate DATETIME, Nationality INT, Religion INT, LeadSource_ID INT, Race_ID INT, TelephoneBanking BOOLEAN,
+    InternetBanking BOOLEAN, OffshoreBanking BOOLEAN, Rem_CLID VARCHAR(20), VerHmAffIDErr DATETIME)
+BEGIN
+    DECLARE NewCLID CHAR(36) DEFAULT COALESCE(NULLIF(CLID, ''), UUID());
+    INSERT INTO T_Client (CLID, Name, DisplayName, RefNum, RecordType_ID, ClientType_ID, fCompany, fPrimaryRecord,
+        ClientCode, fCommRecipient, UserGroup_CLID, ClientCurrency, Rem_CLID)
+    VALUES (NewCLID, Surname, CONCAT_WS(' ', First1, Surname), ReferenceNumber, RecordType, ClientType, 0, PrimaryRecord,
+        ClientCode, CommRecipient, UserGroupCLID, ClientCurrency, Rem_CLID);
+    INSERT INTO T_Contact (CLID, Initials, First1, First2, First3, KnownAs, MaidenName, DOB, ID, SexType_ID, Language_ID,
+        ReportName, PreferredMail_ID, Salutation, Nationality_ID, Religion_ID, SmokerType_ID, SmokerDateStopped,
+        TobaccoType_ID, TobaccoCount, Title_ID, RetAge, LastContact, NextContact, ReviewDate, ReasonContact, ReasonReview,
+        LastUpdateDate, LeadSource_ID, Race_ID, TelephoneBanking, InternetBanking, OffshoreBanking, VerifedHomeAffairsIDError)
+    VALUES (NewCLID, Initials, First1, First2, First3, KnownAs, MaidenName, DateOfBirth, IDDocumentNumber, Gender, Language,
+        ReportName, PrefferedMail, Salutation, Nationality, Religion, SmokerType, SmokerDateStopped, TobaccoType_ID,
+        TobaccoCount, Title, RetirementAge, LastContact, NextContact, ReviewDate, ReasonContact, ReasonReview, NOW(),
+        LeadSource_ID, Race_ID, TelephoneBanking, InternetBanking, OffshoreBanking, VerHmAffIDErr);
+    SELECT NewCLID AS CLID;
+END //
+CREATE PROCEDURE cs4_UpdateIndividual(CLID VARCHAR(255), Surname VARCHAR(50), Initials VARCHAR(6), First1 VARCHAR(25),
+    KnownAs VARCHAR(30), Title INT, Gender INT, Language INT, PrefferedMail INT, DateOfBirth DATETIME,
+    RetirementAge TINYINT UNSIGNED, RecordType_ID INT, ClientType INT, PrimaryRecord BOOLEAN, First2 VARCHAR(25),
+    First3 VARCHAR(25), MaidenName VARCHAR(30), ReferenceNumber VARCHAR(50), ClientCode VARCHAR(50), CommRecipient BOOLEAN,
+    ClientCurrency VARCHAR(3), IDDocumentNumber VARCHAR(20), ReportName VARCHAR(50), Salutation VARCHAR(100),
+    SmokerType INT, SmokerDateStopped DATETIME, TobaccoType_ID INT, TobaccoCount INT, LastContact DATETIME,
+    NextContact DATETIME, ReviewDate DATETIME, ReasonContact VARCHAR(16), ReasonReview VARCHAR(16), LastUpdateDate DATETIME,
+    Nationality INT, Religion INT, LeadSource_ID INT, Race_ID INT, TelephoneBanking BOOLEAN, InternetBanking BOOLEAN,
+    OffshoreBanking BOOLEAN, Rem_CLID VARCHAR(20), VerHmAffIDErr DATETIME)
+    UPDATE T_Client c INNER JOIN T_Contact k ON c.CLID = k.CLID
+    SET c.Name = Surname, c.DisplayName = CONCAT_WS(' ', First1, Surname), c.RefNum = ReferenceNumber,
+        c.RecordType_ID = RecordType_ID, c.ClientType_ID = ClientType, c.fPrimaryRecord = PrimaryRecord,
+        c.ClientCode = ClientCode, c.fCommRecipient = CommRecipient, c.ClientCurrency = ClientCurrency, c.Rem_CLID = Rem_CLID,
+        k.Initials = Initials, k.First1 = First1, k.First2 = First2, k.First3 = First3, k.KnownAs = KnownAs,
+        k.MaidenName = MaidenName, k.DOB = DateOfBirth, k.ID = IDDocumentNumber, k.SexType_ID = Gender,
+        k.Language_ID = Language, k.ReportName = ReportName, k.PreferredMail_ID = PrefferedMail, k.Salutation = Salutation,
+        k.Nationality_ID = Nationality, k.Religion_ID = Religion, k.SmokerType_ID = SmokerType,
+        k.SmokerDateStopped = SmokerDateStopped, k.TobaccoType_ID = TobaccoType_ID, k.TobaccoCount = TobaccoCount,
+        k.Title_ID = Title, k.RetAge = RetirementAge, k.LastContact = LastContact, k.NextContact = NextContact,
+        k.ReviewDate = ReviewDate, k.ReasonContact = ReasonContact, k.ReasonReview = ReasonReview, k.LastUpdateDate = NOW(),
+        k.LeadSource_ID = LeadSource_ID, k.Race_ID = Race_ID, k.TelephoneBanking = TelephoneBanking,
+        k.InternetBanking = InternetBanking, k.OffshoreBanking = OffshoreBanking, k.VerifedHomeAffairsIDError = VerHmAffIDErr
+    WHERE c.CLID = CLID //
+CREATE PROCEDURE cs4_UpdateIndividualMartitalStatus(CLID VARCHAR(255), Married BOOLEAN, MaritalType INT,
+    WeddingDate DATETIME, Separated BOOLEAN)
+    UPDATE T_Contact k SET k.Married = Married, k.Marital_ID = MaritalType, k.WeddingDate = WeddingDate,
+        k.Separated = Separated WHERE k.CLID = CLID //
+CREATE PROCEDURE cs4_UpdateIndividualPartTimeActivities(CLID VARCHAR(255), Avocation1 VARCHAR(100),
+    Avocation2 VARCHAR(100), Avocation3 VARCHAR(100), Avocation4 VARCHAR(100))
+    UPDATE T_Contact k SET k.Avocation1 = Avocation1, k.Avocation2 = Avocation2, k.Avocation3 = Avocation3,
+        k.Avocation4 = Avocation4 WHERE k.CLID = CLID //
+CREATE PROCEDURE cs4_UpdateIndividualEmploymentDetails(CLID VARCHAR(255), CoYrs TINYINT UNSIGNED, Division VARCHAR(50),
+    Department VARCHAR(50), Pos_ID VARCHAR(50), Training VARCHAR(50), Grade VARCHAR(10), SalaryRev DATETIME,
+    TaxNo VARCHAR(20), TaxOffice VARCHAR(30), Occupation VARCHAR(100), Education_ID INT, fStateEmployee BOOLEAN,
+    WorkgroupNo VARCHAR(50), WorkSiteName VARCHAR(50), Suburb VARCHAR(50), NicheDescription VARCHAR(50), MarketSegment INT)
+    INSERT INTO T_ClientCo (CLID, CoYrs, Division, Department, Pos_ID, Training, Grade, SalaryRev, TaxNo, TaxOffice,
+        Occupation, Education_ID, fStateEmployee, WorkgroupNo, MarketSegment_ID, WorksiteName, Suburb, NicheDescription)
+    VALUES (CLID, CoYrs, Division, Department, Pos_ID, Training, Grade, SalaryRev, TaxNo, TaxOffice, Occupation,
+        Education_ID, fStateEmployee, WorkgroupNo, MarketSegment, WorkSiteName, Suburb, NicheDescription)
+    ON DUPLICATE KEY UPDATE CoYrs = VALUES(CoYrs), Division = VALUES(Division), Department = VALUES(Department),
+        Pos_ID = VALUES(Pos_ID), Training = VALUES(Training), Grade = VALUES(Grade), SalaryRev = VALUES(SalaryRev),
+        TaxNo = VALUES(TaxNo), TaxOffice = VALUES(TaxOffice), Occupation = VALUES(Occupation),
+        Education_ID = VALUES(Education_ID), fStateEmployee = VALUES(fStateEmployee), WorkgroupNo = VALUES(WorkgroupNo),
+        MarketSegment_ID = VALUES(MarketSegment_ID), WorksiteName = VALUES(WorksiteName), Suburb = VALUES(Suburb),
+        NicheDescription = VALUES(NicheDescription) //
+-- Client.Update sends Exec cs4_UpdateClient with its values in this order.
+CREATE PROCEDURE cs4_UpdateClient(CLID VARCHAR(255), Name VARCHAR(50), DisplayName VARCHAR(255), RefNum VARCHAR(50),
+    ClientType INT, PrimaryRecord BOOLEAN, ClientCode VARCHAR(50), CommRecipient BOOLEAN, ClientCurrency VARCHAR(3),
+    Rem_CLID VARCHAR(20), RecordType INT)
+    UPDATE T_Client c SET c.Name = Name, c.DisplayName = DisplayName, c.RefNum = RefNum, c.ClientType_ID = ClientType,
+        c.fPrimaryRecord = PrimaryRecord, c.ClientCode = ClientCode, c.fCommRecipient = CommRecipient,
+        c.ClientCurrency = ClientCurrency, c.Rem_CLID = Rem_CLID, c.RecordType_ID = RecordType WHERE c.CLID = CLID //
+-- A deleted client stays as a row flagged fDelete, which every list leaves out.
+CREATE PROCEDURE cs4_DeleteClient(CLID VARCHAR(255))
+    UPDATE T_Client c SET c.fDelete = 1 WHERE c.CLID = CLID //
+CREATE PROCEDURE cs4_InsertCompany(COID VARCHAR(50), CompanyName VARCHAR(50), EstablishedDate DATETIME, Language INT,
+    PrefferedMail INT, CompanyType INT, RecordType INT, ClientType INT, PrimaryRecord BOOLEAN, UserGroupCLID VARCHAR(255),
+    TradeName VARCHAR(50), RegistrationNumber VARCHAR(50), VATNumber VARCHAR(25), Nature TEXT, AssociateCo VARCHAR(50),
+    CloseRet INT, AbbrevName VARCHAR(25), Competitor TEXT, ReferenceNumber VARCHAR(50), ClientCode VARCHAR(50),
+    CommRecipient BOOLEAN, ClientCurrency VARCHAR(3), FinancialYearEnd VARCHAR(6), TotalPayroll DECIMAL(19,4),
+    NumberEmployees INT, NumberTradeUnion INT, LastContact DATETIME, NextContact DATETIME, ReviewDate DATETIME,
+    ReasonContact TEXT, ReasonReview TEXT, LastUpdateDate DATETIME, TelephoneBanking BOOLEAN, InternetBanking BOOLEAN,
+    OffshoreBanking BOOLEAN, Rem_CLID VARCHAR(20))
+BEGIN
+    DECLARE NewCLID CHAR(36) DEFAULT COALESCE(NULLIF(COID, ''), UUID());
+    INSERT INTO T_Client (CLID, Name, DisplayName, RefNum, RecordType_ID, ClientType_ID, fCompany, fPrimaryRecord,
+        ClientCode, fCommRecipient, UserGroup_CLID, ClientCurrency, Rem_CLID)
+    VALUES (NewCLID, CompanyName, CompanyName, ReferenceNumber, RecordType, ClientType, 1, PrimaryRecord, ClientCode,
+        CommRecipient, UserGroupCLID, ClientCurrency, Rem_CLID);
+    INSERT INTO T_CO (CLID, Established, CoType_ID, TradeName, RegistrationNo, VatNo, Nature, AssociateCo, CloseRet,
+        AbbrevName, Competitor, FYE, Payroll, Employees, TradeUnion)
+    VALUES (NewCLID, EstablishedDate, CompanyType, TradeName, RegistrationNumber, VATNumber, Nature, AssociateCo, CloseRet,
+        AbbrevName, Competitor, FinancialYearEnd, TotalPayroll, NumberEmployees, NumberTradeUnion);
+    INSERT INTO T_Contact (CLID, Language_ID, PreferredMail_ID, LastContact, NextContact, ReviewDate, ReasonContact,
+        ReasonReview, LastUpdateDate, TelephoneBanking, InternetBanking, OffshoreBanking)
+    VALUES (NewCLID, Language, PrefferedMail, LastContact, NextContact, ReviewDate, ReasonContact, ReasonReview, NOW(),
+        TelephoneBanking, InternetBanking, OffshoreBanking);
+    SELECT NewCLID AS CLID;
+END //
+CREATE PROCEDURE cs4_UpdateCompany(CLID VARCHAR(255), CompanyName VARCHAR(50), EstablishedDate DATETIME, Language INT,
+    PrefferedMail INT, CompanyType INT, ClientType INT, PrimaryRecord BOOLEAN, TradeName VARCHAR(50),
+    RegistrationNumber VARCHAR(50), VATNumber VARCHAR(25), Nature TEXT, AssociateCo VARCHAR(50), CloseRet INT,
+    AbbrevName VARCHAR(25), Competitor TEXT, ReferenceNumber VARCHAR(50), ClientCode VARCHAR(50), CommRecipient BOOLEAN,
+    ClientCurrency VARCHAR(3), FinancialYearEnd VARCHAR(6), TotalPayroll DECIMAL(19,4), NumberEmployees INT,
+    NumberTradeUnion INT, LastContact DATETIME, NextContact DATETIME, ReviewDate DATETIME, ReasonContact TEXT,
+    ReasonReview TEXT, LastUpdateDate DATETIME, TelephoneBanking BOOLEAN, InternetBanking BOOLEAN, OffshoreBanking BOOLEAN,
+    Rem_CLID VARCHAR(20), RecordType_ID INT)
+    UPDATE T_Client c INNER JOIN T_CO o ON c.CLID = o.CLID INNER JOIN T_Contact k ON c.CLID = k.CLID
+    SET c.Name = CompanyName, c.DisplayName = CompanyName, c.RefNum = ReferenceNumber, c.RecordType_ID = RecordType_ID,
+        c.ClientType_ID = ClientType, c.fPrimaryRecord = PrimaryRecord, c.ClientCode = ClientCode,
+        c.fCommRecipient = CommRecipient, c.ClientCurrency = ClientCurrency, c.Rem_CLID = Rem_CLID,
+        o.Established = EstablishedDate, o.CoType_ID = CompanyType, o.TradeName = TradeName,
+        o.RegistrationNo = RegistrationNumber, o.VatNo = VATNumber, o.Nature = Nature, o.AssociateCo = AssociateCo,
+        o.CloseRet = CloseRet, o.AbbrevName = AbbrevName, o.Competitor = Competitor, o.FYE = FinancialYearEnd,
+        o.Payroll = TotalPayroll, o.Employees = NumberEmployees, o.TradeUnion = NumberTradeUnion,
+        k.Language_ID = Language, k.PreferredMail_ID = PrefferedMail, k.LastContact = LastContact,
+        k.NextContact = NextContact, k.ReviewDate = ReviewDate, k.ReasonContact = ReasonContact,
+        k.ReasonReview = ReasonReview, k.LastUpdateDate = NOW(), k.TelephoneBanking = TelephoneBanking,
+        k.InternetBanking = InternetBanking, k.OffshoreBanking = OffshoreBanking
+    WHERE c.CLID = CLID //
+
+-- S6: relationships (both directions), client defaults, assumptions.
+CREATE PROCEDURE cs4_InsertClientRelationship(Related_CLID_1 VARCHAR(255), CLID_2 VARCHAR(255),
+    Relationship_ID_3 INT, Relationship_ID_4 INT)
+    INSERT INTO T_ClientRelationship (CLID, Related_CLID, Relationship_ID)
+    VALUES (CLID_2, Related_CLID_1, Relationship_ID_3), (Related_CLID_1, CLID_2, Relationship_ID_4) //
+CREATE PROCEDURE cs4_DeleteClientRelationships(Related_CLID VARCHAR(255), CLID VARCHAR(255), Relationship1 INT,
+    Relationship2 INT)
+    DELETE FROM T_ClientRelationship
+    WHERE (T_ClientRelationship.CLID = CLID AND T_ClientRelationship.Related_CLID = Related_CLID AND Relationship_ID = Relationship1)
+        OR (T_ClientRelationship.CLID = Related_CLID AND T_ClientRelationship.Related_CLID = CLID AND Relationship_ID = Relationship2) //
+CREATE PROCEDURE cs4_CheckIfRelationshipExists(CLID1 VARCHAR(255), CLID2 VARCHAR(255), RelationshipIDA INT)
+    SELECT EXISTS (SELECT * FROM T_ClientRelationship
+        WHERE CLID = CLID1 AND Related_CLID = CLID2 AND Relationship_ID = RelationshipIDA) AS "Exists" //
+-- The clients CLID is related to, or with RelativesOf those related to CLID; deleted ones only
+-- with ShowDeleted.
+CREATE PROCEDURE cs4_GetRelationships(CLID VARCHAR(255), RelativesOf BOOLEAN, ShowDeleted BOOLEAN)
+    SELECT r.CLID, r.Related_CLID, r.Relationship_ID, t.F0 AS Relationship, c.DisplayName, c.fDelete
+    FROM T_ClientRelationship r LEFT JOIN TL_RelationshipType t ON r.Relationship_ID = t.RelationshipType_ID
+        INNER JOIN T_Client c ON c.CLID = IF(RelativesOf, r.CLID, r.Related_CLID)
+    WHERE IF(RelativesOf, r.Related_CLID, r.CLID) = CLID AND (ShowDeleted OR c.fDelete <> 1)
+    ORDER BY c.DisplayName //
+CREATE PROCEDURE cs4_InsertClientDefaults(CLID VARCHAR(255), RiskPreferenceID INT)
+    INSERT INTO T_ClientDefaults (CLID, RiskPreference_ID) VALUES (CLID, RiskPreferenceID)
+    ON DUPLICATE KEY UPDATE RiskPreference_ID = VALUES(RiskPreference_ID) //
+-- The client gets a copy of the global general assumptions, then of each plan type's.
+CREATE PROCEDURE SP_CheckClientAssumptions(CLID VARCHAR(255))
+    INSERT INTO T_ClientAssumptions (CLID, PlanType, AssumptionType, Value)
+    SELECT CLID, NULL, g.AssumptionType, g.Value FROM T_ClientAssumptions g
+    WHERE g.CLID IS NULL AND g.PlanType IS NULL AND NOT EXISTS (SELECT * FROM T_ClientAssumptions a
+        WHERE a.CLID = CLID AND a.PlanType IS NULL AND a.AssumptionType = g.AssumptionType) //
+CREATE PROCEDURE SP_CheckClientAssumptionsPlan(CLID VARCHAR(255), PlanType TINYINT)
+    INSERT INTO T_ClientAssumptions (CLID, PlanType, AssumptionType, Value)
+    SELECT CLID, PlanType, g.AssumptionType, g.Value FROM T_ClientAssumptions g
+    WHERE g.CLID IS NULL AND g.PlanType = PlanType AND NOT EXISTS (SELECT * FROM T_ClientAssumptions a
+        WHERE a.CLID = CLID AND a.PlanType = PlanType AND a.AssumptionType = g.AssumptionType) //
+
+-- S7: addresses. The getters take the client and one key, or '0' for all of the client's.
+CREATE PROCEDURE cs4_InsertAddress(PKID VARCHAR(255), CLID VARCHAR(255), AddType_ID INT, szLine_1 VARCHAR(30),
+    szLine_2 VARCHAR(30), szLine_3 VARCHAR(30), szSuburb VARCHAR(25), szPostalCode VARCHAR(25), fMailMerge INT,
+    OccupationDate DATETIME, CountryID VARCHAR(255), State VARCHAR(255))
+BEGIN
+    DECLARE NewID CHAR(36) DEFAULT COALESCE(NULLIF(PKID, ''), UUID());
+    INSERT INTO T_Address VALUES (NewID, CLID, AddType_ID, szLine_1, szLine_2, szLine_3, szSuburb, szPostalCode,
+        fMailMerge, OccupationDate, CountryID, State);
+    SELECT NewID AS Address_ID;
+END //
+CREATE PROCEDURE cs4_UpdateAddress(Address_ID VARCHAR(255), CLID VARCHAR(255), AddType_ID INT, szLine_1 VARCHAR(30),
+    szLine_2 VARCHAR(30), szLine_3 VARCHAR(30), szSuburb VARCHAR(25), szPostalCode VARCHAR(25), fMailMerge BOOLEAN,
+    OccupationDate DATETIME, CountryID VARCHAR(255), State VARCHAR(255))
+    UPDATE T_Address a SET a.CLID = CLID, a.AddType_ID = AddType_ID, a.szLine_1 = szLine_1, a.szLine_2 = szLine_2,
+        a.szLine_3 = szLine_3, a.szSuburb = szSuburb, a.szPostalCode = szPostalCode, a.fMailMerge = fMailMerge,
+        a.OccupationDate = OccupationDate, a.Country_ID = CountryID, a.State = State
+    WHERE a.Address_ID = Address_ID //
+CREATE PROCEDURE cs4_DeleteAddress(Address_ID VARCHAR(255))
+    DELETE FROM T_Address WHERE T_Address.Address_ID = Address_ID //
+CREATE PROCEDURE cs4_GetAddresses(ID VARCHAR(255), AddressID VARCHAR(255))
+    SELECT Address_ID, AddType_ID, szLine_1, szLine_2, szLine_3, szSuburb, szPostalCode, fMailMerge, OccupationDate,
+        Country_ID, State
+    FROM T_Address WHERE CLID = ID AND (AddressID = '0' OR Address_ID = AddressID) ORDER BY AddType_ID //
+
+-- S8: phones and e-mail addresses (PhoneType_ID 1), and the call log.
+CREATE PROCEDURE cs4_InsertClientPhone(PKID VARCHAR(255), CLID VARCHAR(255), PhoneType_ID INT, szPhoneCode VARCHAR(30),
+    szPhoneNo VARCHAR(100), szExt VARCHAR(30), CountryID VARCHAR(255))
+BEGIN
+    DECLARE NewID CHAR(36) DEFAULT COALESCE(NULLIF(PKID, ''), UUID());
+    INSERT INTO T_ClientPhone VALUES (NewID, CLID, PhoneType_ID, szPhoneCode, szPhoneNo, szExt, CountryID);
+    SELECT NewID AS ClientPhone_ID;
+END //
+CREATE PROCEDURE cs4_UpdateClientPhone(ClientPhone_ID VARCHAR(255), CLID VARCHAR(255), PhoneType_ID INT,
+    szPhoneCode VARCHAR(30), szPhoneNo VARCHAR(100), szExt VARCHAR(30), CountryID VARCHAR(255))
+    UPDATE T_ClientPhone p SET p.CLID = CLID, p.PhoneType_ID = PhoneType_ID, p.szPhoneCode = szPhoneCode,
+        p.szPhoneNo = szPhoneNo, p.szExt = szExt, p.Country_ID = CountryID
+    WHERE p.ClientPhone_ID = ClientPhone_ID //
+CREATE PROCEDURE cs4_DeleteClientPhone(ClientPhone_ID VARCHAR(255))
+    DELETE FROM T_ClientPhone WHERE T_ClientPhone.ClientPhone_ID = ClientPhone_ID //
+CREATE PROCEDURE cs4_GetPhones(ID VARCHAR(255), ClientPhoneID VARCHAR(255))
+    SELECT ClientPhone_ID, PhoneType_ID, szPhoneCode, szPhoneNo, szExt, Country_ID
+    FROM T_ClientPhone WHERE CLID = ID AND (ClientPhoneID = '0' OR ClientPhone_ID = ClientPhoneID) ORDER BY PhoneType_ID //
+CREATE PROCEDURE cs4_InsertClientPhoneLog(CLID VARCHAR(255), ActivityID VARCHAR(255), LogTypeID TINYINT,
+    UserID VARCHAR(255), dtDate DATETIME, Phone VARCHAR(100), Duration DATETIME, Subject VARCHAR(255), Note TEXT,
+    Result VARCHAR(255), DataChanged BOOLEAN, LeadStatus_ID INT)
+BEGIN
+    DECLARE NewID CHAR(36) DEFAULT UUID();
+    INSERT INTO T_PhoneLog VALUES (NewID, CLID, ActivityID, LogTypeID, UserID, dtDate, Phone, Duration, Subject, Note,
+        Result, DataChanged, LeadStatus_ID);
+    SELECT NewID AS PhoneLog_ID;
+END //
+-- The log entries of one call: by its own key or by the activity it belongs to.
+CREATE PROCEDURE cs4_GetPhoneLog(ID VARCHAR(255))
+    SELECT * FROM T_PhoneLog WHERE PhoneLog_ID = ID OR Activity_ID = ID ORDER BY dtDate //
+
+-- S9: bank accounts.
+CREATE PROCEDURE cs4_InsertBank(PKID VARCHAR(255), CLID VARCHAR(255), Bank_ID INT, Branch VARCHAR(30),
+    BranchCode VARCHAR(20), No VARCHAR(20), Type VARCHAR(30), Description TEXT, SubProductCode VARCHAR(50),
+    Balance DECIMAL(19,4), AvailBalance DECIMAL(19,4), ODLimit DECIMAL(19,4), MinBalance DECIMAL(19,4),
+    AccruedIntrest DECIMAL(19,4), DRIntrestRate DECIMAL(19,4), CRIntrestRate DECIMAL(19,4), CardType_ID VARCHAR(255),
+    MinPayDue DECIMAL(19,4), ExtCRBalance DECIMAL(19,4), AvailExtCR DECIMAL(19,4), PayDueDate DATETIME,
+    PaymentType VARCHAR(255))
+BEGIN
+    DECLARE NewID CHAR(36) DEFAULT COALESCE(NULLIF(PKID, ''), UUID());
+    INSERT INTO T_Bank VALUES (NewID, CLID, Bank_ID, Branch, BranchCode, No, Type, Description, SubProductCode, Balance,
+        AvailBalance, ODLimit, MinBalance, AccruedIntrest, DRIntrestRate, CRIntrestRate, CardType_ID, MinPayDue,
+        ExtCRBalance, AvailExtCR, PayDueDate, PaymentType);
+    SELECT NewID AS PKBank_ID;
+END //
+CREATE PROCEDURE cs4_UpdateBank(PKBank_ID VARCHAR(255), CLID VARCHAR(255), Bank_ID INT, Branch VARCHAR(30),
+    BranchCode VARCHAR(20), No VARCHAR(20), Type VARCHAR(30), Description TEXT, SubProductCode VARCHAR(50),
+    Balance DECIMAL(19,4), AvailBalance DECIMAL(19,4), ODLimit DECIMAL(19,4), MinBalance DECIMAL(19,4),
+    AccruedIntrest DECIMAL(19,4), DRIntrestRate DECIMAL(19,4), CRIntrestRate DECIMAL(19,4), CardType_ID INT,
+    MinPayDue DECIMAL(19,4), ExtCRBalance DECIMAL(19,4), AvailExtCR DECIMAL(19,4), PayDueDate DATETIME,
+    PaymentTypeID VARCHAR(255))
+    UPDATE T_Bank b SET b.CLID = CLID, b.Bank_ID = Bank_ID, b.Branch = Branch, b.BranchCode = BranchCode,
+        b.AccountNo = No, b.Type = Type, b.Description = Description, b.SubProductCode = SubProductCode,
+        b.Balance = Balance, b.AvailBalance = AvailBalance, b.ODLimit = ODLimit, b.MinBalance = MinBalance,
+        b.AccruedIntrest = AccruedIntrest, b.DRIntrestRate = DRIntrestRate, b.CRIntrestRate = CRIntrestRate,
+        b.CardType_ID = CardType_ID, b.MinPayDue = MinPayDue, b.ExtCRBalance = ExtCRBalance, b.AvailExtCR = AvailExtCR,
+        b.PayDueDate = PayDueDate, b.PaymentType_ID = PaymentTypeID
+    WHERE b.PKBank_ID = PKBank_ID //
+CREATE PROCEDURE cs4_DeleteBank(PKBank_ID VARCHAR(255))
+    DELETE FROM T_Bank WHERE T_Bank.PKBank_ID = PKBank_ID //
+CREATE PROCEDURE cs4_GetBanks(ID VARCHAR(255), BankID VARCHAR(255))
+    SELECT PKBank_ID, Bank_ID, Branch, BranchCode, AccountNo, Type, Description, SubProductCode, Balance, AvailBalance,
+        ODLimit, MinBalance, AccruedIntrest, DRIntrestRate, CRIntrestRate, CardType_ID, MinPayDue, ExtCRBalance,
+        AvailExtCR, PayDueDate, PaymentType_ID
+    FROM T_Bank WHERE CLID = ID AND (BankID = '0' OR PKBank_ID = BankID) ORDER BY AccountNo //
 
 DELIMITER ;

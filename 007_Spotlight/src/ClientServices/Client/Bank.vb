@@ -258,9 +258,8 @@ Public Class Bank
                                                   ODLimit, MinBalance, AccruedIntrest, _
                                                   DRIntrestRate, CRIntrestRate, CardType_ID, MinPayDue, _
                                                   ExtCRBalance, AvailExtCR, PayDueDate, PaymentTypeID)
-            ' BankID here is the object's property, because this method has no parameter of that
-            ' name.
-            strBankId = BankID
+            ' The key the insert returned, written back into strTempID.
+            strBankId = strTempID
         Catch ex As Exception
             ' Callers see only System.Exception. The original exception type and stack survive
             ' only as text in the message. The other methods in this class wrap exceptions the
