@@ -259,6 +259,8 @@ INSERT INTO T_ClientAssumptions (CLID, PlanType, AssumptionType, Value) VALUES
     (NULL, 2, 'Growth', 8), (NULL, 3, 'Growth', 8), (NULL, 4, 'Growth', 7), (NULL, 5, 'Growth', 6), (NULL, 6, 'Growth', 5);
 
 -- ==== 6. Procedures, by job ======================================================================
+-- Inside a procedure a parameter hides a column of the same name, so such columns are qualified.
+-- Inserts SELECT the new key; updates and deletes must touch a row, as UpdateData counts rows.
 DELIMITER //
 
 -- S2: SQLFunctions.GetMasterFieldValue sends EXEC cs3_GetMasterData 'Column', '''RecordType'''

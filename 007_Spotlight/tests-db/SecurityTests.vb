@@ -28,4 +28,15 @@ Public Class SecurityTests
         Assert.Equal("", New SecurityServices().InitialiseToken("spot", "wrong", Dsn()))
     End Sub
 
+    ''' <summary>A plain connection string is a token for DataHelper, not for the data classes.</summary>
+    <Fact> Public Sub TokenRules()
+        Dim strPlain As String = "dsn=" & Dsn() & ";uid=spot;pwd=spotpass;"
+        Dim objHelper As New DataHelper(strPlain, False)
+        Assert.True(objHelper.GetDataSet(CommandType.Text, "Select SUser_SName() as LoginName"))
+        Assert.Equal("spot", objHelper.DataSet.Tables(0).Rows(0)("LoginName"))
+        Assert.ThrowsAny(Of Exception)(Function() New ClientServices.Services.Services(strPlain, False))
+        Assert.ThrowsAny(Of Exception)(Function() New XMLife.Application(strPlain, False))
+        Assert.Equal("", New SecurityServices().InitialiseToken("spot", "spotpass", "nosuchdsn"))
+    End Sub
+
 End Class
