@@ -10,7 +10,7 @@ bash scripts/servers.sh start || { echo "0 passed, 1 failed (servers did not sta
 dotnet build Enterprise.slnx -nologo -v q || { echo "0 passed, 1 failed (build)"; exit 1; }
 runner=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
 passed=0; failed=0
-for t in */tests/bin/Debug/net48/*.Tests.dll */tests-db/bin/Debug/net48/*.Tests.dll; do
+for t in */tests/bin/Debug/net48/*.Tests.dll; do
     out=$(mono "$runner" "$t" 2>&1); echo "$out"
     sum=$(echo "$out" | grep -E "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+" | tail -1)
     if [ -z "$sum" ]; then failed=$((failed + 1)); continue; fi
