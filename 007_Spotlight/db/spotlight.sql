@@ -558,3 +558,14 @@ CREATE PROCEDURE cs4_GetBanks(ID VARCHAR(255), BankID VARCHAR(255))
     FROM T_Bank WHERE CLID = ID AND (BankID = '0' OR PKBank_ID = BankID) ORDER BY AccountNo //
 
 DELIMITER ;
+
+-- ==== 8. QuotaII connector =======================================================================
+-- 006 CustomerQuery.IsDatabaseUpgraded counts the database as upgraded once this procedure exists.
+-- It returns one client's details: its T_Client row with its contact's particulars.
+DELIMITER //
+CREATE PROCEDURE cs4_GetClientDetails(CLID VARCHAR(255))
+    SELECT c.CLID, c.Name, c.DisplayName, c.RefNum, c.RecordType_ID, c.ClientType_ID, c.fCompany, c.fDelete,
+        c.ClientCode, c.UserGroup_CLID, c.ClientCurrency, k.Initials, k.First1, k.KnownAs, k.DOB, k.ID,
+        k.SexType_ID, k.Title_ID
+    FROM T_Client c LEFT JOIN T_Contact k ON k.CLID = c.CLID WHERE c.CLID = CLID //
+DELIMITER ;

@@ -52,9 +52,9 @@ namespace QuotaII.CRM.SpotlightLink
 		/// </summary>
 		public bool IsDatabaseUpgraded()
 		{
-			DataHelper dh=new DataHelper( token, true);
 			try
 			{
+				DataHelper dh=new DataHelper( token, true);
 				if(dh.GetDataSet( CommandType.Text, sqlDetectSProc ) )
 				{
 					return (dh.DataSet.Tables[0].Rows.Count > 0);
