@@ -558,3 +558,156 @@ CREATE PROCEDURE cs4_GetBanks(ID VARCHAR(255), BankID VARCHAR(255))
     FROM T_Bank WHERE CLID = ID AND (BankID = '0' OR PKBank_ID = BankID) ORDER BY AccountNo //
 
 DELIMITER ;
+
+-- ==== 7b. Lookup mappings, table editor, log events, XMLife, security ====
+-- S17 keeps its rows in LUM_LookupMapping (section 3). S18: the external systems (LUSys_ID) and
+-- their code mappings, a local Lookup/Lookup_Key against the system's Foreign_Lookup/Foreign_LU_Key;
+-- T_OlifeMapping maps the descriptions Astute gives (a lookup name and one or two texts, for a plan)
+-- to an OLife code tc; a row without tc is a description still to be mapped.
+CREATE TABLE T_LookupSystem (LUSys_ID INT PRIMARY KEY, LUSys_Desc VARCHAR(255) NOT NULL);
+INSERT INTO T_LookupSystem VALUES (1, 'Astute'), (2, 'Mainframe');
+CREATE TABLE T_LookupMappings (
+    LookupMapping_ID INT AUTO_INCREMENT PRIMARY KEY, LUSys_ID INT NOT NULL, Lookup VARCHAR(50), Lookup_Key VARCHAR(50),
+    Foreign_Lookup VARCHAR(50), Foreign_LU_Key VARCHAR(50));
+INSERT INTO T_LookupMappings (LUSys_ID, Lookup, Lookup_Key, Foreign_Lookup, Foreign_LU_Key) VALUES
+    (1, 'TL_Title', '1', 'TITLE', 'MR'), (1, 'TL_Title', '2', 'TITLE', 'MRS'), (1, 'TL_SexType', '1', 'GENDER', 'M');
+CREATE TABLE T_OlifeMapping (
+    OlifeMapping_ID INT AUTO_INCREMENT PRIMARY KEY, LookupName VARCHAR(100) NOT NULL, AstuteDesc1 VARCHAR(255),
+    AstuteDesc2 VARCHAR(255), tc VARCHAR(30), PlanName VARCHAR(255), ContribAmount DECIMAL(19,4));
+INSERT INTO T_OlifeMapping (LookupName, AstuteDesc1, AstuteDesc2, tc) VALUES
+    ('PolicyProductType', 'ENDOWMENT', NULL, '3'), ('PolicyProductType', 'RETIREMENT ANNUITY', NULL, '9'),
+    ('PaymentMode', 'MONTHLY', NULL, '4'), ('PaymentMode', 'ANNUAL', NULL, '1');
+-- S19: the tables the generic editor may edit and the fields it shows of each (TableFilter: the rows
+-- of the table an entry is for). An editable table has strDelete: NULL for a live row, READONLY for a
+-- row that may not be changed, any other text for a deleted one.
+CREATE TABLE T_EditTables (
+    EditTables_ID INT AUTO_INCREMENT PRIMARY KEY, TableName VARCHAR(50) NOT NULL, TableFilter VARCHAR(255),
+    Description VARCHAR(100));
+CREATE TABLE T_EditFields (
+    EditFields_ID INT AUTO_INCREMENT PRIMARY KEY, EditTables_ID INT NOT NULL, FieldName VARCHAR(50) NOT NULL,
+    Caption VARCHAR(100), FieldType VARCHAR(20), FieldLength INT, fRequired BIT(1) DEFAULT 0);
+INSERT INTO T_EditTables VALUES (1, 'TL_Avocations', NULL, 'Pastimes'), (2, 'TL_Title', 'Title_ID < 100', 'Titles');
+INSERT INTO T_EditFields (EditTables_ID, FieldName, Caption, FieldType, FieldLength, fRequired) VALUES
+    (1, 'Avocation_ID', 'Number', 'Integer', 4, 1), (1, 'F0', 'Pastime', 'Text', 100, 1), (2, 'F0', 'Title', 'Text', 100, 1);
+ALTER TABLE TL_Avocations MODIFY Avocation_ID INT NOT NULL AUTO_INCREMENT, ADD COLUMN strDelete VARCHAR(10);
+UPDATE TL_Avocations SET strDelete = 'READONLY' WHERE Avocation_ID = 1;
+-- S20: usage log, one row per event type, user group, application and day, with a count.
+CREATE TABLE T_LogEvents (
+    LogEvents_ID CHAR(36) NOT NULL PRIMARY KEY, LogEventType_ID INT, UserGroup_CLID CHAR(36), AppName VARCHAR(100),
+    LogEventDate DATETIME, LogEventDayCount DECIMAL(18,2));
+-- S24, S25: security groups, components (Functions and Rights hold RC4+hex text written by the code)
+-- and the users in each group.
+CREATE TABLE SEC_Group (SecGroupID CHAR(36) NOT NULL PRIMARY KEY, SecGroupDesc VARCHAR(255));
+CREATE TABLE SEC_Component (
+    ComponentID CHAR(36) NOT NULL DEFAULT (UUID()) PRIMARY KEY, NameKey VARCHAR(255), Description VARCHAR(255),
+    Functions TEXT);
+CREATE TABLE SEC_GroupRights (
+    GroupRightsID CHAR(36) NOT NULL DEFAULT (UUID()) PRIMARY KEY, SecGroupID CHAR(36) NOT NULL,
+    ComponentID CHAR(36) NOT NULL, Rights VARCHAR(255));
+CREATE TABLE SEC_GroupUsers (SecGroupID CHAR(36) NOT NULL, UserGroup_CLID CHAR(36) NOT NULL, PRIMARY KEY (SecGroupID, UserGroup_CLID));
+INSERT INTO SEC_Group VALUES ('c3000000-0000-4000-8000-000000000001', 'Administrators');
+INSERT INTO SEC_GroupUsers VALUES ('c3000000-0000-4000-8000-000000000001', 'a0000000-0000-4000-8000-000000000002');
+
+DELIMITER //
+
+-- S17: third-party code mappings. NULL filters are left out.
+CREATE PROCEDURE LUM_GetList(ThirdParty VARCHAR(50), ThirdPartyLookupTable VARCHAR(50), ThirdPartyLookupID VARCHAR(50),
+    ThirdPartyLookupDescription VARCHAR(100), LocalLookupTable VARCHAR(50), LocalLookupTableGUID VARCHAR(50))
+    SELECT m.Lookup_ID, m.ThirdParty, m.ThirdPartyLookupTable, m.ThirdPartyLookupID, m.ThirdPartyLookupDescription,
+        m.LocalLookupTable, m.LocalLookupTableGUID
+    FROM LUM_LookupMapping m
+    WHERE (ThirdParty IS NULL OR m.ThirdParty = ThirdParty)
+        AND (ThirdPartyLookupTable IS NULL OR m.ThirdPartyLookupTable = ThirdPartyLookupTable)
+        AND (ThirdPartyLookupID IS NULL OR m.ThirdPartyLookupID = ThirdPartyLookupID)
+        AND (ThirdPartyLookupDescription IS NULL OR m.ThirdPartyLookupDescription = ThirdPartyLookupDescription)
+        AND (LocalLookupTable IS NULL OR m.LocalLookupTable = LocalLookupTable)
+        AND (LocalLookupTableGUID IS NULL OR m.LocalLookupTableGUID = LocalLookupTableGUID)
+    ORDER BY m.ThirdParty, m.ThirdPartyLookupTable, m.ThirdPartyLookupID //
+CREATE PROCEDURE LUM_InsertRecord(ThirdParty VARCHAR(50), ThirdPartyLookupTable VARCHAR(50), ThirdPartyLookupID VARCHAR(50),
+    ThirdPartyLookupDescription VARCHAR(100), LocalLookupTable VARCHAR(50), LocalLookupTableGUID VARCHAR(50))
+BEGIN
+    INSERT INTO LUM_LookupMapping (ThirdParty, ThirdPartyLookupTable, ThirdPartyLookupID, ThirdPartyLookupDescription,
+        LocalLookupTable, LocalLookupTableGUID)
+    VALUES (ThirdParty, ThirdPartyLookupTable, ThirdPartyLookupID, ThirdPartyLookupDescription, LocalLookupTable,
+        LocalLookupTableGUID);
+    SELECT LAST_INSERT_ID() AS Lookup_ID;
+END //
+CREATE PROCEDURE LUM_UpdateRecord(Lookup_ID VARCHAR(50), ThirdParty VARCHAR(50), ThirdPartyLookupTable VARCHAR(50),
+    ThirdPartyLookupID VARCHAR(50), ThirdPartyLookupDescription VARCHAR(100), LocalLookupTable VARCHAR(50),
+    LocalLookupTableGUID VARCHAR(50))
+    UPDATE LUM_LookupMapping m SET m.ThirdParty = ThirdParty, m.ThirdPartyLookupTable = ThirdPartyLookupTable,
+        m.ThirdPartyLookupID = ThirdPartyLookupID, m.ThirdPartyLookupDescription = ThirdPartyLookupDescription,
+        m.LocalLookupTable = LocalLookupTable, m.LocalLookupTableGUID = LocalLookupTableGUID
+    WHERE m.Lookup_ID = Lookup_ID //
+CREATE PROCEDURE LUM_DeleteRecord(Lookup_ID VARCHAR(50))
+    DELETE FROM LUM_LookupMapping WHERE LUM_LookupMapping.Lookup_ID = Lookup_ID //
+
+-- S18: external-system mappings. GetLookupSystem passes the system's description (in @LuSysID).
+CREATE PROCEDURE cs4_InsertMappingEntry(LuSysID INT, Lookup VARCHAR(50), LookupKey VARCHAR(50), ForLookup VARCHAR(50),
+    ForLUKey VARCHAR(50))
+    INSERT INTO T_LookupMappings (LUSys_ID, Lookup, Lookup_Key, Foreign_Lookup, Foreign_LU_Key)
+    VALUES (LuSysID, Lookup, LookupKey, ForLookup, ForLUKey) //
+CREATE PROCEDURE cs4_GetForeignKey(LuSysID INT, Lookup VARCHAR(50), LookupKey VARCHAR(50))
+    SELECT m.Foreign_LU_Key FROM T_LookupMappings m
+    WHERE m.LUSys_ID = LuSysID AND m.Lookup = Lookup AND m.Lookup_Key = LookupKey ORDER BY m.LookupMapping_ID //
+CREATE PROCEDURE cs4_GetMappings(LUSys INT)
+    SELECT * FROM T_LookupMappings WHERE LUSys_ID = LUSys ORDER BY Lookup, Lookup_Key //
+CREATE PROCEDURE cs4_GetLookupSystem(LuSysID VARCHAR(255))
+    SELECT LUSys_ID, LUSys_Desc FROM T_LookupSystem WHERE LUSys_Desc = LuSysID //
+CREATE PROCEDURE cs4_GetSingleMapping(LUSys INT, ForLookup VARCHAR(50), ForLUKey VARCHAR(50))
+    SELECT * FROM T_LookupMappings WHERE LUSys_ID = LUSys AND Foreign_Lookup = ForLookup AND Foreign_LU_Key = ForLUKey //
+CREATE PROCEDURE cs4_GetGroupMapping(LuSys INT, ForLookup VARCHAR(50))
+    SELECT * FROM T_LookupMappings WHERE LUSys_ID = LuSys AND Foreign_Lookup = ForLookup ORDER BY Foreign_LU_Key //
+CREATE PROCEDURE cs4_GetSingleMapByKey(LuSysID INT, ForLUKey VARCHAR(50))
+    SELECT * FROM T_LookupMappings WHERE LUSys_ID = LuSysID AND Foreign_LU_Key = ForLUKey ORDER BY Foreign_Lookup //
+-- NULL filters are left out; NoMapp other than 0 keeps only the descriptions not yet mapped. With
+-- AddLookups a lookup name and description that have no row yet are added, unmapped, first.
+CREATE PROCEDURE cs4_GetOlifeMapping(LookupName VARCHAR(100), AstuteDesc1 VARCHAR(255), AddLookups BOOLEAN,
+    tc VARCHAR(30), AstuteDesc2 VARCHAR(255), ContribAmount DECIMAL(19,4), PlanName VARCHAR(255), NoMapp INT)
+BEGIN
+    IF AddLookups AND LookupName IS NOT NULL AND AstuteDesc1 IS NOT NULL AND NOT EXISTS (SELECT * FROM T_OlifeMapping o
+        WHERE o.LookupName = LookupName AND o.AstuteDesc1 = AstuteDesc1 AND o.AstuteDesc2 <=> AstuteDesc2) THEN
+        INSERT INTO T_OlifeMapping (LookupName, AstuteDesc1, AstuteDesc2, PlanName, ContribAmount)
+        VALUES (LookupName, AstuteDesc1, AstuteDesc2, PlanName, ContribAmount);
+    END IF;
+    SELECT o.* FROM T_OlifeMapping o
+    WHERE (LookupName IS NULL OR o.LookupName = LookupName) AND (AstuteDesc1 IS NULL OR o.AstuteDesc1 = AstuteDesc1)
+        AND (AstuteDesc2 IS NULL OR o.AstuteDesc2 = AstuteDesc2) AND (tc IS NULL OR o.tc = tc)
+        AND (PlanName IS NULL OR o.PlanName = PlanName) AND (COALESCE(NoMapp, 0) = 0 OR o.tc IS NULL)
+    ORDER BY o.LookupName, o.AstuteDesc1, o.AstuteDesc2;
+END //
+
+-- S20: usage log events. The filter takes the events of one day (any day for NULL), of a type and
+-- of a user group.
+CREATE PROCEDURE cs4_InsertLogEvents(LogEventTypeID VARCHAR(255), UserGroupCLID VARCHAR(255), AppName VARCHAR(100),
+    LogEventDate DATETIME, LogEventDayCount DECIMAL(18,2))
+BEGIN
+    DECLARE NewID CHAR(36) DEFAULT UUID();
+    INSERT INTO T_LogEvents VALUES (NewID, LogEventTypeID, UserGroupCLID, AppName, LogEventDate, LogEventDayCount);
+    SELECT NewID AS LogEvents_ID;
+END //
+CREATE PROCEDURE cs4_UpdateLogEvents(LogEventsID VARCHAR(255), LogEventTypeID VARCHAR(255), UserGroupCLID VARCHAR(255),
+    AppName VARCHAR(100), LogEventDate DATETIME, LogEventDayCount DECIMAL(18,2))
+    UPDATE T_LogEvents e SET e.LogEventType_ID = LogEventTypeID, e.UserGroup_CLID = UserGroupCLID, e.AppName = AppName,
+        e.LogEventDate = LogEventDate, e.LogEventDayCount = LogEventDayCount
+    WHERE e.LogEvents_ID = LogEventsID //
+CREATE PROCEDURE cs4_DeleteLogEvent(LogEventsID VARCHAR(255))
+    DELETE FROM T_LogEvents WHERE LogEvents_ID = LogEventsID //
+CREATE PROCEDURE cs4_GetLogEvents(LogEventsID VARCHAR(255))
+    SELECT * FROM T_LogEvents WHERE LogEvents_ID = LogEventsID //
+CREATE PROCEDURE cs4_GetFilteredLogEvents(LogEventDate DATETIME, LogEventType_ID VARCHAR(255), UserGroup_CLID VARCHAR(255))
+    SELECT e.*, t.F0 AS LogEventType FROM T_LogEvents e LEFT JOIN TL_LogEventType t ON e.LogEventType_ID = t.LogEventType_ID
+    WHERE (LogEventDate IS NULL OR e.LogEventDate >= DATE(LogEventDate) AND e.LogEventDate < DATE(LogEventDate) + INTERVAL 1 DAY)
+        AND (LogEventType_ID IS NULL OR e.LogEventType_ID = LogEventType_ID)
+        AND (UserGroup_CLID IS NULL OR e.UserGroup_CLID = UserGroup_CLID)
+    ORDER BY e.LogEventDate, e.AppName //
+
+-- S24, S25: the users in a security group; a component's description and functions.
+CREATE PROCEDURE SEC_GetUsersOfSecurityGroup(pGroupID CHAR(36))
+    SELECT u.UserGroup_CLID, u.LoginName, u.DisplayName
+    FROM SEC_GroupUsers g INNER JOIN T_UsersGroups u ON g.UserGroup_CLID = u.UserGroup_CLID
+    WHERE g.SecGroupID = pGroupID AND u.IsUser = 1 ORDER BY u.DisplayName //
+CREATE PROCEDURE upmUpdate(ComponentID VARCHAR(255), Description VARCHAR(255), Func TEXT)
+    UPDATE SEC_Component c SET c.Description = Description, c.Functions = Func WHERE c.ComponentID = ComponentID //
+
+DELIMITER ;

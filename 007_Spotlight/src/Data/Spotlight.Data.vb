@@ -536,6 +536,8 @@ Public Class DataHelper
             ' name, direction and value (not DbType); SqlTypes nulls go as DBNull.
             Dim objParameters As New List(Of IDbDataParameter)
             Dim strText As String = IDBCommand.CommandText.Trim
+            ' T-SQL "SET IDENTITY_INSERT table ON|OFF" is dropped: MariaDB takes a given key in an AUTO_INCREMENT column.
+            If IDBCommand.CommandType = CommandType.Text Then strText = Regex.Replace(strText, "\bSET\s+IDENTITY_INSERT\s+\S+\s+(ON|OFF)\b", "", RegexOptions.IgnoreCase).Trim
             Dim objExec As Match = Regex.Match(strText, "^EXEC(UTE)?\s+([\w.]+)\s*(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             Dim objIf As Match = Regex.Match(strText, "^IF\s+(.+?)\s+(SELECT\s.+?)\s+ELSE\s+(SELECT\s.+)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             If IDBCommand.CommandType = CommandType.StoredProcedure Then

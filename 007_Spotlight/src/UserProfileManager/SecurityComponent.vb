@@ -182,7 +182,7 @@ Public Class SecurityComponent
                     If CryptoMan Is Nothing Then
                         CryptoMan = New CryptUtilities
                     End If
-                    strFunctions = CryptUtilities.RC4EncryptDecrypt(strFunctions, "")
+                    strFunctions = CryptUtilities.RC4EncryptDecrypt(strFunctions, "YOUR_COMPONENT_KEY")
                     Dim strList() As Object = Split(strFunctions, "|")
                     If UBound(strList) > 0 Then
                         For i As Short = 1 To 30
@@ -253,12 +253,12 @@ Public Class SecurityComponent
 
                 ds = Me.GetDataSet(Token, CommandType.Text, strSQL, IDBDataParameter, "")
                 If Not ds Is Nothing Then
-                    InitializeIDbDataParamters(2)
+                    InitializeIDbDataParamters(3)
                     Select Case Me.ProviderType
                         Case Spotlight.Data.ProviderType.SQL
                             IDBDataParameter(0) = SQLFunctions.InitializeParameter("@ComponentID", SqlDbType.VarChar, 255, Me.ComponentID)
                             IDBDataParameter(1) = SQLFunctions.InitializeParameter("@Description", SqlDbType.VarChar, 255, Me.Description)
-                            IDBDataParameter(1) = SQLFunctions.InitializeParameter("@Func", SqlDbType.VarChar, 255, Knowledge)
+                            IDBDataParameter(2) = SQLFunctions.InitializeParameter("@Func", SqlDbType.VarChar, 255, Knowledge)
                     End Select
                     bUpdated = Me.UpdateData(Token, CommandType.StoredProcedure, "upmUpdate", IDBDataParameter)
                 Else

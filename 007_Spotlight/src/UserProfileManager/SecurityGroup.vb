@@ -184,7 +184,7 @@ Public Class SecurityGroup
             End If
             If Not (ds Is Nothing) Then
                 Dim strRights As String = CryptUtilities.HexToString(CStr(SQLFunctions.GetFieldValue(ds, "Rights")))
-                Dim strResult As String = CryptUtilities.RC4EncryptDecrypt(strRights, "")
+                Dim strResult As String = CryptUtilities.RC4EncryptDecrypt(strRights, "YOUR_RIGHTS_KEY")
                 RetValue = CInt(strResult)
             End If
             Data = Nothing

@@ -152,7 +152,7 @@ Namespace XMLife
                         Dim objBankNode As XmlNode = objXMLNode.SelectSingleNode(strXPath)
                         If Not objBankNode Is Nothing Then
                             'Make Sure it is ours
-                            strXPath = "Banking[@AppliesToPartyID='Party_" & Client.CLID & "']"
+                            strXPath = "Banking[@AppliesToPartyID='" & XMLPartyNode.Attributes.GetNamedItem("id").InnerXml & "']"
                             objBankNode = objXMLNode.SelectSingleNode(strXPath)
                             If Not objBankNode Is Nothing Then
                                 ' In Insert mode every matching holding becomes a new bank,
