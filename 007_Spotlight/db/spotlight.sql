@@ -568,6 +568,9 @@ CREATE PROCEDURE cs4_GetClientDetails(CLID VARCHAR(255))
         c.ClientCode, c.UserGroup_CLID, c.ClientCurrency, k.Initials, k.First1, k.KnownAs, k.DOB, k.ID,
         k.SexType_ID, k.Title_ID
     FROM T_Client c LEFT JOIN T_Contact k ON k.CLID = c.CLID WHERE c.CLID = CLID //
+
+DELIMITER ;
+
 -- ==== 7b. Lookup mappings, table editor, log events, XMLife, security ====
 -- S17 keeps its rows in LUM_LookupMapping (section 3). S18: the external systems (LUSys_ID) and
 -- their code mappings, a local Lookup/Lookup_Key against the system's Foreign_Lookup/Foreign_LU_Key;
