@@ -558,3 +558,307 @@ CREATE PROCEDURE cs4_GetBanks(ID VARCHAR(255), BankID VARCHAR(255))
     FROM T_Bank WHERE CLID = ID AND (BankID = '0' OR PKBank_ID = BankID) ORDER BY AccountNo //
 
 DELIMITER ;
+
+-- ==== 7a. Documents, notes, duplicate/archive, leads, activities ====
+-- A client's personal documents and notes share one store: a note is a row without a document
+-- path, its type in DocType_ID, title in Description, text in Content and date in dtCreate.
+CREATE TABLE T_DocumentPersonal (
+    DocumentPersonal_ID CHAR(36) NOT NULL PRIMARY KEY, CLID CHAR(36) NOT NULL, sDocPath VARCHAR(255),
+    Description VARCHAR(255), DocType_ID INT, ynPrivate BIT(1) DEFAULT 0, sprivpass VARCHAR(50), dtCreate DATETIME,
+    dtAccessed DATETIME, Content TEXT, sShowWith VARCHAR(255), User_ID VARCHAR(36), Group_ID INT);
+-- The folder on disk that holds a client's documents, by name under the documents folder path.
+CREATE TABLE T_DocumentsFolder (
+    DocumentsFolder_ID CHAR(36) NOT NULL PRIMARY KEY, CLID CHAR(36) NOT NULL, FolderName VARCHAR(255));
+-- A client's assets (a child asset names its parent) and tax proposals, copied with the client.
+CREATE TABLE T_Asset (
+    Asset_ID CHAR(36) NOT NULL PRIMARY KEY, CLID CHAR(36) NOT NULL, ParentAsset_ID CHAR(36), AssetType_ID INT,
+    Description VARCHAR(255), Value DECIMAL(19,4));
+CREATE TABLE tblProposal (
+    ProposalID CHAR(36) NOT NULL PRIMARY KEY, ClientID CHAR(36) NOT NULL, Description VARCHAR(255),
+    TaxYear INT, Income DECIMAL(19,4), Tax DECIMAL(19,4));
+-- An archive copy (ArchiveCLID) of a client (CLID).
+CREATE TABLE T_ClientArchive (
+    ClientArchive_ID INT AUTO_INCREMENT PRIMARY KEY, CLID CHAR(36) NOT NULL, ArchiveCLID CHAR(36) NOT NULL,
+    ArchiveDesc VARCHAR(50), ArchiveComments VARCHAR(255), ArchiveDate DATETIME, User_ID CHAR(36));
+-- Diary activities of a user, for a client and a supplier; a follow-up names its parent activity.
+CREATE TABLE T_Activity (
+    Activity_ID CHAR(36) NOT NULL PRIMARY KEY, User_Clid CHAR(36), CLID CHAR(36), Supplier_CLID CHAR(36),
+    ParentActivity_ID CHAR(36), ActivityType_ID INT, Description TEXT, StartDate DATETIME, DueDate DATETIME,
+    DueTime DATETIME, ReminderDate DATETIME, ReminderTime DATETIME, CompletedDate DATETIME, LastUpdateDate DATETIME,
+    Priority TINYINT UNSIGNED, Private BIT(1) DEFAULT 0, Deleted BIT(1) DEFAULT 0, ForwardStatus_ID INT,
+    fRead BIT(1) DEFAULT 0, TotalHours DOUBLE, BillingHours DOUBLE, Milleage DOUBLE, BillingInformation VARCHAR(255),
+    Todo_ID INT, UserRate DECIMAL(19,4), MileageRate DECIMAL(19,4), RemindMe BIT(1) DEFAULT 0,
+    CheckPoint_ID VARCHAR(255), ClientWorkflow_ID VARCHAR(255));
+-- A link from an activity to a row of another table (LinkTable), named by LinkIDField.
+CREATE TABLE T_ActivityLink (
+    ActivityLink_ID CHAR(36) NOT NULL PRIMARY KEY, Activity_ID CHAR(36) NOT NULL, LinkTable VARCHAR(50),
+    LinkIDField VARCHAR(1000));
+-- The lead details of an activity.
+CREATE TABLE T_LeadDetail (
+    Activity_ID CHAR(36) NOT NULL PRIMARY KEY, Bus_Unt_CD VARCHAR(2), Lead_Typ_CD VARCHAR(2), SRC_CD INT,
+    Pol_Typ_CD VARCHAR(2), Lead_NR INT, Collat_Secur_Flg VARCHAR(1), Clm_Amt DOUBLE, Dth_Dt DATETIME,
+    Submit_Dt DATETIME, 1st_Ben_Amt DOUBLE, 1st_Ben_Typ_CD VARCHAR(5), 2nd_Ben_Amt DOUBLE, 2nd_Ben_Typ_CD VARCHAR(5),
+    3rd_Ben_Amt DOUBLE, 3rd_Ben_Typ_CD VARCHAR(5), 4th_Ben_Amt DOUBLE, 4th_Ben_Typ_CD VARCHAR(5),
+    Dceas_Birth_Dt DATETIME, Dceas_NM VARCHAR(25), Dceas_Pty_Nr VARCHAR(8), Lett_CD VARCHAR(4), Cont_Flg VARCHAR(1),
+    Matrty_Dt DATETIME, Pol_Nr VARCHAR(12), Campaign_Nm VARCHAR(50), Rgn_CD VARCHAR(10), Orphan_Flg VARCHAR(1),
+    Mth_Tax_Fr_Amt DOUBLE, Annl_Tax_Fr_Amt DOUBLE, Evt_Typ_Cd VARCHAR(15), Usual_Intermediary_DisplayName VARCHAR(255),
+    Usual_Intermediary_Number VARCHAR(8), CVI VARCHAR(50), APP_DT DATETIME, FIFTH_BEN_AMT DOUBLE,
+    FIFTH_BEN_TYP_CD VARCHAR(5));
+
+DELIMITER //
+
+-- S10: personal documents. A given key is used; without one a GUID is made. The getter takes the
+-- client, one key or '0' for all, and the document type.
+CREATE PROCEDURE cs4_InsertDocumentStore(DocumentPersonalID VARCHAR(255), CLID VARCHAR(255), sDocPath VARCHAR(255),
+    Description VARCHAR(255), DocType_ID INT, ynPrivate BOOLEAN, sprivpass VARCHAR(50), dtCreate DATETIME,
+    dtAccessed DATETIME, Content TEXT, sShowWith VARCHAR(255), User_ID VARCHAR(255), Group_ID INT)
+BEGIN
+    DECLARE NewID CHAR(36) DEFAULT COALESCE(NULLIF(DocumentPersonalID, ''), UUID());
+    INSERT INTO T_DocumentPersonal VALUES (NewID, CLID, sDocPath, Description, DocType_ID, ynPrivate, sprivpass,
+        dtCreate, dtAccessed, Content, sShowWith, User_ID, Group_ID);
+    SELECT NewID AS DocumentPersonal_ID;
+END //
+CREATE PROCEDURE cs4_UpdateDocumentStore(DocumentPersonalID VARCHAR(255), CLID VARCHAR(255), sDocPath VARCHAR(255),
+    Description VARCHAR(255), DocType_ID INT, ynPrivate BOOLEAN, sprivpass VARCHAR(50), dtCreate DATETIME,
+    dtAccessed DATETIME, Content TEXT, sShowWith VARCHAR(255), User_ID VARCHAR(255), Group_ID INT)
+    UPDATE T_DocumentPersonal d SET d.CLID = CLID, d.sDocPath = sDocPath, d.Description = Description,
+        d.DocType_ID = DocType_ID, d.ynPrivate = ynPrivate, d.sprivpass = sprivpass, d.dtCreate = dtCreate,
+        d.dtAccessed = dtAccessed, d.Content = Content, d.sShowWith = sShowWith, d.User_ID = User_ID,
+        d.Group_ID = Group_ID
+    WHERE d.DocumentPersonal_ID = DocumentPersonalID //
+CREATE PROCEDURE cs4_DeleteDocumentStore(DocumentPersonalID VARCHAR(255))
+    DELETE FROM T_DocumentPersonal WHERE DocumentPersonal_ID = DocumentPersonalID //
+CREATE PROCEDURE cs4_GetDocumentStores(ID VARCHAR(255), DocumentPersonalID VARCHAR(255), DocType INT)
+    SELECT * FROM T_DocumentPersonal
+    WHERE CLID = ID AND DocType_ID = DocType AND (DocumentPersonalID = '0' OR DocumentPersonal_ID = DocumentPersonalID)
+    ORDER BY dtCreate //
+
+-- S11: notes, rows of the document store without a document path.
+CREATE PROCEDURE cs4_InsertNotes(CLID VARCHAR(255), NoteType_ID INT, Title VARCHAR(100), Notes TEXT, Date DATETIME,
+    User_ID VARCHAR(255))
+BEGIN
+    DECLARE NewID CHAR(36) DEFAULT UUID();
+    INSERT INTO T_DocumentPersonal (DocumentPersonal_ID, CLID, DocType_ID, Description, Content, dtCreate, User_ID)
+    VALUES (NewID, CLID, NoteType_ID, Title, Notes, Date, User_ID);
+    SELECT NewID AS DocumentPersonal_ID;
+END //
+CREATE PROCEDURE cs4_UpdateNotes(CLID VARCHAR(255), Note_ID VARCHAR(255), NoteType_ID INT, Title VARCHAR(100),
+    Notes TEXT, Date DATETIME, User_ID VARCHAR(255))
+    UPDATE T_DocumentPersonal d SET d.DocType_ID = NoteType_ID, d.Description = Title, d.Content = Notes,
+        d.dtCreate = Date, d.User_ID = User_ID
+    WHERE d.DocumentPersonal_ID = Note_ID AND d.CLID = CLID AND d.sDocPath IS NULL //
+CREATE PROCEDURE cs4_DeleteNotes(Notes_ID VARCHAR(255))
+    DELETE FROM T_DocumentPersonal WHERE DocumentPersonal_ID = Notes_ID AND sDocPath IS NULL //
+-- The client's notes, or one of them; '0' for all.
+CREATE PROCEDURE cs4_GetNotes(CLID VARCHAR(255), NoteID VARCHAR(255))
+    SELECT d.DocumentPersonal_ID, d.CLID, d.User_ID, d.DocType_ID, d.Description, d.Content, d.dtCreate
+    FROM T_DocumentPersonal d
+    WHERE d.CLID = CLID AND d.sDocPath IS NULL AND (NoteID = '0' OR d.DocumentPersonal_ID = NoteID)
+    ORDER BY d.dtCreate //
+
+-- S12: the documents folder of a client (its name; the path comes from the user's settings).
+CREATE PROCEDURE cs4_InsertDocumentsFolder(DocumentPersonalID VARCHAR(255), CLID VARCHAR(255), FolderName VARCHAR(255))
+BEGIN
+    DECLARE NewID CHAR(36) DEFAULT COALESCE(NULLIF(DocumentPersonalID, ''), UUID());
+    INSERT INTO T_DocumentsFolder VALUES (NewID, CLID, FolderName);
+    SELECT NewID AS DocumentsFolder_ID;
+END //
+CREATE PROCEDURE cs4_GetDocumentsFolder(ID VARCHAR(255), DocumentsFolderID VARCHAR(255))
+    SELECT DocumentsFolder_ID, CLID, FolderName FROM T_DocumentsFolder
+    WHERE CLID = ID AND (DocumentsFolderID = '0' OR DocumentsFolder_ID = DocumentsFolderID) //
+-- Number: how many other clients' folders already have the name.
+CREATE PROCEDURE cs3_CheckIfFolderNameExists(FolderName VARCHAR(255), CLID VARCHAR(255))
+    SELECT COUNT(*) AS Number FROM T_DocumentsFolder f WHERE f.FolderName = FolderName AND f.CLID <> CLID //
+CREATE PROCEDURE cs3_UpdateDocumentsFolder(FolderName VARCHAR(255), CLID VARCHAR(255))
+    UPDATE T_DocumentsFolder f SET f.FolderName = FolderName WHERE f.CLID = CLID //
+
+-- S13: duplicate a client for an archive. sp7a_CopyRows copies a table's rows of one client
+-- (column ClientColumn) to another, giving each copy a new key (KeyColumn) unless KeyColumn is NULL.
+CREATE PROCEDURE sp7a_CopyRows(TableName VARCHAR(64), ClientColumn VARCHAR(64), KeyColumn VARCHAR(64),
+    OldClid CHAR(36), NewClid CHAR(36))
+BEGIN
+    SET @sp7a_Old = OldClid, @sp7a_New = NewClid;
+    DROP TEMPORARY TABLE IF EXISTS sp7a_Rows;
+    EXECUTE IMMEDIATE CONCAT('CREATE TEMPORARY TABLE sp7a_Rows AS SELECT * FROM ', TableName, ' WHERE ', ClientColumn, ' = ?')
+        USING @sp7a_Old;
+    EXECUTE IMMEDIATE CONCAT('UPDATE sp7a_Rows SET ', ClientColumn, ' = ?',
+        IF(KeyColumn IS NULL, '', CONCAT(', ', KeyColumn, ' = UUID()'))) USING @sp7a_New;
+    EXECUTE IMMEDIATE CONCAT('INSERT INTO ', TableName, ' SELECT * FROM sp7a_Rows');
+    DROP TEMPORARY TABLE sp7a_Rows;
+END //
+-- The new client: a copy of the old one's client and contact rows, in the group given (the old
+-- one's when none is) with the record type given. No row when there is no old client.
+CREATE PROCEDURE sp_CreateClient(OldClid VARCHAR(255), UserGroup_CLID VARCHAR(255), RecordType_ID INT)
+BEGIN
+    DECLARE NewCLID CHAR(36) DEFAULT UUID();
+    CALL sp7a_CopyRows('T_Client', 'CLID', NULL, OldClid, NewCLID);
+    UPDATE T_Client c SET c.UserGroup_CLID = COALESCE(NULLIF(UserGroup_CLID, ''), c.UserGroup_CLID), c.RecordType_ID = RecordType_ID
+    WHERE c.CLID = NewCLID;
+    CALL sp7a_CopyRows('T_Contact', 'CLID', NULL, OldClid, NewCLID);
+    CALL sp7a_CopyRows('T_CO', 'CLID', NULL, OldClid, NewCLID);
+    SELECT CLID AS NewCLID FROM T_Client WHERE CLID = NewCLID;
+END //
+-- The client's details: employment, addresses, phones, bank accounts, defaults and assumptions
+-- (FNA or not, the same data).
+CREATE PROCEDURE sp_DuplicateClientData(OldClid VARCHAR(255), NewClid VARCHAR(255), FNA BOOLEAN)
+BEGIN
+    CALL sp7a_CopyRows('T_ClientCo', 'CLID', NULL, OldClid, NewClid);
+    CALL sp7a_CopyRows('T_Address', 'CLID', 'Address_ID', OldClid, NewClid);
+    CALL sp7a_CopyRows('T_ClientPhone', 'CLID', 'ClientPhone_ID', OldClid, NewClid);
+    CALL sp7a_CopyRows('T_Bank', 'CLID', 'PKBank_ID', OldClid, NewClid);
+    CALL sp7a_CopyRows('T_ClientDefaults', 'CLID', NULL, OldClid, NewClid);
+    INSERT INTO T_ClientAssumptions (CLID, PlanType, AssumptionType, Value)
+    SELECT NewClid, PlanType, AssumptionType, Value FROM T_ClientAssumptions WHERE CLID = OldClid;
+END //
+-- One activity (asset) of the old client copied to the new one under the new parent given;
+-- NewParentActivityID (NewParentAssetID) is the copy's key.
+CREATE PROCEDURE sp_DuplicateActivity(NewClid VARCHAR(255), OldClid VARCHAR(255), OldActivityID VARCHAR(255),
+    NewParentID VARCHAR(255))
+BEGIN
+    DECLARE NewID CHAR(36) DEFAULT UUID();
+    DROP TEMPORARY TABLE IF EXISTS sp7a_Rows;
+    CREATE TEMPORARY TABLE sp7a_Rows AS SELECT * FROM T_Activity WHERE Activity_ID = OldActivityID AND CLID = OldClid;
+    UPDATE sp7a_Rows SET Activity_ID = NewID, CLID = NewClid, ParentActivity_ID = NewParentID;
+    INSERT INTO T_Activity SELECT * FROM sp7a_Rows;
+    DROP TEMPORARY TABLE sp7a_Rows;
+    SELECT Activity_ID AS NewParentActivityID FROM T_Activity WHERE Activity_ID = NewID;
+END //
+CREATE PROCEDURE sp_DuplicateAssetData(NewClid VARCHAR(255), OldClid VARCHAR(255), OldAssetID VARCHAR(255),
+    NewParentID VARCHAR(255))
+BEGIN
+    DECLARE NewID CHAR(36) DEFAULT UUID();
+    INSERT INTO T_Asset (Asset_ID, CLID, ParentAsset_ID, AssetType_ID, Description, Value)
+    SELECT NewID, NewClid, NewParentID, AssetType_ID, Description, Value FROM T_Asset
+    WHERE Asset_ID = OldAssetID AND CLID = OldClid;
+    SELECT Asset_ID AS NewParentAssetID FROM T_Asset WHERE Asset_ID = NewID;
+END //
+CREATE PROCEDURE sp_DuplicateTaxData(NewClid VARCHAR(255), OldClid VARCHAR(255), OldProposalID VARCHAR(255), FNA BOOLEAN)
+    INSERT INTO tblProposal (ProposalID, ClientID, Description, TaxYear, Income, Tax)
+    SELECT UUID(), NewClid, Description, TaxYear, Income, Tax FROM tblProposal
+    WHERE ProposalID = OldProposalID AND ClientID = OldClid //
+CREATE PROCEDURE cs4_InsertArchiveRelationship(CLID VARCHAR(255), ArchiveCLID VARCHAR(255), ArchiveDesc VARCHAR(50),
+    ArchiveComments VARCHAR(255), ArchiveDate DATETIME)
+    INSERT INTO T_ClientArchive (CLID, ArchiveCLID, ArchiveDesc, ArchiveComments, ArchiveDate)
+    VALUES (CLID, ArchiveCLID, ArchiveDesc, ArchiveComments, ArchiveDate) //
+
+-- S14: lead details, one row per activity.
+CREATE PROCEDURE cs4_InsertLeadDetail(ActivityID VARCHAR(255), BusUntCD VARCHAR(2), LeadTypCD VARCHAR(2), SrcCD INT,
+    PolTypCD VARCHAR(2), LeadNR INT, CollatSecurFlg VARCHAR(1), ClmAmt DOUBLE, DthDt DATETIME, SubmitDt DATETIME,
+    BenAmt1 DOUBLE, BenTypCD1 VARCHAR(5), BenAmt2 DOUBLE, BenTypCD2 VARCHAR(5), BenAmt3 DOUBLE, BenTypCD3 VARCHAR(5),
+    BenAmt4 DOUBLE, BenTypCD4 VARCHAR(5), DceasBirthDt DATETIME, DceasNM VARCHAR(25), DceasPtyNr VARCHAR(8),
+    LettCD VARCHAR(4), ContFlg VARCHAR(1), MatrtyDt DATETIME, PolNr VARCHAR(12), CampaignNM VARCHAR(50),
+    RgnCD VARCHAR(10), OrphanFlg VARCHAR(1), MthTaxFrAmt DOUBLE, AnnlTaxFrAmt DOUBLE, EvtTypCd VARCHAR(15),
+    Usual_Intermediary_DisplayName VARCHAR(255), Usual_Intermediary_Number VARCHAR(8), CVI_Val VARCHAR(50),
+    App_Date DATETIME, BenAmt5 DOUBLE, BenTypCD5 VARCHAR(5))
+BEGIN
+    INSERT INTO T_LeadDetail VALUES (ActivityID, BusUntCD, LeadTypCD, SrcCD, PolTypCD, LeadNR, CollatSecurFlg, ClmAmt,
+        DthDt, SubmitDt, BenAmt1, BenTypCD1, BenAmt2, BenTypCD2, BenAmt3, BenTypCD3, BenAmt4, BenTypCD4, DceasBirthDt,
+        DceasNM, DceasPtyNr, LettCD, ContFlg, MatrtyDt, PolNr, CampaignNM, RgnCD, OrphanFlg, MthTaxFrAmt, AnnlTaxFrAmt,
+        EvtTypCd, Usual_Intermediary_DisplayName, Usual_Intermediary_Number, CVI_Val, App_Date, BenAmt5, BenTypCD5);
+    SELECT ActivityID AS Activity_ID;
+END //
+CREATE PROCEDURE cs4_UpdateLeadDetail(ActivityID VARCHAR(255), BusUntCD VARCHAR(2), LeadTypCD VARCHAR(2), SrcCD INT,
+    PolTypCD VARCHAR(2), LeadNR INT, CollatSecurFlg VARCHAR(1), ClmAmt DOUBLE, DthDt DATETIME, SubmitDt DATETIME,
+    BenAmt1 DOUBLE, BenTypCD1 VARCHAR(5), BenAmt2 DOUBLE, BenTypCD2 VARCHAR(5), BenAmt3 DOUBLE, BenTypCD3 VARCHAR(5),
+    BenAmt4 DOUBLE, BenTypCD4 VARCHAR(5), DceasBirthDt DATETIME, DceasNM VARCHAR(25), DceasPtyNr VARCHAR(8),
+    LettCD VARCHAR(4), ContFlg VARCHAR(1), MatrtyDt DATETIME, PolNr VARCHAR(12), CampaignNM VARCHAR(50),
+    RgnCD VARCHAR(10), OrphanFlg VARCHAR(1), MthTaxFrAmt DOUBLE, AnnlTaxFrAmt DOUBLE, EvtTypCd VARCHAR(15),
+    Usual_Intermediary_DisplayName VARCHAR(255), Usual_Intermediary_Number VARCHAR(8), CVI_Val VARCHAR(50),
+    App_Date DATETIME, BenAmt5 DOUBLE, BenTypCD5 VARCHAR(5))
+    UPDATE T_LeadDetail l SET l.Bus_Unt_CD = BusUntCD, l.Lead_Typ_CD = LeadTypCD, l.SRC_CD = SrcCD,
+        l.Pol_Typ_CD = PolTypCD, l.Lead_NR = LeadNR, l.Collat_Secur_Flg = CollatSecurFlg, l.Clm_Amt = ClmAmt,
+        l.Dth_Dt = DthDt, l.Submit_Dt = SubmitDt, l.1st_Ben_Amt = BenAmt1, l.1st_Ben_Typ_CD = BenTypCD1,
+        l.2nd_Ben_Amt = BenAmt2, l.2nd_Ben_Typ_CD = BenTypCD2, l.3rd_Ben_Amt = BenAmt3, l.3rd_Ben_Typ_CD = BenTypCD3,
+        l.4th_Ben_Amt = BenAmt4, l.4th_Ben_Typ_CD = BenTypCD4, l.Dceas_Birth_Dt = DceasBirthDt, l.Dceas_NM = DceasNM,
+        l.Dceas_Pty_Nr = DceasPtyNr, l.Lett_CD = LettCD, l.Cont_Flg = ContFlg, l.Matrty_Dt = MatrtyDt, l.Pol_Nr = PolNr,
+        l.Campaign_Nm = CampaignNM, l.Rgn_CD = RgnCD, l.Orphan_Flg = OrphanFlg, l.Mth_Tax_Fr_Amt = MthTaxFrAmt,
+        l.Annl_Tax_Fr_Amt = AnnlTaxFrAmt, l.Evt_Typ_Cd = EvtTypCd,
+        l.Usual_Intermediary_DisplayName = Usual_Intermediary_DisplayName,
+        l.Usual_Intermediary_Number = Usual_Intermediary_Number, l.CVI = CVI_Val, l.APP_DT = App_Date,
+        l.FIFTH_BEN_AMT = BenAmt5, l.FIFTH_BEN_TYP_CD = BenTypCD5
+    WHERE l.Activity_ID = ActivityID //
+CREATE PROCEDURE cs4_DeleteLeadDetail(Activity_ID VARCHAR(255))
+    DELETE FROM T_LeadDetail WHERE T_LeadDetail.Activity_ID = Activity_ID //
+CREATE PROCEDURE cs4_GetLeadDetail(Activity_ID VARCHAR(255))
+    SELECT * FROM T_LeadDetail WHERE T_LeadDetail.Activity_ID = Activity_ID //
+-- A row only when the lead's activity is completed.
+CREATE PROCEDURE cs4_GetLeadCompleted(ActivityID VARCHAR(255))
+    SELECT l.Activity_ID, a.CompletedDate FROM T_LeadDetail l INNER JOIN T_Activity a ON a.Activity_ID = l.Activity_ID
+    WHERE l.Activity_ID = ActivityID AND a.CompletedDate IS NOT NULL //
+
+-- S15: activities. Blank texts come as '' (NVarChar) and are kept as NULL; the database keeps
+-- LastUpdateDate. The lists leave deleted activities out and a blank filter out.
+CREATE PROCEDURE cs4_InsertActivity(User_CLID VARCHAR(255), CLID VARCHAR(255), Supplier_CLID VARCHAR(255),
+    ParentActivity_ID VARCHAR(255), ActivityType_ID INT, Description TEXT, StartDate DATETIME, DueDate DATETIME,
+    DueTime DATETIME, ReminderDate DATETIME, ReminderTime DATETIME, CompletedDate DATETIME, LastUpdateDate DATETIME,
+    Priority TINYINT UNSIGNED, Private BOOLEAN, Deleted BOOLEAN, ForwardStatus_ID INT, fRead BOOLEAN, TotalHours DOUBLE,
+    BillingHours DOUBLE, Milleage DOUBLE, BillingInformation VARCHAR(255), Todo_ID INT, UserRate DECIMAL(19,4),
+    MileageRate DECIMAL(19,4), RemindMe BOOLEAN, CheckPoint_ID VARCHAR(255), ClientWorkflow_ID VARCHAR(255))
+BEGIN
+    DECLARE NewID CHAR(36) DEFAULT UUID();
+    INSERT INTO T_Activity VALUES (NewID, NULLIF(User_CLID, ''), NULLIF(CLID, ''), NULLIF(Supplier_CLID, ''),
+        NULLIF(ParentActivity_ID, ''), ActivityType_ID, Description, StartDate, DueDate, DueTime, ReminderDate,
+        ReminderTime, CompletedDate, NOW(), Priority, Private, Deleted, ForwardStatus_ID, fRead, TotalHours,
+        BillingHours, Milleage, BillingInformation, Todo_ID, UserRate, MileageRate, RemindMe, NULLIF(CheckPoint_ID, ''),
+        NULLIF(ClientWorkflow_ID, ''));
+    SELECT NewID AS ActivityID;
+END //
+CREATE PROCEDURE cs4_UpdateActivity(Activity_ID VARCHAR(255), User_CLID VARCHAR(255), CLID VARCHAR(255),
+    Supplier_CLID VARCHAR(255), ParentActivity_ID VARCHAR(255), ActivityType_ID INT, Description TEXT,
+    StartDate DATETIME, DueDate DATETIME, DueTime DATETIME, ReminderDate DATETIME, ReminderTime DATETIME,
+    CompletedDate DATETIME, LastUpdateDate DATETIME, Priority TINYINT UNSIGNED, Private BOOLEAN, Deleted BOOLEAN,
+    ForwardStatus_ID INT, fRead BOOLEAN, TotalHours DOUBLE, BillingHours DOUBLE, Milleage DOUBLE,
+    BillingInformation VARCHAR(255), Todo_ID INT, UserRate DECIMAL(19,4), MileageRate DECIMAL(19,4), RemindMe BOOLEAN,
+    CheckPoint_ID VARCHAR(255), ClientWorkflow_ID VARCHAR(255))
+    UPDATE T_Activity a SET a.User_Clid = NULLIF(User_CLID, ''), a.CLID = NULLIF(CLID, ''),
+        a.Supplier_CLID = NULLIF(Supplier_CLID, ''), a.ParentActivity_ID = NULLIF(ParentActivity_ID, ''),
+        a.ActivityType_ID = ActivityType_ID, a.Description = Description, a.StartDate = StartDate, a.DueDate = DueDate,
+        a.DueTime = DueTime, a.ReminderDate = ReminderDate, a.ReminderTime = ReminderTime,
+        a.CompletedDate = CompletedDate, a.LastUpdateDate = NOW(), a.Priority = Priority, a.Private = Private,
+        a.Deleted = Deleted, a.ForwardStatus_ID = ForwardStatus_ID, a.fRead = fRead, a.TotalHours = TotalHours,
+        a.BillingHours = BillingHours, a.Milleage = Milleage, a.BillingInformation = BillingInformation,
+        a.Todo_ID = Todo_ID, a.UserRate = UserRate, a.MileageRate = MileageRate, a.RemindMe = RemindMe,
+        a.CheckPoint_ID = NULLIF(CheckPoint_ID, ''), a.ClientWorkflow_ID = NULLIF(ClientWorkflow_ID, '')
+    WHERE a.Activity_ID = Activity_ID //
+CREATE PROCEDURE cs4_GetActivity(ID VARCHAR(255))
+    SELECT * FROM T_Activity WHERE Activity_ID = ID //
+CREATE PROCEDURE cs4_GetActivityByType(ID VARCHAR(255))
+    SELECT * FROM T_Activity WHERE ActivityType_ID = ID AND Deleted = 0 ORDER BY DueDate, DueTime //
+-- The user's activities, by client and supplier when given: List picks which ones (T today's
+-- outstanding, O overdue, TO both, A all outstanding, P outstanding, H completed).
+CREATE PROCEDURE sp7a_ListActivities(List VARCHAR(2), User_Clid VARCHAR(255), CLID VARCHAR(255),
+    Supplier_CLID VARCHAR(255))
+    SELECT a.* FROM T_Activity a
+    WHERE a.Deleted = 0 AND (User_Clid = '' OR a.User_Clid = User_Clid) AND (CLID = '' OR a.CLID = CLID)
+        AND (Supplier_CLID = '' OR a.Supplier_CLID = Supplier_CLID)
+        AND (a.CompletedDate IS NULL) = (List <> 'H')
+        AND CASE List WHEN 'T' THEN a.DueDate >= CURDATE() AND a.DueDate < CURDATE() + INTERVAL 1 DAY
+            WHEN 'O' THEN a.DueDate < CURDATE() WHEN 'TO' THEN a.DueDate < CURDATE() + INTERVAL 1 DAY ELSE 1 END
+    ORDER BY a.DueDate, a.DueTime //
+CREATE PROCEDURE cs4_GetTodaysActivities(User_Clid VARCHAR(255), CLID VARCHAR(255), Supplier_CLID VARCHAR(255))
+    CALL sp7a_ListActivities('T', User_Clid, CLID, Supplier_CLID) //
+CREATE PROCEDURE cs4_GetOverdueActivities(User_Clid VARCHAR(255), CLID VARCHAR(255), Supplier_CLID VARCHAR(255))
+    CALL sp7a_ListActivities('O', User_Clid, CLID, Supplier_CLID) //
+CREATE PROCEDURE cs4_GetTodaysAndOverdueActivities(User_Clid VARCHAR(255), CLID VARCHAR(255), Supplier_CLID VARCHAR(255))
+    CALL sp7a_ListActivities('TO', User_Clid, CLID, Supplier_CLID) //
+CREATE PROCEDURE cs4_GetAllOutstandingActivities(User_Clid VARCHAR(255), CLID VARCHAR(255), Supplier_CLID VARCHAR(255))
+    CALL sp7a_ListActivities('A', User_Clid, CLID, Supplier_CLID) //
+CREATE PROCEDURE cs4_GetContactsPendingActivities(User_Clid VARCHAR(255), Clid VARCHAR(255), Supplier_CLID VARCHAR(255))
+    CALL sp7a_ListActivities('P', User_Clid, Clid, Supplier_CLID) //
+CREATE PROCEDURE cs4_GetContactsHistoryOfActivities(User_Clid VARCHAR(255), CLID VARCHAR(255), Supplier_CLID VARCHAR(255))
+    CALL sp7a_ListActivities('H', User_Clid, CLID, Supplier_CLID) //
+CREATE PROCEDURE cs4_InsertActivityLink(Activity_ID VARCHAR(255), LinkTable VARCHAR(50), LinkIDField VARCHAR(1000))
+BEGIN
+    DECLARE NewID CHAR(36) DEFAULT UUID();
+    INSERT INTO T_ActivityLink VALUES (NewID, Activity_ID, LinkTable, LinkIDField);
+    SELECT NewID AS ActivityLink_ID;
+END //
+-- One link by its own key, or the links of an activity.
+CREATE PROCEDURE cs4_GetActivityLink(ID VARCHAR(255))
+    SELECT * FROM T_ActivityLink WHERE ActivityLink_ID = ID OR Activity_ID = ID //
+CREATE PROCEDURE cs4_UpdateActivityLink(ActivityLink_ID VARCHAR(255), Activity_ID VARCHAR(255), LinkTable VARCHAR(50),
+    LinkIDField VARCHAR(1000))
+    UPDATE T_ActivityLink l SET l.Activity_ID = Activity_ID, l.LinkTable = LinkTable, l.LinkIDField = LinkIDField
+    WHERE l.ActivityLink_ID = ActivityLink_ID //
+
+DELIMITER ;

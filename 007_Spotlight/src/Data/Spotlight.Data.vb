@@ -560,6 +560,10 @@ Public Class DataHelper
                 objOdbcParameter.ParameterName = lcparam.ParameterName
                 objOdbcParameter.Direction = lcparam.Direction
                 objOdbcParameter.Value = If(TypeOf lcparam.Value Is INullable AndAlso CType(lcparam.Value, INullable).IsNull, DBNull.Value, lcparam.Value)
+                ' Text given for a bit or a date is turned into that type, as SqlClient does.
+                If TypeOf objOdbcParameter.Value Is String AndAlso (lcparam.DbType = DbType.Boolean OrElse lcparam.DbType = DbType.DateTime) Then
+                    objOdbcParameter.Value = Convert.ChangeType(objOdbcParameter.Value, If(lcparam.DbType = DbType.Boolean, GetType(Boolean), GetType(DateTime)))
+                End If
                 IDBCommand.Parameters.Add(objOdbcParameter)
             Next
         ElseIf Not CommandParameters Is Nothing Then

@@ -345,10 +345,10 @@ Namespace ClientServices.Client
 
                                     ' create new dependent ( partner) clid
                                     ' add relationship
-                                    strRelatedCLID = GetNewClid(SQLFunctions.PrepareGUIDForSP(m_colRelation(intOrgCount)), m_intRecordTypeID)
+                                    strRelatedCLID = GetNewClid(CType(m_colRelation(intOrgCount), String).Trim("'"c), m_intRecordTypeID)
                                     Call CreateContactType(strNewClid, strRelatedCLID, IIf(IsNumeric(dr(3)), dr(3), 0))
 
-                                    m_strOldCLID = SQLFunctions.PrepareGUIDForSP(m_colRelation(intOrgCount))
+                                    m_strOldCLID = CType(m_colRelation(intOrgCount), String).Trim("'"c)
                                     m_strNewCLID = strRelatedCLID
 
                                     If m_strNewCLID <> "" Then
@@ -363,6 +363,7 @@ Namespace ClientServices.Client
                             End If
                         End With
                     Next intOrgCount
+                    m_strOldCLID = strOldClid : m_strNewCLID = strNewClid
                 End If
 
             Catch ex As Exception
@@ -386,7 +387,7 @@ Namespace ClientServices.Client
                             "       (Relationship_ID = " & CStr(ContactType) & "))"
 
                 ds = GetDataSet(Token, CommandType.Text, strSQL)
-                If Not ds Is Nothing Then
+                If ds Is Nothing Then
                     blnReturn = clsClient.SetRelationship(CLID, ContactType, RelatedCLID)
                 Else
                     blnReturn = True

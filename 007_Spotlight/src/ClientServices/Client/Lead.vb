@@ -547,7 +547,7 @@ Namespace ClientServices.Client
             Dim bOK As Boolean = False
             Try
                 With MyBase.SQLFunctions
-                    MyBase.InitializeIDbDataParamters(36)
+                    MyBase.InitializeIDbDataParamters(37)
 
                     Select Case MyBase.ProviderType
                         Case ProviderType.SQL

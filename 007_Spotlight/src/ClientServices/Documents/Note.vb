@@ -191,9 +191,9 @@ Namespace ClientServices.Documents
                             IDBDataParameter(1) = SQLFunctions.InitializeParameter("@NoteID", SqlDbType.VarChar, 255, NoteID)
                     End Select
                     If UseTransactions Then
-                        objDataSet = GetDataSet(CommandType.StoredProcedure, "", IDBDataParameter, "Note")
+                        objDataSet = GetDataSet(CommandType.StoredProcedure, "cs4_GetNotes", IDBDataParameter, "Note")
                     Else
-                        objDataSet = GetDataSet(Token, CommandType.StoredProcedure, "", IDBDataParameter, "Note")
+                        objDataSet = GetDataSet(Token, CommandType.StoredProcedure, "cs4_GetNotes", IDBDataParameter, "Note")
                     End If
                 End With
             Catch ex As Exception
@@ -206,6 +206,8 @@ Namespace ClientServices.Documents
 
             Try
                 With SQLFunctions
+                    m_strNoteID = .GetFieldValue(objDataRow, "DocumentPersonal_ID")
+                    m_strCLID = .GetFieldValue(objDataRow, "CLID")
                     UserID = .GetFieldValue(objDataRow, "User_ID")
                     NoteTypeID = .GetFieldValue(objDataRow, "DocType_ID")
                     Title = .GetFieldValue(objDataRow, "Description")

@@ -64,6 +64,7 @@ Namespace ClientServices.Documents
             Else
                objThing = New Note(Me.Token, Me.LogTrace, ParentKey)
             End If
+            dsList = objThing.GetNotes(ParentKey)
 
          Catch e As Exception
             Throw New Exception(e.ToString)
