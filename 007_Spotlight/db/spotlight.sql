@@ -672,41 +672,40 @@ CREATE PROCEDURE cs3_CheckIfFolderNameExists(FolderName VARCHAR(255), CLID VARCH
 CREATE PROCEDURE cs3_UpdateDocumentsFolder(FolderName VARCHAR(255), CLID VARCHAR(255))
     UPDATE T_DocumentsFolder f SET f.FolderName = FolderName WHERE f.CLID = CLID //
 
--- S13: duplicate a client for an archive. sp7a_CopyRows copies a table's rows of one client
--- (column ClientColumn) to another, giving each copy a new key (KeyColumn) unless KeyColumn is NULL.
-CREATE PROCEDURE sp7a_CopyRows(TableName VARCHAR(64), ClientColumn VARCHAR(64), KeyColumn VARCHAR(64),
-    OldClid CHAR(36), NewClid CHAR(36))
+-- S13: duplicate a client for an archive. sp_CopyClientRows copies a table's rows of one client
+-- to another, giving each copy a new key (KeyColumn) unless KeyColumn is NULL.
+CREATE PROCEDURE sp_CopyClientRows(TableName VARCHAR(64), KeyColumn VARCHAR(64), OldClid CHAR(36), NewClid CHAR(36))
 BEGIN
-    SET @sp7a_Old = OldClid, @sp7a_New = NewClid;
-    DROP TEMPORARY TABLE IF EXISTS sp7a_Rows;
-    EXECUTE IMMEDIATE CONCAT('CREATE TEMPORARY TABLE sp7a_Rows AS SELECT * FROM ', TableName, ' WHERE ', ClientColumn, ' = ?')
-        USING @sp7a_Old;
-    EXECUTE IMMEDIATE CONCAT('UPDATE sp7a_Rows SET ', ClientColumn, ' = ?',
-        IF(KeyColumn IS NULL, '', CONCAT(', ', KeyColumn, ' = UUID()'))) USING @sp7a_New;
-    EXECUTE IMMEDIATE CONCAT('INSERT INTO ', TableName, ' SELECT * FROM sp7a_Rows');
-    DROP TEMPORARY TABLE sp7a_Rows;
+    SET @CopyOldClid = OldClid, @CopyNewClid = NewClid;
+    DROP TEMPORARY TABLE IF EXISTS CopiedRows;
+    EXECUTE IMMEDIATE CONCAT('CREATE TEMPORARY TABLE CopiedRows AS SELECT * FROM ', TableName, ' WHERE CLID = ?')
+        USING @CopyOldClid;
+    EXECUTE IMMEDIATE CONCAT('UPDATE CopiedRows SET CLID = ?',
+        IF(KeyColumn IS NULL, '', CONCAT(', ', KeyColumn, ' = UUID()'))) USING @CopyNewClid;
+    EXECUTE IMMEDIATE CONCAT('INSERT INTO ', TableName, ' SELECT * FROM CopiedRows');
+    DROP TEMPORARY TABLE CopiedRows;
 END //
 -- The new client: a copy of the old one's client and contact rows, in the group given (the old
 -- one's when none is) with the record type given. No row when there is no old client.
 CREATE PROCEDURE sp_CreateClient(OldClid VARCHAR(255), UserGroup_CLID VARCHAR(255), RecordType_ID INT)
 BEGIN
     DECLARE NewCLID CHAR(36) DEFAULT UUID();
-    CALL sp7a_CopyRows('T_Client', 'CLID', NULL, OldClid, NewCLID);
-    UPDATE T_Client c SET c.UserGroup_CLID = COALESCE(NULLIF(UserGroup_CLID, ''), c.UserGroup_CLID), c.RecordType_ID = RecordType_ID
-    WHERE c.CLID = NewCLID;
-    CALL sp7a_CopyRows('T_Contact', 'CLID', NULL, OldClid, NewCLID);
-    CALL sp7a_CopyRows('T_CO', 'CLID', NULL, OldClid, NewCLID);
+    CALL sp_CopyClientRows('T_Client', NULL, OldClid, NewCLID);
+    UPDATE T_Client c SET c.UserGroup_CLID = COALESCE(NULLIF(UserGroup_CLID, ''), c.UserGroup_CLID),
+        c.RecordType_ID = RecordType_ID WHERE c.CLID = NewCLID;
+    CALL sp_CopyClientRows('T_Contact', NULL, OldClid, NewCLID);
+    CALL sp_CopyClientRows('T_CO', NULL, OldClid, NewCLID);
     SELECT CLID AS NewCLID FROM T_Client WHERE CLID = NewCLID;
 END //
--- The client's details: employment, addresses, phones, bank accounts, defaults and assumptions
--- (FNA or not, the same data).
+-- The client's details: employment, addresses, phones, bank accounts, defaults and assumptions.
+-- The FNA flag (always 0 from DuplicateClient) changes nothing here or in the tax copy.
 CREATE PROCEDURE sp_DuplicateClientData(OldClid VARCHAR(255), NewClid VARCHAR(255), FNA BOOLEAN)
 BEGIN
-    CALL sp7a_CopyRows('T_ClientCo', 'CLID', NULL, OldClid, NewClid);
-    CALL sp7a_CopyRows('T_Address', 'CLID', 'Address_ID', OldClid, NewClid);
-    CALL sp7a_CopyRows('T_ClientPhone', 'CLID', 'ClientPhone_ID', OldClid, NewClid);
-    CALL sp7a_CopyRows('T_Bank', 'CLID', 'PKBank_ID', OldClid, NewClid);
-    CALL sp7a_CopyRows('T_ClientDefaults', 'CLID', NULL, OldClid, NewClid);
+    CALL sp_CopyClientRows('T_ClientCo', NULL, OldClid, NewClid);
+    CALL sp_CopyClientRows('T_Address', 'Address_ID', OldClid, NewClid);
+    CALL sp_CopyClientRows('T_ClientPhone', 'ClientPhone_ID', OldClid, NewClid);
+    CALL sp_CopyClientRows('T_Bank', 'PKBank_ID', OldClid, NewClid);
+    CALL sp_CopyClientRows('T_ClientDefaults', NULL, OldClid, NewClid);
     INSERT INTO T_ClientAssumptions (CLID, PlanType, AssumptionType, Value)
     SELECT NewClid, PlanType, AssumptionType, Value FROM T_ClientAssumptions WHERE CLID = OldClid;
 END //
@@ -716,11 +715,11 @@ CREATE PROCEDURE sp_DuplicateActivity(NewClid VARCHAR(255), OldClid VARCHAR(255)
     NewParentID VARCHAR(255))
 BEGIN
     DECLARE NewID CHAR(36) DEFAULT UUID();
-    DROP TEMPORARY TABLE IF EXISTS sp7a_Rows;
-    CREATE TEMPORARY TABLE sp7a_Rows AS SELECT * FROM T_Activity WHERE Activity_ID = OldActivityID AND CLID = OldClid;
-    UPDATE sp7a_Rows SET Activity_ID = NewID, CLID = NewClid, ParentActivity_ID = NewParentID;
-    INSERT INTO T_Activity SELECT * FROM sp7a_Rows;
-    DROP TEMPORARY TABLE sp7a_Rows;
+    DROP TEMPORARY TABLE IF EXISTS CopiedRows;
+    CREATE TEMPORARY TABLE CopiedRows AS SELECT * FROM T_Activity WHERE Activity_ID = OldActivityID AND CLID = OldClid;
+    UPDATE CopiedRows SET Activity_ID = NewID, CLID = NewClid, ParentActivity_ID = NewParentID;
+    INSERT INTO T_Activity SELECT * FROM CopiedRows;
+    DROP TEMPORARY TABLE CopiedRows;
     SELECT Activity_ID AS NewParentActivityID FROM T_Activity WHERE Activity_ID = NewID;
 END //
 CREATE PROCEDURE sp_DuplicateAssetData(NewClid VARCHAR(255), OldClid VARCHAR(255), OldAssetID VARCHAR(255),
@@ -826,7 +825,7 @@ CREATE PROCEDURE cs4_GetActivityByType(ID VARCHAR(255))
     SELECT * FROM T_Activity WHERE ActivityType_ID = ID AND Deleted = 0 ORDER BY DueDate, DueTime //
 -- The user's activities, by client and supplier when given: List picks which ones (T today's
 -- outstanding, O overdue, TO both, A all outstanding, P outstanding, H completed).
-CREATE PROCEDURE sp7a_ListActivities(List VARCHAR(2), User_Clid VARCHAR(255), CLID VARCHAR(255),
+CREATE PROCEDURE sp_ListActivities(List VARCHAR(2), User_Clid VARCHAR(255), CLID VARCHAR(255),
     Supplier_CLID VARCHAR(255))
     SELECT a.* FROM T_Activity a
     WHERE a.Deleted = 0 AND (User_Clid = '' OR a.User_Clid = User_Clid) AND (CLID = '' OR a.CLID = CLID)
@@ -836,17 +835,17 @@ CREATE PROCEDURE sp7a_ListActivities(List VARCHAR(2), User_Clid VARCHAR(255), CL
             WHEN 'O' THEN a.DueDate < CURDATE() WHEN 'TO' THEN a.DueDate < CURDATE() + INTERVAL 1 DAY ELSE 1 END
     ORDER BY a.DueDate, a.DueTime //
 CREATE PROCEDURE cs4_GetTodaysActivities(User_Clid VARCHAR(255), CLID VARCHAR(255), Supplier_CLID VARCHAR(255))
-    CALL sp7a_ListActivities('T', User_Clid, CLID, Supplier_CLID) //
+    CALL sp_ListActivities('T', User_Clid, CLID, Supplier_CLID) //
 CREATE PROCEDURE cs4_GetOverdueActivities(User_Clid VARCHAR(255), CLID VARCHAR(255), Supplier_CLID VARCHAR(255))
-    CALL sp7a_ListActivities('O', User_Clid, CLID, Supplier_CLID) //
+    CALL sp_ListActivities('O', User_Clid, CLID, Supplier_CLID) //
 CREATE PROCEDURE cs4_GetTodaysAndOverdueActivities(User_Clid VARCHAR(255), CLID VARCHAR(255), Supplier_CLID VARCHAR(255))
-    CALL sp7a_ListActivities('TO', User_Clid, CLID, Supplier_CLID) //
+    CALL sp_ListActivities('TO', User_Clid, CLID, Supplier_CLID) //
 CREATE PROCEDURE cs4_GetAllOutstandingActivities(User_Clid VARCHAR(255), CLID VARCHAR(255), Supplier_CLID VARCHAR(255))
-    CALL sp7a_ListActivities('A', User_Clid, CLID, Supplier_CLID) //
+    CALL sp_ListActivities('A', User_Clid, CLID, Supplier_CLID) //
 CREATE PROCEDURE cs4_GetContactsPendingActivities(User_Clid VARCHAR(255), Clid VARCHAR(255), Supplier_CLID VARCHAR(255))
-    CALL sp7a_ListActivities('P', User_Clid, Clid, Supplier_CLID) //
+    CALL sp_ListActivities('P', User_Clid, Clid, Supplier_CLID) //
 CREATE PROCEDURE cs4_GetContactsHistoryOfActivities(User_Clid VARCHAR(255), CLID VARCHAR(255), Supplier_CLID VARCHAR(255))
-    CALL sp7a_ListActivities('H', User_Clid, CLID, Supplier_CLID) //
+    CALL sp_ListActivities('H', User_Clid, CLID, Supplier_CLID) //
 CREATE PROCEDURE cs4_InsertActivityLink(Activity_ID VARCHAR(255), LinkTable VARCHAR(50), LinkIDField VARCHAR(1000))
 BEGIN
     DECLARE NewID CHAR(36) DEFAULT UUID();
