@@ -622,6 +622,9 @@ Public Class DataHelper
             Catch ex As Exception
                 Throw New System.Exception(ex.ToString)
             Finally
+                ' Disposed here, on this thread: an ODBC statement left to the finalizer is freed on
+                ' another thread while its connection may be busy, which breaks the connection.
+                objIDBCommand.Dispose()
                 objIDBCommand = Nothing
             End Try
 
@@ -698,6 +701,7 @@ Public Class DataHelper
             Catch ex As Exception
                 Throw New System.Exception(ex.ToString)
             Finally
+                objIDBCommand.Dispose()
                 objIDBCommand = Nothing
             End Try
 
@@ -758,6 +762,7 @@ Public Class DataHelper
         Catch ex As Exception
             Throw New System.Exception(ex.ToString)
         Finally
+            If Not objIDbCommand Is Nothing Then objIDbCommand.Dispose()
             objDbDataAdapter = Nothing
         End Try
 
@@ -802,6 +807,7 @@ Public Class DataHelper
         Catch ex As Exception
             Throw New System.Exception(ex.ToString)
         Finally
+            If Not objIDbCommand Is Nothing Then objIDbCommand.Dispose()
             objDbDataAdapter = Nothing
         End Try
 
