@@ -403,6 +403,20 @@ namespace IxneTro.AspNet
             }
             return m_Page.RemotePort;
         }
+        public override string GetRemoteName() {
+            string s = m_Page.RemoteName == "" ? m_Page.RemoteAddress : m_Page.RemoteName;
+            if (m_Page.Logging) {
+                m_Page.Log("Remote name: " + s);
+            }
+            return s;
+        }
+        public override bool IsSecure() {
+            bool b = m_Page.Protocol.ToLower() == "https";
+            if (m_Page.Logging) {
+                m_Page.Log("Is secure: " + b.ToString());
+            }
+            return b;
+        }
         public override string GetLocalAddress() {
             if (m_Page.Logging) {
                 m_Page.Log("Local address: " + m_Site.LocalAddress);

@@ -109,5 +109,22 @@ namespace IxneTro.AspNet.Tests
             Assert.Equal("Host: h", request.GetServerVariable("ALL_RAW"));
             Assert.Null(request.GetServerVariable("all_raw"));
         }
+
+        [Fact]
+        public void ProtocolAndRemoteNameReachTheRequest()
+        {
+            Site site = new Site();
+            Page page = new Page();
+            page.Site = site;
+            page.RemoteAddress = "10.1.2.3";
+            AspNetRequest request = new AspNetRequest(site, page);
+
+            Assert.False(request.IsSecure());
+            Assert.Equal("10.1.2.3", request.GetRemoteName());
+            page.Protocol = "HTTPS";
+            page.RemoteName = "client.example";
+            Assert.True(request.IsSecure());
+            Assert.Equal("client.example", request.GetRemoteName());
+        }
     }
 }

@@ -6,9 +6,8 @@ using System.Runtime.InteropServices;
 namespace IxneTro.Data
 {
     /// <summary>
-    /// Wraps a System.Data constraint for COM callers. Only the name-based constructors of the
-    /// unique and foreign-key subclasses set ConstraintType; wrapping an existing constraint leaves
-    /// it ctUnknown.
+    /// Wraps a System.Data constraint for COM callers. The unique and foreign-key subclasses set
+    /// ConstraintType; any other constraint stays ctUnknown.
     /// </summary>
     [Guid("6CEDCD4C-E1CD-42DD-BF5A-B3BDCF6B857D")]
     public class ConstraintProxy : MarshalByRefObject, IConstraintProxy

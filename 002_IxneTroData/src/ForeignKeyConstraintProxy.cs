@@ -8,7 +8,7 @@ namespace IxneTro.Data
     [Guid("1DF00DC5-3AB3-4D28-A2CA-88A47CC2F096")]
     public class ForeignKeyConstraintProxy : ConstraintProxy, IConstraintProxy, IForeignKeyConstraintProxy
     {
-        internal ForeignKeyConstraintProxy(ForeignKeyConstraint cons) : base(cons) { }
+        internal ForeignKeyConstraintProxy(ForeignKeyConstraint cons) : base(cons) { m_ConstraintType = IxneTro.Data.ConstraintType.ctForeignKey; }
         /// <summary>
         /// Column lists are semicolon-separated. For example, "OrderId;LineNo" gives two columns,
         /// and parent and child columns pair up by position. Empty entries are kept, so "A;" yields

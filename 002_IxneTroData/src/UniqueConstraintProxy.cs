@@ -8,7 +8,7 @@ namespace IxneTro.Data
     [Guid("E3FE990E-CCBF-4C23-91EA-16D698128080")]
     public class UniqueConstraintProxy : ConstraintProxy, IConstraintProxy, IUniqueConstraintProxy
     {
-        internal UniqueConstraintProxy(UniqueConstraint cons) : base(cons) { }
+        internal UniqueConstraintProxy(UniqueConstraint cons) : base(cons) { m_ConstraintType = IxneTro.Data.ConstraintType.ctUnique; }
         /// <summary>
         /// Columns are a semicolon-separated list; for example, "Code;Region" makes a two-column
         /// key. isPrimaryKey makes it the table's primary key once it is added.

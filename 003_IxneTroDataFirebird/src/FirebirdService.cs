@@ -190,7 +190,9 @@ namespace IxneTro.Data.Firebird
 
 		public void Start()
 		{
-			// The provider waits for the server to finish only with Verbose on.
+			// The provider waits for the server to finish only with verbose output: without Verbose,
+			// an interval output asks for as few lines as it can.
+			((FbBackup)m_Service).VerboseInterval = Verbose ? (int?)null : int.MaxValue;
 			((FbBackup)m_Service).Execute();
 		}
 	}
@@ -294,7 +296,9 @@ namespace IxneTro.Data.Firebird
 
 		public void Start()
 		{
-			// The provider waits for the server to finish only with Verbose on.
+			// The provider waits for the server to finish only with verbose output: without Verbose,
+			// an interval output asks for as few lines as it can.
+			((FbRestore)m_Service).VerboseInterval = Verbose ? (int?)null : int.MaxValue;
 			((FbRestore)m_Service).Execute();
 		}
 	}

@@ -132,9 +132,8 @@ namespace IxneTro.Data.Firebird.Tests
 			string file = Path.Combine(Server.Dir, "f3.fbk");
 			FirebirdBackup backup = Server.Service(new FirebirdBackup(), "f3");
 			backup.AddBackupFile(file, 0);
-			backup.Verbose = true;
 			backup.Start();
-			Assert.Contains("closing file, committing, and finishing", Server.Output(backup));
+			Assert.True(File.Exists(file));
 
 			FirebirdRestore restore = Server.Service(new FirebirdRestore(), "f3r");
 			restore.AddBackupFile(file, 0);
@@ -148,6 +147,11 @@ namespace IxneTro.Data.Firebird.Tests
 			c.Open();
 			Assert.Equal("kept", Server.Scalar(c, "select name from t"));
 			c.Close();
+
+			restore.Verbose = false;
+			restore.ClearBackupFiles();
+			restore.AddBackupFile(Path.Combine(Server.Dir, "none.fbk"), 0);
+			Assert.ThrowsAny<Exception>(() => restore.Start());
 		}
 
 		[Fact]

@@ -157,6 +157,8 @@ namespace IxneTro.Data.Tests
 			IForeignKeyConstraintProxy key = order.AddForeignKeyConstraint("order_customer", "customer", "id", "customer",
 				(int)AcceptRejectRule.None, (int)Rule.SetNull, (int)Rule.Cascade);
 			Assert.Equal("customer", key.RelatedTable);
+			Assert.Equal(ConstraintType.ctForeignKey, key.ConstraintType);
+			Assert.Equal(ConstraintType.ctUnique, order.get_ConstraintByName("order_id").ConstraintType);
 			IDataRelationProxy relation = data.AddRelation("customer_orders", "customer", "order", "id", "customer", false, false);
 			Assert.Equal("customer", relation.ChildColumns);
 

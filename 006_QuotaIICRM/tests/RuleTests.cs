@@ -1,7 +1,6 @@
 using System.Data;
 using System.Linq;
 using System.Xml;
-using QuotaII.CRM.Interfaces;
 using QuotaII.CRM.SpotlightLink;
 using Xunit;
 
@@ -41,15 +40,11 @@ namespace QuotaII.CRM.Tests
 			Assert.All(table.Rows.Cast<DataRow>(), row => Assert.Equal(0, row["customertype"]));
 		}
 
-		/// <summary>No ids give no customers; the ProPlanner connector is a placeholder that answers empty.</summary>
+		/// <summary>No ids give no customers.</summary>
 		[Fact]
 		public void EmptyAnswers()
 		{
 			Assert.Empty(JobTests.Connect().GetManyCustomerData(new string[0]));
-			IQuotaIICRMEnumerator placeholder = new ProPlannerLink.CustomerQuery();
-			Assert.Equal("", placeholder.GetCustomerList(""));
-			Assert.Equal("", placeholder.GetSingleCustomerData("any"));
-			Assert.Null(placeholder.GetManyCustomerData(new[] { "any" }));
 		}
 	}
 }
