@@ -288,6 +288,18 @@ CREATE PROCEDURE cs4_GetSpecifiedClients(RecordTypes VARCHAR(255), Include BOOLE
         AND (DisplayName IS NULL OR c.DisplayName LIKE CONCAT('%', DisplayName, '%'))
         AND (RefNumber IS NULL OR c.RefNum LIKE RefNumber) AND (ClientCode IS NULL OR c.ClientCode LIKE ClientCode)
     ORDER BY c.Name //
+-- Navigation (Client.HierarchyClients): the clients of a user group and of the groups below it,
+-- with the columns of Client.GetClients.
+CREATE PROCEDURE cs4_ClientFilter(prmUserGroup_CLID VARCHAR(50))
+    WITH RECURSIVE g (UserGroup_CLID) AS (SELECT prmUserGroup_CLID
+        UNION SELECT u.UserGroup_CLID FROM T_UsersGroups u INNER JOIN g ON u.Parent_CLID = g.UserGroup_CLID)
+    SELECT c.Name, c.DisplayName, c.RefNum AS ReferenceNumber, c.RecordType_ID AS RecordType,
+        c.ClientType_ID AS ClientType, t.F0 AS ClientTypeDesc, c.fCompany, c.fDelete, c.fPrimaryRecord,
+        c.ClientCode, c.fCommRecipient, c.UserGroup_CLID, c.ClientCurrency, c.WebEnabled, c.CLID, c.Rem_CLID, u.IsUser
+    FROM T_Client c LEFT JOIN TL_ClientType t ON c.ClientType_ID = t.ClientType_ID
+        LEFT JOIN T_UsersGroups u ON c.CLID = u.UserGroup_CLID
+    WHERE c.fDelete <> 1 AND NOT c.RecordType_ID IN (7, 15, 16) AND c.UserGroup_CLID IN (SELECT UserGroup_CLID FROM g)
+    ORDER BY c.Name //
 CREATE PROCEDURE cs4_SearchIndividual(UserGroupCLID VARCHAR(255), FirstName VARCHAR(255), Surname VARCHAR(255),
     DOBStart DATETIME, DOBEnd DATETIME)
     SELECT c.*, k.First1, k.Initials, k.DOB FROM T_Client c INNER JOIN T_Contact k ON c.CLID = k.CLID
@@ -311,7 +323,7 @@ CREATE PROCEDURE cs4_InsertIndividual(CLID VARCHAR(50), Surname VARCHAR(50), Ini
     First2 VARCHAR(25), First3 VARCHAR(25), MaidenName VARCHAR(30), ReferenceNumber VARCHAR(50), ClientCode VARCHAR(50),
     CommRecipient BOOLEAN, ClientCurrency VARCHAR(3), IDDocumentNumber VARCHAR(20), ReportName VARCHAR(50),
     Salutation VARCHAR(100), SmokerType INT, SmokerDateStopped DATETIME, TobaccoType_ID INT, TobaccoCount INT,
-    LastContact DATETIME, NextContact DATETIME, ReviewDate DATETIME, ReasonContact VARCHAR(16), ReasonReview VARCHAR(16),
+    LastContact DATETIME, NextContact DATETIME, ReviewDate DATETIME, ReasonContact TEXT, ReasonReview TEXT,
     LastUpdateDate DATETIME, Nationality INT, Religion INT, LeadSource_ID INT, Race_ID INT, TelephoneBanking BOOLEAN,
     InternetBanking BOOLEAN, OffshoreBanking BOOLEAN, Rem_CLID VARCHAR(20), VerHmAffIDErr DATETIME)
 BEGIN
@@ -336,7 +348,7 @@ CREATE PROCEDURE cs4_UpdateIndividual(CLID VARCHAR(255), Surname VARCHAR(50), In
     First3 VARCHAR(25), MaidenName VARCHAR(30), ReferenceNumber VARCHAR(50), ClientCode VARCHAR(50), CommRecipient BOOLEAN,
     ClientCurrency VARCHAR(3), IDDocumentNumber VARCHAR(20), ReportName VARCHAR(50), Salutation VARCHAR(100),
     SmokerType INT, SmokerDateStopped DATETIME, TobaccoType_ID INT, TobaccoCount INT, LastContact DATETIME,
-    NextContact DATETIME, ReviewDate DATETIME, ReasonContact VARCHAR(16), ReasonReview VARCHAR(16), LastUpdateDate DATETIME,
+    NextContact DATETIME, ReviewDate DATETIME, ReasonContact TEXT, ReasonReview TEXT, LastUpdateDate DATETIME,
     Nationality INT, Religion INT, LeadSource_ID INT, Race_ID INT, TelephoneBanking BOOLEAN, InternetBanking BOOLEAN,
     OffshoreBanking BOOLEAN, Rem_CLID VARCHAR(20), VerHmAffIDErr DATETIME)
     UPDATE T_Client c INNER JOIN T_Contact k ON c.CLID = k.CLID

@@ -14,7 +14,7 @@ Public Class ClientTests
         Dim strToken As String = Login()
         Dim strSurname As String = Nothing
         Dim strCLID As String = NewIndividual(strToken, "Ann", strSurname)
-        Dim strCompany As String = New Company(strToken, False).CreateCompany2("Acme " & strSurname, 1, GroupCLID)
+        Dim strCompany As String = New Company(strToken, False).CreateCompany2("Acme " & strSurname, 1, GroupCLID, EstablishedDate:=#3/1/2001#)
         Dim objClient As New Client(strToken, False)
         Dim objFound As DataSet = objClient.GetClients(DisplayName:=strSurname)
         Assert.Equal(2, objFound.Tables("Clients").Rows.Count)
@@ -25,6 +25,14 @@ Public Class ClientTests
         Assert.Contains(strCLID, New Individual(strToken, False).SearchIndividual(GroupCLID, "An", strSurname, #1/1/1980#, #12/31/1980#))
         Assert.Contains("<Error>", New Individual(strToken, False).SearchIndividual(GroupCLID, "An", strSurname, #1/1/1990#, #12/31/1990#))
         Assert.Contains(strCompany, New Company(strToken, False).SearchCompany(GroupCLID, "Acme " & strSurname))
+        ' Date filters match at midnight.
+        Assert.Equal(strCLID, New Individual(strToken, False).GetIndividual(GroupCLID, Surname:=strSurname, DateOfBirth:=#5/4/1980#).Tables(0).Rows(0)("ID"))
+        Assert.Equal(strCompany, New Company(strToken, False).GetCompany(GroupCLID, CompanyName:="Acme " & strSurname, EstablishedDate:=#3/1/2001#).Tables(0).Rows(0)("ID"))
+        ' Navigation: the clients of a group and of the groups below it.
+        Dim strOwn As String = New Company(strToken, False).CreateCompany2("Own " & strSurname, 1, UserCLID)
+        Dim Tree = Function(strGroup As String) objClient.HierarchyClients(strGroup).Tables("ClientHierachy").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("CLID"))).ToList()
+        Assert.Subset(New HashSet(Of String)(Tree(GroupCLID)), New HashSet(Of String)({strCLID, strCompany, strOwn}))
+        Assert.Equal({strOwn}, Tree(UserCLID).Intersect({strCLID, strCompany, strOwn}))
     End Sub
 
     <Fact> Public Sub S4_MaintainAnIndividual()
@@ -38,10 +46,10 @@ Public Class ClientTests
         Assert.Equal({"Bea Jones", "Teacher", "Diving"}, {objLoaded.DisplayName, objLoaded.Occupation, objLoaded.Avocation1})
         Assert.Equal(#5/4/1980#, objLoaded.DateOfBirth)
         Assert.True(objLoaded.IsMarried)
-        objLoaded.Surname = "Brown" : objLoaded.Occupation = "Principal"
+        objLoaded.Surname = "Brown" : objLoaded.Occupation = "Principal" : objLoaded.ReasonContact = "Wants a review of her cover"
         Assert.True(objLoaded.Update())
         Assert.True(objPerson.Refresh(GroupCLID, objPerson.CLID))
-        Assert.Equal({"Bea Brown", "Principal", 3L}, {objPerson.DisplayName, objPerson.Occupation, objPerson.TitleID})
+        Assert.Equal({"Bea Brown", "Principal", 3L, "Wants a review of her cover"}, {objPerson.DisplayName, objPerson.Occupation, objPerson.TitleID, objPerson.ReasonContact})
         Assert.True(objPerson.DeleteClient(objPerson.CLID))
         Assert.False(objLoaded.Refresh(GroupCLID, objPerson.CLID))
     End Sub

@@ -58,6 +58,11 @@ Public Class DocumentTests
         Assert.True(objNotes.Update())
         Assert.True(objNote.Refresh(strCLID, strSecond))
         Assert.Equal({"Met at home", 2L}, {objNote.Notes, objNote.NoteTypeID})
+        Dim objNew As Note = objNotes.CreateBank()
+        objNew.NoteTypeID = 1 : objNew.Title = "Letter" : objNew.Notes = "Sent the forms" : objNew.NoteDate = #3/9/2024# : objNew.UserID = UserCLID
+        Assert.True(objNotes.Update())
+        Assert.True(objNote.Refresh(strCLID, objNew.NoteID))
+        Assert.Equal({"Letter", "Sent the forms"}, {objNote.Title, objNote.Notes})
         Assert.True(objNote.DeleteNote(strFirst))
         Assert.False(objNote.Refresh(strCLID, strFirst))
     End Sub
@@ -93,6 +98,13 @@ Public Class DocumentTests
         Assert.True(objOther.Refresh())
         Assert.Equal("Shared " & strSurname, objOther.FolderName)
         Assert.True(File.Exists(Path.Combine(strBase, "Shared " & strSurname, "Spotlight.ini")))
+        ' A client without a date of birth: the name alone, up to date.
+        Dim strNoDOB As String = ""
+        Assert.True(New Individual(strToken, False).CreateIndividual(strNoDOB, strSurname, 1, "", First1:="Cy"))
+        Dim objPlain As New DocumentsFolder(strToken, False, strNoDOB)
+        Assert.True(objPlain.CreateDocumentsFolder("", strNoDOB))
+        Assert.True(Directory.Exists(Path.Combine(strBase, "Cy " & strSurname)))
+        Assert.Equal(0, objPlain.CheckIfFolderNameOutdated(strNoDOB, GroupCLID))
     End Sub
 
     <Fact> Public Sub S13_DuplicateFNAForArchive()

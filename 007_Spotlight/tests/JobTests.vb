@@ -146,6 +146,7 @@ Public Class JobTests
         Dim strRijndael As String = CryptUtilities.EncryptString(Text, "secret", "vector")
         Assert.Matches("^[0-9A-F]{64}$", strRijndael)
         Assert.Equal(Text, CryptUtilities.DecryptString(strRijndael, "secret", "vector"))
+        Assert.Equal("Zo" & ChrW(&HEB), CryptUtilities.DecryptString(CryptUtilities.EncryptString("Zo" & ChrW(&HEB), "secret", "vector"), "secret", "vector"))
     End Sub
 
     <Fact>

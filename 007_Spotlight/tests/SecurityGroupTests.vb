@@ -89,6 +89,10 @@ Public Class SecurityRules
         Assert.False(objGroup.AddRights(strToken, Guid.NewGuid.ToString, 0))
         Assert.Equal(0, objGroup.GetRights(strToken))
         Assert.True(objGroup.Update(strToken))
+        objGroup.GroupDescription = "Administrators"
+        Assert.False(objGroup.Update(strToken))
+        Assert.True(objGroup.Refresh(strToken, objGroup.SecGroupID))
+        Assert.Equal("Tellers", objGroup.GroupDescription)
         Assert.False(New SecurityGroup(strToken, False).Refresh(strToken, Guid.NewGuid.ToString))
         Assert.False(New SecurityComponent(strToken, False).Refresh(strToken, NameKey:="NoSuchComponent"))
         Assert.False(New SecurityComponent(strToken, False).Refresh(strToken))

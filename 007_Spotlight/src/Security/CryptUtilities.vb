@@ -276,16 +276,8 @@ Public NotInheritable Class CryptUtilities
       CryptoTransform.Write(UnencryptedArray, 0, UnencryptedArray.Length)
       CryptoTransform.FlushFinalBlock()
 
-      Dim SBuilder As New StringBuilder()
-
-      Dim BytesArr() As Byte = MemStream.ToArray()
-      Dim K As Integer
-
-      For K = 0 To UBound(BytesArr)
-        SBuilder.Append(Chr(BytesArr(K)))
-      Next K
-
-      Return SBuilder.ToString()
+      ' EncryptString encoded the text as UTF-8.
+      Return Encoding.UTF8.GetString(MemStream.ToArray())
 
     Catch SystemException As System.Exception
       Throw New System.Exception(SystemException.ToString)

@@ -262,6 +262,7 @@ Public Class SecurityGroup
                 ds = Me.GetDataSet(Token, CommandType.Text, strSQL, IDBDataParameter, "")
                 If Not (ds Is Nothing) Then
                     bReturn = False
+                    Return bReturn
                 End If
                 strSQL = "UPDATE SEC_GROUP SET SECGROUPDESC = @GroupDescription WHERE SECGROUPID = @SecGroupID "
                 Me.InitializeIDbDataParamters(2)

@@ -113,9 +113,9 @@ Namespace ClientServices.Documents
                     If SQLFunctions.HasData(objDataSet, 0) Then
                         'if an individual then add the date of birth. Where there is no date of birth then ignore it and only use the client name
                         If CDbl(SQLFunctions.GetFieldValue(objDataSet, "RecordType_ID").ToString()) = RECORDTYPE_CLIENT Then
-                            ' These two texts are treated as a missing date of birth, and the
+                            ' These two dates are treated as a missing date of birth, and the
                             ' folder is then named after the display name alone.
-                            If ((SQLFunctions.GetFieldValue(objDataSet, "DOB").ToString() <> "12:00 PM") And (SQLFunctions.GetFieldValue(objDataSet, "DOB").ToString() <> "12:00:00 AM")) Then
+                            If ((CDate(SQLFunctions.GetFieldValue(objDataSet, "DOB")) <> CDate("12:00 PM")) And (CDate(SQLFunctions.GetFieldValue(objDataSet, "DOB")) <> CDate("12:00:00 AM"))) Then
                                 m_strFolderName = SQLFunctions.GetFieldValue(objDataSet, "DisplayName").ToString() + " (" + FormatDateCharacters(CDate(SQLFunctions.GetFieldValue(objDataSet, "DOB"))) + ")"
                             Else
                                 m_strFolderName = SQLFunctions.GetFieldValue(objDataSet, "DisplayName").ToString()

@@ -214,6 +214,7 @@ Namespace ClientServices.Documents
                     Notes = .GetFieldValue(objDataRow, "Content")
                     NoteDate = .GetFieldValue(objDataRow, "dtCreate")
                     IsDirty = False
+                    ClassMode = Data.ClassMode.Edit
 
                     blnRetVal = True
                 End With
@@ -247,10 +248,16 @@ Namespace ClientServices.Documents
             Try
 
                 If IsDirty Then
-                    If UpdateNote(CLID, NoteID, CInt(NoteTypeID), Title, Notes, NoteDate, UserID) Then
-                        blnRetVal = True
-                        IsDirty = False
-                    End If
+                    Select Case ClassMode
+                        Case Data.ClassMode.Edit
+                            blnRetVal = UpdateNote(CLID, NoteID, CInt(NoteTypeID), Title, Notes, NoteDate, UserID)
+                        Case Data.ClassMode.Insert
+                            ' A new note belongs to the parent's client and takes the key the insert gives.
+                            m_strCLID = ParentKey
+                            blnRetVal = CreateNote(CLID, m_strNoteID, CInt(NoteTypeID), Title, Notes, NoteDate, UserID)
+                            If blnRetVal Then ClassMode = Data.ClassMode.Edit
+                    End Select
+                    If blnRetVal Then IsDirty = False
                 End If
             Catch ex As Exception
                 Throw New Exception(ex.ToString)
