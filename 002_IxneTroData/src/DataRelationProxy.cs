@@ -33,7 +33,7 @@ namespace IxneTro.Data
         /// ChildKeyConstraint is null for a relation that was added without constraints.
         /// </summary>
         public IForeignKeyConstraintProxy ChildKeyConstraint {
-            get { return new ForeignKeyConstraintProxy(m_DataRelation.ChildKeyConstraint); }
+            get { return m_DataRelation.ChildKeyConstraint == null ? null : new ForeignKeyConstraintProxy(m_DataRelation.ChildKeyConstraint); }
         }
         public IDataTableProxy ChildTable {
             get { return new DataTableProxy((object)m_DataRelation.ChildTable); }
@@ -42,7 +42,7 @@ namespace IxneTro.Data
             get { return Utils.ColumnsToString(m_DataRelation.ParentColumns); }
         }
         public IUniqueConstraintProxy ParentKeyConstraint {
-            get { return new UniqueConstraintProxy(m_DataRelation.ParentKeyConstraint); }
+            get { return m_DataRelation.ParentKeyConstraint == null ? null : new UniqueConstraintProxy(m_DataRelation.ParentKeyConstraint); }
         }
         public IDataTableProxy ParentTable {
             get { return new DataTableProxy((object)m_DataRelation.ParentTable); }
