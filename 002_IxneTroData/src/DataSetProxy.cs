@@ -206,6 +206,7 @@ namespace IxneTro.Data
         public IDataSetProxy GetChanges()
         {
             // DataSet.GetChanges yields null when nothing has changed, so check HasChanges first.
+            if (!m_DataSet.HasChanges()) return null;
             return new DataSetProxy(m_DataSet.GetChanges());
         }
         /// <summary>
