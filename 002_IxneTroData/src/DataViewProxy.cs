@@ -41,6 +41,7 @@ namespace IxneTro.Data
 				// The default view is shared by every user of the table, so filter and sort
 				// changes made here are seen by them too.
 				m_View = m_Table.DefaultView;
+				m_SharedView = true;
 			}
 		}
 
@@ -70,6 +71,7 @@ namespace IxneTro.Data
 			else
 			{
 				m_View = m_Table.DefaultView;
+				m_SharedView = true;
 			}
 		}
 
@@ -80,9 +82,9 @@ namespace IxneTro.Data
 		{
 			// Clearing the handler unhooks ListChanged before the view is disposed.
 			EventHandler = null;
-			if (m_View != null)
+			if (m_View != null && !m_SharedView)
 			{
-				// This also disposes a table's shared DefaultView when the proxy was built on it.
+				// A table's shared DefaultView is left alone because other users still rely on it.
 				m_View.Dispose();
 			}
 		}
@@ -328,6 +330,7 @@ namespace IxneTro.Data
 					}
 				}
 			}
+			m_RecordNo = -1;
 		}
 
 		/// <summary>
@@ -625,7 +628,7 @@ namespace IxneTro.Data
 			m_CurrentRowView.Delete();
 			// After the delete the following row moves into the same index and becomes current.
 			// Deleting the last row leaves EOF.
-			if (m_RecordNo < m_View.Count)
+			if (m_RecordNo >= 0 && m_RecordNo < m_View.Count)
 			{
 				m_CurrentRowView = m_View[m_RecordNo];
 			}
@@ -1053,6 +1056,7 @@ namespace IxneTro.Data
 
 		private DataTable m_Table = null;
 		private DataView m_View = null;
+		private bool m_SharedView = false;
 		private DataRowView m_CurrentRowView = null;
 		private int m_RecordNo = -1;
 		private IDataViewEvents m_EventHandler = null;
