@@ -127,7 +127,9 @@ namespace QuotaII.CRM.SpotlightLink
 				}
 			}
 
-			// add the document to the result DataSet
+			// add the document to the result DataSet, replacing any earlier list
+			if(m_DataSet.Tables.Contains( aTable.TableName))
+				m_DataSet.Tables.Remove( aTable.TableName);
 			m_DataSet.Tables.Add( aTable);
 
 			return aTable;
