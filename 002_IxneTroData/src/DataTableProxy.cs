@@ -700,7 +700,8 @@ namespace IxneTro.Data
 
 		public IDataTableProxy GetChanges()
 		{
-			return new DataTableProxy(m_Table.GetChanges());
+			DataTable changes = m_Table.GetChanges();
+			return changes == null ? null : new DataTableProxy(changes);
 		}
 
 		public System.Object Compute(System.String expression, System.String filter)
@@ -863,7 +864,8 @@ namespace IxneTro.Data
 			if (!FromBeginning)
 			{
 				UpdateCursorPos();
-				StartRecord = m_RecordNo + 1;
+				// A pending new row keeps the marker newRowRecordNo, which counts as before the first row.
+				StartRecord = Math.Max(m_RecordNo + 1, 0);
 			}
 
 			//Is the search case-insensitive ?
