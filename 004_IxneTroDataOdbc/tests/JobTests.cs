@@ -140,6 +140,18 @@ namespace IxneTro.Data.Tests
 
 			Assert.Equal("1:Bolt:50 3:Gear:1", Rows(connection.ExecuteReader("SELECT id, name, qty FROM stock ORDER BY id", 0)));
 			connection.Close();
+
+			// A collected proxy over the table's default view leaves that view to its other users.
+			ForgetDefaultViewProxy(table.Table);
+			GC.Collect();
+			GC.WaitForPendingFinalizers();
+			((DataTable)table.Table).Rows.Add(4, "Cog", 2);
+			Assert.Equal(3, ((DataTable)table.Table).DefaultView.Count);
+		}
+
+		static void ForgetDefaultViewProxy(object table)
+		{
+			new DataViewProxy(table, false).MoveFirst();
 		}
 
 		[Fact]
@@ -161,6 +173,8 @@ namespace IxneTro.Data.Tests
 			Assert.Equal(ConstraintType.ctUnique, order.get_ConstraintByName("order_id").ConstraintType);
 			IDataRelationProxy relation = data.AddRelation("customer_orders", "customer", "order", "id", "customer", false, false);
 			Assert.Equal("customer", relation.ChildColumns);
+			Assert.Null(data.GetChanges());
+			Assert.Null(customer.GetChanges());
 
 			DataTable customers = (DataTable)customer.Table, orders = (DataTable)order.Table;
 			customers.Rows.Add(1, "Ann");
@@ -247,6 +261,9 @@ namespace IxneTro.Data.Tests
 			}
 			rows.RowEnumEnd();
 			Assert.Equal(new object[] { 1, 2, 3 }, ids);
+
+			rows.AddRow();
+			Assert.True(rows.Locate("name", "Nut", true, false, false));
 		}
 
 		[Fact]
@@ -272,6 +289,10 @@ namespace IxneTro.Data.Tests
 			view.MoveFirst();
 			view.get_ColumnValue(1, out value);
 			Assert.Equal("Gear", value);
+
+			view.AddRow();
+			view.CancelEditRow();
+			Assert.True(view.Locate("name", "Gear", true, false, false));
 		}
 
 		/// <summary>A caller's sink for every event interface; it logs what reaches it.</summary>

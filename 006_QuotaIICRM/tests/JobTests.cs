@@ -70,6 +70,7 @@ namespace QuotaII.CRM.Tests
 				.Where(c => c["name"].InnerText.Contains(surname)).Select(c => c["uniqueID"].InnerText + " " + c["name"].InnerText));
 			Assert.Equal(expected, connector.GetCustomerListAsDataSet("").Rows.Cast<DataRow>()
 				.Where(r => ((string)r["name"]).Contains(surname)).Select(r => r["uniqueID"] + " " + r["name"]));
+			Assert.Same(connector.GetCustomerListAsDataSet(""), connector.DataSet.Tables["QuotaIICRMCustomerList"]);
 		}
 
 		[Fact]
