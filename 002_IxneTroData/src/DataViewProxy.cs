@@ -279,53 +279,53 @@ namespace IxneTro.Data
 				m_RecordNo = -1;
 				return;
 			}
-			int i1 = m_RecordNo;
-			int i2 = 0;
+			int lastPos = m_RecordNo;
+			int checkPos = 0;
 			int count = m_View.Count;
 
 			// The saved position is a hint. At or before the start the scan runs forward, at or
 			// past the end it runs backward, and otherwise it fans out both ways from the hint, so
 			// a row that moved only a little is found quickly.
-			if (i1 <= 0)
+			if (lastPos <= 0)
 			{
-				for (int i3 = 0; i3 < count; i3++)
+				for (int i = 0; i < count; i++)
 				{
-					if (m_View[i3].Equals(m_CurrentRowView))
+					if (m_View[i].Equals(m_CurrentRowView))
 					{
-						m_RecordNo = i3;
+						m_RecordNo = i;
 						return;
 					}
 				}
 			}
 			else
-				if (i1 >= count - 1)
+				if (lastPos >= count - 1)
 			{
-				for (int i4 = count - 1; i4 >= 0; i4--)
+				for (int i = count - 1; i >= 0; i--)
 				{
-					if (m_View[i4].Equals(m_CurrentRowView))
+					if (m_View[i].Equals(m_CurrentRowView))
 					{
-						m_RecordNo = i4;
+						m_RecordNo = i;
 						return;
 					}
 				}
 			}
 			else
 			{
-				// The radius max(i1, count - i1) covers both ends. For example, with i1 = 2 and
-				// count = 10 the radius is 8, so indices 0 to 10 are probed, with out-of-range
-				// ones skipped.
-				for (int i5 = Math.Max(i1, count - i1), i6 = 0; i6 <= i5; i6++)
+				// The radius max(lastPos, count - lastPos) covers both ends. For example, with
+				// lastPos = 2 and count = 10 the radius is 8, so indices 0 to 10 are probed, with
+				// out-of-range ones skipped.
+				for (int radius = Math.Max(lastPos, count - lastPos), distance = 0; distance <= radius; distance++)
 				{
-					i2 = i1 - i6;
-					if (i2 >= 0 && (m_View[i2].Equals(m_CurrentRowView)))
+					checkPos = lastPos - distance;
+					if (checkPos >= 0 && (m_View[checkPos].Equals(m_CurrentRowView)))
 					{
-						m_RecordNo = i2;
+						m_RecordNo = checkPos;
 						return;
 					}
-					i2 = i1 + i6;
-					if (i2 < count && (m_View[i2].Equals(m_CurrentRowView)))
+					checkPos = lastPos + distance;
+					if (checkPos < count && (m_View[checkPos].Equals(m_CurrentRowView)))
 					{
-						m_RecordNo = i2;
+						m_RecordNo = checkPos;
 						return;
 					}
 				}
