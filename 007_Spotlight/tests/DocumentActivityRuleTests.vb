@@ -4,7 +4,7 @@ Imports Spotlight.ClientServices.Client
 Imports Spotlight.ClientServices.Documents
 
 ''' <summary>The rules that the documents folder, the archive copy and the activities rest on.</summary>
-Public Class Issue7aRuleTests
+Public Class DocumentActivityRuleTests
 
     ''' <summary>One folder a client, never outside the base, never over another client's.</summary>
     <Fact> Public Sub DocumentsFolderRefusals()
