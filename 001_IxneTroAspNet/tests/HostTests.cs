@@ -11,7 +11,7 @@ namespace IxneTro.AspNet.Tests
         static Site site = Host.CreateSite(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "site"));
 
         [Fact]
-        public void A1_ServesRequestsThroughSitePageAndCallback()
+        public void ServesRequestsThroughSitePageAndCallback()
         {
             Callback c = Host.Request(site, "GET", "/index.html", null);
             Assert.Equal("200 OK", c.Status);
@@ -24,7 +24,7 @@ namespace IxneTro.AspNet.Tests
         }
 
         [Fact]
-        public void A2_SiteProcessReturnsPageText()
+        public void SiteProcessReturnsPageText()
         {
             Assert.Equal("proc", site.Process("echo.aspx", "q=proc").Trim());
         }

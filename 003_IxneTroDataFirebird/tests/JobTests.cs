@@ -98,7 +98,7 @@ namespace IxneTro.Data.Firebird.Tests
 		}
 
 		[Fact]
-		public void F1_CreatesAndDropsADatabase()
+		public void CreatesAndDropsADatabase()
 		{
 			FirebirdConnectionProxy c = Server.Create("f1");
 			Assert.Equal("1", Server.Scalar(c, "select count(*) from rdb$database").ToString());
@@ -109,7 +109,7 @@ namespace IxneTro.Data.Firebird.Tests
 		}
 
 		[Fact]
-		public void F2_ScriptRunsItsStatementsAndReportsToTheSink()
+		public void ScriptRunsItsStatementsAndReportsToTheSink()
 		{
 			FirebirdConnectionProxy c = Server.Create("f2");
 			FirebirdScriptProxy script = new FirebirdScriptProxy();
@@ -126,7 +126,7 @@ namespace IxneTro.Data.Firebird.Tests
 		}
 
 		[Fact]
-		public void F3_BacksUpAndRestoresADatabase()
+		public void BacksUpAndRestoresADatabase()
 		{
 			Server.Create("f3", "create table t (name varchar(10))", "insert into t values ('kept')").Close();
 			string file = Path.Combine(Server.Dir, "f3.fbk");
@@ -155,7 +155,7 @@ namespace IxneTro.Data.Firebird.Tests
 		}
 
 		[Fact]
-		public void F4_AddsListsModifiesAndDeletesAUser()
+		public void AddsListsModifiesAndDeletesAUser()
 		{
 			FirebirdSecurity security = Server.Service(new FirebirdSecurity(), null);
 			FirebirdUserData user = new FirebirdUserData();
@@ -174,7 +174,7 @@ namespace IxneTro.Data.Firebird.Tests
 		}
 
 		[Fact]
-		public void F5_MaintainsAndInspectsTheServer()
+		public void MaintainsAndInspectsTheServer()
 		{
 			FirebirdConnectionProxy c = Server.Create("f5", "create table t (id integer primary key)");
 			FirebirdServerProperties properties = Server.Service(new FirebirdServerProperties(), "f5");

@@ -8,7 +8,7 @@ using Xunit;
 namespace IxneTro.Data.Tests
 {
 	/// <summary>
-	/// Jobs D1-D10 as a COM caller does them: it creates the ODBC proxies and then works through the
+	/// The jobs as a COM caller does them: it creates the ODBC proxies and then works through the
 	/// generic interfaces, against the MariaDB database of 004_IxneTroDataOdbc/db/ixnetro.sql.
 	/// </summary>
 	public class JobTests
@@ -65,7 +65,7 @@ namespace IxneTro.Data.Tests
 		static readonly List<object> Held = new List<object>();
 
 		[Fact]
-		public void D1_OpensAndReadsRowsThroughAReader()
+		public void OpensAndReadsRowsThroughAReader()
 		{
 			IDbConnectionProxy connection = Open();
 			Assert.Equal((int)ConnectionState.Open, connection.State);
@@ -79,7 +79,7 @@ namespace IxneTro.Data.Tests
 		}
 
 		[Fact]
-		public void D2_RunsAParameterisedCommandAndAStoredProcedure()
+		public void RunsAParameterisedCommandAndAStoredProcedure()
 		{
 			IDbConnectionProxy connection = Open();
 			IDbCommandProxy command = Command(connection, "SELECT name FROM item WHERE price > ? ORDER BY id");
@@ -93,7 +93,7 @@ namespace IxneTro.Data.Tests
 		}
 
 		[Fact]
-		public void D3_CommitsAndRollsBackATransaction()
+		public void CommitsAndRollsBackATransaction()
 		{
 			IDbConnectionProxy connection = Open();
 			connection.ExecuteNonQuery("DELETE FROM journal");
@@ -117,7 +117,7 @@ namespace IxneTro.Data.Tests
 		}
 
 		[Fact]
-		public void D4_FillsEditsAndWritesBackThroughTheCommandBuilder()
+		public void FillsEditsAndWritesBackThroughTheCommandBuilder()
 		{
 			IDbConnectionProxy connection = Open();
 			connection.ExecuteNonQuery("{call reset_stock()}");
@@ -155,7 +155,7 @@ namespace IxneTro.Data.Tests
 		}
 
 		[Fact]
-		public void D5_BuildsADataSetWithKeysConstraintsRelationsMergeAndClone()
+		public void BuildsADataSetWithKeysConstraintsRelationsMergeAndClone()
 		{
 			IDataSetProxy data = new DataSetProxy();
 			IDataTableProxy customer = data.AddTable("customer");
@@ -196,7 +196,7 @@ namespace IxneTro.Data.Tests
 		}
 
 		[Fact]
-		public void D6_WritesXmlAndReadsItBack()
+		public void WritesXmlAndReadsItBack()
 		{
 			IDataSetProxy data = new DataSetProxy();
 			IDataTableProxy table = data.AddTable("item");
@@ -217,7 +217,7 @@ namespace IxneTro.Data.Tests
 		}
 
 		[Fact]
-		public void D7_MovesThroughAndEditsATableWithTheNavigator()
+		public void MovesThroughAndEditsATableWithTheNavigator()
 		{
 			IDataTableProxy table = new DataSetProxy().AddTable("item");
 			table.AddColumn("id", (int)TypeCode.Int32);
@@ -267,7 +267,7 @@ namespace IxneTro.Data.Tests
 		}
 
 		[Fact]
-		public void D8_SortsFiltersAndFindsInADataView()
+		public void SortsFiltersAndFindsInADataView()
 		{
 			IDbConnectionProxy connection = Open();
 			IDataSetProxy data = new DataSetProxy();
@@ -323,7 +323,7 @@ namespace IxneTro.Data.Tests
 		}
 
 		[Fact]
-		public void D9_EventsReachTheCallersSink()
+		public void EventsReachTheCallersSink()
 		{
 			Sink sink = new Sink();
 			IDbConnectionProxy connection = Open(sink);
@@ -357,7 +357,7 @@ namespace IxneTro.Data.Tests
 		}
 
 		[Fact]
-		public void D10_ReadsSchemaAndColumnMetadata()
+		public void ReadsSchemaAndColumnMetadata()
 		{
 			IDbConnectionProxy connection = Open();
 			IDataReaderProxy reader = connection.ExecuteReader("SELECT id, name, price FROM item", (int)CommandBehavior.KeyInfo);

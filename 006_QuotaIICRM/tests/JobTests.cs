@@ -11,7 +11,7 @@ using Xunit;
 namespace QuotaII.CRM.Tests
 {
 	/// <summary>
-	/// Jobs Q1-Q3 as QuotaII does them: it creates the Spotlight connector, logs in with a data source
+	/// The jobs as QuotaII does them: it creates the Spotlight connector, logs in with a data source
 	/// and no catalog, then asks through IQuotaIICRMEnumerator; against 007_Spotlight/db/spotlight.sql.
 	/// </summary>
 	public class JobTests
@@ -51,14 +51,14 @@ namespace QuotaII.CRM.Tests
 		}
 
 		[Fact]
-		public void Q1_LoginAndUpgradeProbe()
+		public void LoginAndUpgradeProbe()
 		{
 			Assert.False(new CustomerQuery().Login("spot", "wrong", DataSource(), ""));
 			Assert.True(Connect().IsDatabaseUpgraded());
 		}
 
 		[Fact]
-		public void Q2_CustomerListAsXmlAndDataTableWithoutCompaniesByName()
+		public void CustomerListAsXmlAndDataTableWithoutCompaniesByName()
 		{
 			string surname;
 			string[] ids = NewCustomers(out surname);
@@ -74,7 +74,7 @@ namespace QuotaII.CRM.Tests
 		}
 
 		[Fact]
-		public void Q3_CustomersAsXMLifeInInputOrder()
+		public void CustomersAsXMLifeInInputOrder()
 		{
 			string surname;
 			string[] ids = NewCustomers(out surname);

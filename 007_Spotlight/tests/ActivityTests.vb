@@ -4,7 +4,7 @@ Imports Spotlight.ClientServices.Client
 ''' <summary>Diary activities of the login's user, their links, and lead details.</summary>
 Public Class ActivityTests
 
-    <Fact> Public Sub S14_LeadDetails()
+    <Fact> Public Sub LeadDetails()
         Dim strToken As String = Login()
         Dim strCLID As String = ClientTests.NewIndividual(strToken, "Ann", Nothing)
         Dim objActivities As New Activities(strToken, False)
@@ -34,7 +34,7 @@ Public Class ActivityTests
         Assert.False(objLoaded.Refresh(strActivity))
     End Sub
 
-    <Fact> Public Sub S15_ActivitiesListsAndLinks()
+    <Fact> Public Sub ActivitiesListsAndLinks()
         Dim strToken As String = Login()
         Dim strCLID As String = ClientTests.NewIndividual(strToken, "Ann", Nothing)
         Dim objActivities As New Activities(strToken, False)

@@ -10,7 +10,7 @@ Public Class ClientTests
         Return strCLID
     End Function
 
-    <Fact> Public Sub S3_FindAndListClients()
+    <Fact> Public Sub FindAndListClients()
         Dim strToken As String = Login()
         Dim strSurname As String = Nothing
         Dim strCLID As String = NewIndividual(strToken, "Ann", strSurname)
@@ -35,7 +35,7 @@ Public Class ClientTests
         Assert.Equal({strOwn}, Tree(UserCLID).Intersect({strCLID, strCompany, strOwn}))
     End Sub
 
-    <Fact> Public Sub S4_MaintainAnIndividual()
+    <Fact> Public Sub MaintainAnIndividual()
         Dim strToken As String = Login()
         Dim objPerson As New Individual(strToken, False)
         objPerson.Surname = "Jones" : objPerson.First1 = "Bea" : objPerson.DateOfBirth = #5/4/1980# : objPerson.TitleID = 3
@@ -54,7 +54,7 @@ Public Class ClientTests
         Assert.False(objLoaded.Refresh(GroupCLID, objPerson.CLID))
     End Sub
 
-    <Fact> Public Sub S5_MaintainACompany()
+    <Fact> Public Sub MaintainACompany()
         Dim strToken As String = Login()
         Dim objCompany As New Company(strToken, False)
         objCompany.CompanyName = "Acme" : objCompany.TradeName = "Acme Trading" : objCompany.RegistrationNo = "2001/1"
@@ -72,7 +72,7 @@ Public Class ClientTests
         Assert.False(objLoaded.Refresh(GroupCLID, objCompany.CLID))
     End Sub
 
-    <Fact> Public Sub S6_RelationshipsDefaultsAndAssumptions()
+    <Fact> Public Sub RelationshipsDefaultsAndAssumptions()
         Dim strToken As String = Login()
         Dim strParent As String = NewIndividual(strToken, "Pat", Nothing)
         Dim strChild As String = NewIndividual(strToken, "Kim", Nothing)

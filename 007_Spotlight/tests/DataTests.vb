@@ -7,7 +7,7 @@ Public Class DataTests
         Return InitializeParameter(Name, SqlDbType.VarChar, 255, Value)
     End Function
 
-    <Fact> Public Sub S2_DataHelperQueriesTransactionsAndSQLFunctionsHelpers()
+    <Fact> Public Sub DataHelperQueriesTransactionsAndSQLFunctionsHelpers()
         Dim strToken As String = Login()
         Dim objHelper As New DataHelper(strToken, False)
         Assert.True(objHelper.GetDataSet(CommandType.Text, "Select DisplayName from T_UsersGroups Where LoginName = SUser_SName()"))

@@ -5,7 +5,7 @@ Public Class DetailTests
 
     Private Const SouthAfrica As String = "bf000000-0000-4000-8000-000000000001"
 
-    <Fact> Public Sub S7_Addresses()
+    <Fact> Public Sub Addresses()
         Dim strToken As String = Login()
         Dim strCLID As String = ClientTests.NewIndividual(strToken, "Ann", Nothing)
         Dim objPerson As New Individual(strToken, False)
@@ -24,7 +24,7 @@ Public Class DetailTests
         Assert.Equal(1, objLoaded.GetAddresses().Tables(0).Rows.Count)
     End Sub
 
-    <Fact> Public Sub S8_PhonesEMailAndCallLog()
+    <Fact> Public Sub PhonesEMailAndCallLog()
         Dim strToken As String = Login()
         Dim strCLID As String = ClientTests.NewIndividual(strToken, "Ann", Nothing)
         Dim objPhone As New Phone(strToken, False, strCLID)
@@ -41,7 +41,7 @@ Public Class DetailTests
         Assert.Equal({strCLID, "Review", "Called about the review"}, {objLog("CLID"), objLog("Subject"), objLog("Note")})
     End Sub
 
-    <Fact> Public Sub S9_BankAccounts()
+    <Fact> Public Sub BankAccounts()
         Dim strToken As String = Login()
         Dim strCLID As String = ClientTests.NewIndividual(strToken, "Ann", Nothing)
         Dim objBank As New Bank(strToken, False, strCLID)

@@ -16,7 +16,7 @@ Public Class DocumentTests
         Return strBase
     End Function
 
-    <Fact> Public Sub S10_PersonalDocumentStore()
+    <Fact> Public Sub PersonalDocumentStore()
         Dim strToken As String = Login()
         Dim strCLID As String = ClientTests.NewIndividual(strToken, "Ann", Nothing)
         Dim objStore As New DocumentPersonal(strToken, False)
@@ -36,7 +36,7 @@ Public Class DocumentTests
         Assert.False(objLoaded.Refresh(strCLID, "1", strID))
     End Sub
 
-    <Fact> Public Sub S11_Notes()
+    <Fact> Public Sub Notes()
         Dim strToken As String = Login()
         Dim strCLID As String = ClientTests.NewIndividual(strToken, "Ann", Nothing)
         Dim objNote As New Note(strToken, False, strCLID)
@@ -67,7 +67,7 @@ Public Class DocumentTests
         Assert.False(objNote.Refresh(strCLID, strFirst))
     End Sub
 
-    <Fact> Public Sub S12_DocumentsFolderOnDisk()
+    <Fact> Public Sub DocumentsFolderOnDisk()
         Dim strBase As String = NewDocumentsFolderPath()
         Dim strToken As String = Login()
         Dim strSurname As String = Nothing
@@ -107,7 +107,7 @@ Public Class DocumentTests
         Assert.Equal(0, objPlain.CheckIfFolderNameOutdated(strNoDOB, GroupCLID))
     End Sub
 
-    <Fact> Public Sub S13_DuplicateFNAForArchive()
+    <Fact> Public Sub DuplicateFNAForArchive()
         Dim strToken As String = Login()
         Dim strSurname As String = Nothing
         Dim strCLID As String = ClientTests.NewIndividual(strToken, "Ann", strSurname)

@@ -57,7 +57,7 @@ End Module
 Public Class JobTests
 
     <Fact>
-    Public Sub S26_LogsToFileViewerAndEventLogOncePerSender()
+    Public Sub LogsToFileViewerAndEventLogOncePerSender()
         Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", "local:" & TempPath("events"))
         Dim strFile As String = TempPath("s26.log")
         Program.StartLogging(strFile, LogDestinationTypes.Log Or LogDestinationTypes.Window Or LogDestinationTypes.SystemEventLog)
@@ -78,7 +78,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub S27_EventViewerShowsClearsAndSaves()
+    Public Sub EventViewerShowsClearsAndSaves()
         Using objWindow As New frmEventLog
             objWindow.Initialize()
             objWindow.DisplayEvent("first")
@@ -99,7 +99,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub S28_ExceptionManagerLogsAndShowsTheTextFromItsResources()
+    Public Sub ExceptionManagerLogsAndShowsTheTextFromItsResources()
         Dim strResources As String = TempPath("s28.resources"), strLog As String = TempPath("s28.log")
         Program.WriteResources(strResources)
         Dim objManager As New ExceptionManager(GetType(Program).Assembly, Program.StartLogging(strLog, LogDestinationTypes.Log), strLog)
@@ -109,7 +109,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub S29_CommandLineParsesNameValueArguments()
+    Public Sub CommandLineParsesNameValueArguments()
         Dim objLine As New CommandLine("/FileName:huey.xml /Password:password1  /Level:3")
         Assert.Equal("huey.xml", objLine.GetValue(1))
         Assert.Equal("3", objLine.GetValue(3))
@@ -118,18 +118,18 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub S30_ConfigFileReaderReadsTheCustomConfig()
+    Public Sub ConfigFileReaderReadsTheCustomConfig()
         Assert.True(ConfigFileReader.ConfigFileExists(GetType(Program).Assembly))
         Assert.Equal("127.0.0.1", Program.RemotingSetting().GetAttribute("host"))
     End Sub
 
     <Fact>
-    Public Sub S31_RemotingServesAnObjectOnTheConfiguredHost()
+    Public Sub RemotingServesAnObjectOnTheConfiguredHost()
         Assert.Equal("echo: over http", Program.ServeAndCall(Program.RemotingSetting().GetAttribute("host"), 0, "over http"))
     End Sub
 
     <Fact>
-    Public Sub S32_ResourcesGiveTextsAndConvertedImages()
+    Public Sub ResourcesGiveTextsAndConvertedImages()
         Dim strFile As String = TempPath("s32.resources")
         Program.WriteResources(strFile)
         Assert.Equal("Hello from the resources", ResourceMananger.GetString(strFile, "Greeting"))
@@ -138,7 +138,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub S33_EncryptionRoundTrips()
+    Public Sub EncryptionRoundTrips()
         Const Text As String = "Driver={MariaDB};Uid=ann|42|Ann"
         Dim strRC4 As String = CryptUtilities.EncryptString(Text, "secret")
         Assert.Matches("^[0-9A-F]{62}$", strRC4)
@@ -150,7 +150,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub S34_AgesAndYearDifferences()
+    Public Sub AgesAndYearDifferences()
         Assert.Equal(1, Spotlight.SLDate.GetYearsDifference(#1/1/2000#, #2/4/2001#, True))
         Assert.Equal(2, Spotlight.SLDate.GetYearsDifference(#1/1/2000#, #2/4/2001#, False))
         Assert.Equal(31L, Spotlight.SLDate.GetAgeAtNextBirthday(New Date(Today.Year - 30, Today.Month, 1)))

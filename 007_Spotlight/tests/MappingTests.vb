@@ -11,7 +11,7 @@ Public Class MappingTests
         Return Guid.NewGuid.ToString("N").Substring(0, 8)
     End Function
 
-    <Fact> Public Sub S17_ThirdPartyCodeMapping()
+    <Fact> Public Sub ThirdPartyCodeMapping()
         Dim objLookup As New Lookup(Login(), False)
         Dim strCode As String = Unique()
         Assert.True(objLookup.Insert3rdPartyItem("OLife", "Marital Status", strCode, "Divorced", "TL_Marital", Divorced))
@@ -27,7 +27,7 @@ Public Class MappingTests
         Assert.Equal(-1, objLookup.GetSpotlightID("OLife", "Marital Status", strCode))
     End Sub
 
-    <Fact> Public Sub S18_ExternalSystemMappings()
+    <Fact> Public Sub ExternalSystemMappings()
         Dim objMappings As New Mappings(Login(), False)
         Dim intAstute As Integer = objMappings.GetLookupSystem("Astute")
         Dim strKey As String = Unique()
@@ -40,7 +40,7 @@ Public Class MappingTests
         Assert.Equal("4", objMappings.GetOlifeMappings("PaymentMode", "MONTHLY").Tables("OlifeMapping").Rows.Cast(Of DataRow).Single()("tc"))
     End Sub
 
-    <Fact> Public Sub S19_TableEditor()
+    <Fact> Public Sub TableEditor()
         Dim objEdit As New ListEdit(Login(), False)
         Dim strName As String = "Sailing " & Unique()
         Assert.Equal("Pastime", objEdit.GetEditField("TL_Avocations", "F0", "").Tables("EditField").Rows(0)("Caption"))
@@ -54,7 +54,7 @@ Public Class MappingTests
         Assert.Empty(objDeleted.Select("strDelete = 'READONLY'"))
     End Sub
 
-    <Fact> Public Sub S20_UsageLogEvents()
+    <Fact> Public Sub UsageLogEvents()
         Dim objLog As New LogEvents(Login(), False)
         Dim strGroup As String = Guid.NewGuid.ToString
         Dim strID As String = objLog.CreateLogEvents2("1", strGroup, "Spotlight", #3/1/2024 9:00:00 AM#, 3)

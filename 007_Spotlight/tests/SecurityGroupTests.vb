@@ -24,7 +24,7 @@ Public Class SecurityGroupTests
         Return objComponent
     End Function
 
-    <Fact> Public Sub S24_SecurityGroupsRightsAndUsers()
+    <Fact> Public Sub SecurityGroupsRightsAndUsers()
         Dim strToken As String = Login()
         Dim strGroup As String = NewGroup(strToken, "Clerks")
         Dim objGroup As New SecurityGroup(strToken, False)
@@ -49,7 +49,7 @@ Public Class SecurityGroupTests
         Assert.Equal(0, objGroup.GetRights(strToken, strComponent))
     End Sub
 
-    <Fact> Public Sub S25_SecurityComponents()
+    <Fact> Public Sub SecurityComponents()
         Dim strToken As String = Login()
         Dim strNameKey As String = Nothing
         Dim objComponent As SecurityComponent = NewComponent(strToken, strNameKey)

@@ -18,7 +18,7 @@ End Module
 
 Public Class SecurityTests
 
-    <Fact> Public Sub S1_LoginGivesTheTokenOfTheUsersRowAndAWrongPasswordNone()
+    <Fact> Public Sub LoginGivesTheTokenOfTheUsersRowAndAWrongPasswordNone()
         Dim strToken As String = Login()
         Assert.StartsWith("#", strToken)
         Dim objServices As New ClientServices.Services.Services(strToken, False)

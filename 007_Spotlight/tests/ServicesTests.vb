@@ -6,7 +6,7 @@ Imports Spotlight.ClientServices.Client
 ''' <summary>Lookups, user and group details, and the XMLife export.</summary>
 Public Class ServicesTests
 
-    <Fact> Public Sub S16_Lookups()
+    <Fact> Public Sub Lookups()
         Dim objLookUp As New Utilities.LookUp(Login(), False)
         Assert.Equal(4, objLookUp.GetLookup(LookUpType.Title).Tables("Title").Rows.Count)
         Assert.Equal("Ms", objLookUp.GetLookup(LookUpType.Title, "3").Tables(0).Rows(0)("F0"))
@@ -15,7 +15,7 @@ Public Class ServicesTests
         Assert.Null(objLookUp.GetLookup(LookUpType.Title, "99"))
     End Sub
 
-    <Fact> Public Sub S21_UserAndGroupDetails()
+    <Fact> Public Sub UserAndGroupDetails()
         Dim strToken As String = Login()
         Dim objServices As New Services.Services(strToken, False)
         Dim objUser As DataRow = objServices.GetUserDetail().Tables("UserDetail").Rows(0)
@@ -28,7 +28,7 @@ Public Class ServicesTests
         objTransaction.Commit()
     End Sub
 
-    <Fact> Public Sub S22_ExportPersonAndInstitutionAsXMLife()
+    <Fact> Public Sub ExportPersonAndInstitutionAsXMLife()
         Dim strToken As String = Login()
         Dim strSurname As String = Nothing
         Dim strCLID As String = ClientTests.NewIndividual(strToken, "Ann", strSurname)

@@ -21,7 +21,7 @@ Public Class XMLifeImportTests
         Return objDocument
     End Function
 
-    <Fact> Public Sub S23_CreateAndUpdatePersonAndInstitutionFromXMLife()
+    <Fact> Public Sub CreateAndUpdatePersonAndInstitutionFromXMLife()
         Dim strToken As String = Login()
         Dim strSurname As String = "Xml" & MappingTests.Unique()
         Dim strCLID As String = New Application(strToken, False).CreatePerson(PersonXml(strSurname), False)
