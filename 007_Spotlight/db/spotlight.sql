@@ -3,9 +3,10 @@
 -- only the database spotlight and its login spot. The server runs with sql_mode MSSQL (brackets),
 -- lower_case_table_names=1 and utf8mb4_general_ci, so the given SQL runs as written.
 -- Layout: 1 database and login, 2 SQL Server compatibility objects, 3 tables, 4 lookup tables,
--- 5 rows for the test login, 6 procedures by job. Later work appends its own numbered section at
--- the end of the file: its tables and rows, then its procedures between DELIMITER // and
--- DELIMITER ;, each declaring its parameters in the order the callers pass them.
+-- 5 rows for the test login, 6 procedures, 7 the QuotaII connector, 8 lookup mappings, table
+-- editor, log events, XMLife and security, 9 documents, notes, duplicate/archive, leads and
+-- activities. Sections 8 and 9 hold their tables and rows, then their procedures between
+-- DELIMITER // and DELIMITER ;, each declaring its parameters in the order the callers pass them.
 
 -- ==== 1. Database and login ======================================================================
 DROP DATABASE IF EXISTS spotlight;
@@ -258,12 +259,12 @@ INSERT INTO T_ClientAssumptions (CLID, PlanType, AssumptionType, Value) VALUES
     (NULL, NULL, 'Inflation', 6), (NULL, NULL, 'RetirementAge', 65), (NULL, 0, 'Growth', 10), (NULL, 1, 'Growth', 9),
     (NULL, 2, 'Growth', 8), (NULL, 3, 'Growth', 8), (NULL, 4, 'Growth', 7), (NULL, 5, 'Growth', 6), (NULL, 6, 'Growth', 5);
 
--- ==== 6. Procedures, by job ======================================================================
+-- ==== 6. Procedures ==============================================================================
 -- Inside a procedure a parameter hides a column of the same name, so such columns are qualified.
 -- Inserts SELECT the new key; updates and deletes must touch a row, as UpdateData counts rows.
 DELIMITER //
 
--- S2: SQLFunctions.GetMasterFieldValue sends EXEC cs3_GetMasterData 'Column', '''RecordType'''
+-- SQLFunctions.GetMasterFieldValue sends EXEC cs3_GetMasterData 'Column', '''RecordType'''
 -- (the record type quoted as an SQL literal); the value is bound as a parameter.
 CREATE PROCEDURE cs3_GetMasterData(FieldType VARCHAR(255), RecordType VARCHAR(255))
 BEGIN
@@ -274,7 +275,7 @@ BEGIN
     DEALLOCATE PREPARE cs3_Stmt;
 END //
 
--- S3: find and list clients. NULL filters are left out; a NULL group is the login's group.
+-- Find and list clients. NULL filters are left out; a NULL group is the login's group.
 CREATE PROCEDURE cs4_GetSpecifiedClients(RecordTypes VARCHAR(255), Include BOOLEAN, GroupID VARCHAR(255),
     CLID VARCHAR(255), DisplayName VARCHAR(255), RefNumber VARCHAR(50), ClientCode VARCHAR(50))
     SELECT c.Name, c.DisplayName, c.RefNum AS ReferenceNumber, c.RecordType_ID AS RecordType,
@@ -314,7 +315,7 @@ CREATE PROCEDURE cs4_SearchCompany(UserGroupCLID VARCHAR(255), Name VARCHAR(255)
         AND (Name IS NULL OR c.Name LIKE CONCAT(Name, '%'))
     ORDER BY c.Name //
 
--- S4, S5: maintain individuals and companies. A given key is used; without one a GUID is made.
+-- Maintain individuals and companies. A given key is used; without one a GUID is made.
 CREATE PROCEDURE cs4_ValidateUsergroupCLID(Usergroup_CLID VARCHAR(255))
     SELECT UserGroup_CLID FROM T_UsersGroups WHERE T_UsersGroups.UserGroup_CLID = Usergroup_CLID //
 CREATE PROCEDURE cs4_InsertIndividual(CLID VARCHAR(50), Surname VARCHAR(50), Initials VARCHAR(6), First1 VARCHAR(25),
@@ -443,7 +444,7 @@ CREATE PROCEDURE cs4_UpdateCompany(CLID VARCHAR(255), CompanyName VARCHAR(50), E
         k.InternetBanking = InternetBanking, k.OffshoreBanking = OffshoreBanking
     WHERE c.CLID = CLID //
 
--- S6: relationships (both directions), client defaults, assumptions.
+-- Relationships (both directions), client defaults, assumptions.
 CREATE PROCEDURE cs4_InsertClientRelationship(Related_CLID_1 VARCHAR(255), CLID_2 VARCHAR(255),
     Relationship_ID_3 INT, Relationship_ID_4 INT)
     INSERT INTO T_ClientRelationship (CLID, Related_CLID, Relationship_ID)
@@ -479,7 +480,7 @@ CREATE PROCEDURE SP_CheckClientAssumptionsPlan(CLID VARCHAR(255), PlanType TINYI
     WHERE g.CLID IS NULL AND g.PlanType = PlanType AND NOT EXISTS (SELECT * FROM T_ClientAssumptions a
         WHERE a.CLID = CLID AND a.PlanType = PlanType AND a.AssumptionType = g.AssumptionType) //
 
--- S7: addresses. The getters take the client and one key, or '0' for all of the client's.
+-- Addresses. The getters take the client and one key, or '0' for all of the client's.
 CREATE PROCEDURE cs4_InsertAddress(PKID VARCHAR(255), CLID VARCHAR(255), AddType_ID INT, szLine_1 VARCHAR(30),
     szLine_2 VARCHAR(30), szLine_3 VARCHAR(30), szSuburb VARCHAR(25), szPostalCode VARCHAR(25), fMailMerge INT,
     OccupationDate DATETIME, CountryID VARCHAR(255), State VARCHAR(255))
@@ -503,7 +504,7 @@ CREATE PROCEDURE cs4_GetAddresses(ID VARCHAR(255), AddressID VARCHAR(255))
         Country_ID, State
     FROM T_Address WHERE CLID = ID AND (AddressID = '0' OR Address_ID = AddressID) ORDER BY AddType_ID //
 
--- S8: phones and e-mail addresses (PhoneType_ID 1), and the call log.
+-- Phones and e-mail addresses (PhoneType_ID 1), and the call log.
 CREATE PROCEDURE cs4_InsertClientPhone(PKID VARCHAR(255), CLID VARCHAR(255), PhoneType_ID INT, szPhoneCode VARCHAR(30),
     szPhoneNo VARCHAR(100), szExt VARCHAR(30), CountryID VARCHAR(255))
 BEGIN
@@ -534,7 +535,7 @@ END //
 CREATE PROCEDURE cs4_GetPhoneLog(ID VARCHAR(255))
     SELECT * FROM T_PhoneLog WHERE PhoneLog_ID = ID OR Activity_ID = ID ORDER BY dtDate //
 
--- S9: bank accounts.
+-- Bank accounts.
 CREATE PROCEDURE cs4_InsertBank(PKID VARCHAR(255), CLID VARCHAR(255), Bank_ID INT, Branch VARCHAR(30),
     BranchCode VARCHAR(20), No VARCHAR(20), Type VARCHAR(30), Description TEXT, SubProductCode VARCHAR(50),
     Balance DECIMAL(19,4), AvailBalance DECIMAL(19,4), ODLimit DECIMAL(19,4), MinBalance DECIMAL(19,4),
@@ -571,7 +572,7 @@ CREATE PROCEDURE cs4_GetBanks(ID VARCHAR(255), BankID VARCHAR(255))
 
 DELIMITER ;
 
--- ==== 8. QuotaII connector =======================================================================
+-- ==== 7. QuotaII connector =======================================================================
 -- 006 CustomerQuery.IsDatabaseUpgraded counts the database as upgraded once this procedure exists.
 -- It returns one client's details: its T_Client row with its contact's particulars.
 DELIMITER //
@@ -583,9 +584,10 @@ CREATE PROCEDURE cs4_GetClientDetails(CLID VARCHAR(255))
 
 DELIMITER ;
 
--- ==== 7b. Lookup mappings, table editor, log events, XMLife, security ====
--- S17 keeps its rows in LUM_LookupMapping (section 3). S18: the external systems (LUSys_ID) and
--- their code mappings, a local Lookup/Lookup_Key against the system's Foreign_Lookup/Foreign_LU_Key;
+-- ==== 8. Lookup mappings, table editor, log events, XMLife, security ====
+-- Third-party code mappings keep their rows in LUM_LookupMapping (section 3). The external
+-- systems (LUSys_ID) and their code mappings, a local Lookup/Lookup_Key against the system's
+-- Foreign_Lookup/Foreign_LU_Key;
 -- T_OlifeMapping maps the descriptions Astute gives (a lookup name and one or two texts, for a plan)
 -- to an OLife code tc; a row without tc is a description still to be mapped.
 CREATE TABLE T_LookupSystem (LUSys_ID INT PRIMARY KEY, LUSys_Desc VARCHAR(255) NOT NULL);
@@ -601,7 +603,7 @@ CREATE TABLE T_OlifeMapping (
 INSERT INTO T_OlifeMapping (LookupName, AstuteDesc1, AstuteDesc2, tc) VALUES
     ('PolicyProductType', 'ENDOWMENT', NULL, '3'), ('PolicyProductType', 'RETIREMENT ANNUITY', NULL, '9'),
     ('PaymentMode', 'MONTHLY', NULL, '4'), ('PaymentMode', 'ANNUAL', NULL, '1');
--- S19: the tables the generic editor may edit and the fields it shows of each (TableFilter: the rows
+-- The tables the generic editor may edit and the fields it shows of each (TableFilter: the rows
 -- of the table an entry is for). An editable table has strDelete: NULL for a live row, READONLY for a
 -- row that may not be changed, any other text for a deleted one.
 CREATE TABLE T_EditTables (
@@ -615,11 +617,11 @@ INSERT INTO T_EditFields (EditTables_ID, FieldName, Caption, FieldType, FieldLen
     (1, 'Avocation_ID', 'Number', 'Integer', 4, 1), (1, 'F0', 'Pastime', 'Text', 100, 1), (2, 'F0', 'Title', 'Text', 100, 1);
 ALTER TABLE TL_Avocations MODIFY Avocation_ID INT NOT NULL AUTO_INCREMENT, ADD COLUMN strDelete VARCHAR(10);
 UPDATE TL_Avocations SET strDelete = 'READONLY' WHERE Avocation_ID = 1;
--- S20: usage log, one row per event type, user group, application and day, with a count.
+-- Usage log, one row per event type, user group, application and day, with a count.
 CREATE TABLE T_LogEvents (
     LogEvents_ID CHAR(36) NOT NULL PRIMARY KEY, LogEventType_ID INT, UserGroup_CLID CHAR(36), AppName VARCHAR(100),
     LogEventDate DATETIME, LogEventDayCount DECIMAL(18,2));
--- S24, S25: security groups, components (Functions and Rights hold RC4+hex text written by the code)
+-- Security groups, components (Functions and Rights hold RC4+hex text written by the code)
 -- and the users in each group.
 CREATE TABLE SEC_Group (SecGroupID CHAR(36) NOT NULL PRIMARY KEY, SecGroupDesc VARCHAR(255));
 CREATE TABLE SEC_Component (
@@ -634,7 +636,7 @@ INSERT INTO SEC_GroupUsers VALUES ('c3000000-0000-4000-8000-000000000001', 'a000
 
 DELIMITER //
 
--- S17: third-party code mappings. NULL filters are left out.
+-- Third-party code mappings. NULL filters are left out.
 CREATE PROCEDURE LUM_GetList(ThirdParty VARCHAR(50), ThirdPartyLookupTable VARCHAR(50), ThirdPartyLookupID VARCHAR(50),
     ThirdPartyLookupDescription VARCHAR(100), LocalLookupTable VARCHAR(50), LocalLookupTableGUID VARCHAR(50))
     SELECT m.Lookup_ID, m.ThirdParty, m.ThirdPartyLookupTable, m.ThirdPartyLookupID, m.ThirdPartyLookupDescription,
@@ -666,7 +668,7 @@ CREATE PROCEDURE LUM_UpdateRecord(Lookup_ID VARCHAR(50), ThirdParty VARCHAR(50),
 CREATE PROCEDURE LUM_DeleteRecord(Lookup_ID VARCHAR(50))
     DELETE FROM LUM_LookupMapping WHERE LUM_LookupMapping.Lookup_ID = Lookup_ID //
 
--- S18: external-system mappings. GetLookupSystem passes the system's description (in @LuSysID).
+-- External-system mappings. GetLookupSystem passes the system's description (in @LuSysID).
 CREATE PROCEDURE cs4_InsertMappingEntry(LuSysID INT, Lookup VARCHAR(50), LookupKey VARCHAR(50), ForLookup VARCHAR(50),
     ForLUKey VARCHAR(50))
     INSERT INTO T_LookupMappings (LUSys_ID, Lookup, Lookup_Key, Foreign_Lookup, Foreign_LU_Key)
@@ -701,7 +703,7 @@ BEGIN
     ORDER BY o.LookupName, o.AstuteDesc1, o.AstuteDesc2;
 END //
 
--- S20: usage log events. The filter takes the events of one day (any day for NULL), of a type and
+-- Usage log events. The filter takes the events of one day (any day for NULL), of a type and
 -- of a user group.
 CREATE PROCEDURE cs4_InsertLogEvents(LogEventTypeID VARCHAR(255), UserGroupCLID VARCHAR(255), AppName VARCHAR(100),
     LogEventDate DATETIME, LogEventDayCount DECIMAL(18,2))
@@ -726,7 +728,7 @@ CREATE PROCEDURE cs4_GetFilteredLogEvents(LogEventDate DATETIME, LogEventType_ID
         AND (UserGroup_CLID IS NULL OR e.UserGroup_CLID = UserGroup_CLID)
     ORDER BY e.LogEventDate, e.AppName //
 
--- S24, S25: the users in a security group; a component's description and functions.
+-- The users in a security group; a component's description and functions.
 CREATE PROCEDURE SEC_GetUsersOfSecurityGroup(pGroupID CHAR(36))
     SELECT u.UserGroup_CLID, u.LoginName, u.DisplayName
     FROM SEC_GroupUsers g INNER JOIN T_UsersGroups u ON g.UserGroup_CLID = u.UserGroup_CLID
@@ -736,7 +738,7 @@ CREATE PROCEDURE upmUpdate(ComponentID VARCHAR(255), Description VARCHAR(255), F
 
 DELIMITER ;
 
--- ==== 7a. Documents, notes, duplicate/archive, leads, activities ====
+-- ==== 9. Documents, notes, duplicate/archive, leads, activities ====
 -- A client's personal documents and notes share one store: a note is a row without a document
 -- path, its type in DocType_ID, title in Description, text in Content and date in dtCreate.
 CREATE TABLE T_DocumentPersonal (
@@ -784,7 +786,7 @@ CREATE TABLE T_LeadDetail (
 
 DELIMITER //
 
--- S10: personal documents. A given key is used; without one a GUID is made. The getter takes the
+-- Personal documents. A given key is used; without one a GUID is made. The getter takes the
 -- client, one key or '0' for all, and the document type.
 CREATE PROCEDURE cs4_InsertDocumentStore(DocumentPersonalID VARCHAR(255), CLID VARCHAR(255), sDocPath VARCHAR(255),
     Description VARCHAR(255), DocType_ID INT, ynPrivate BOOLEAN, sprivpass VARCHAR(50), dtCreate DATETIME,
@@ -810,7 +812,7 @@ CREATE PROCEDURE cs4_GetDocumentStores(ID VARCHAR(255), DocumentPersonalID VARCH
     WHERE CLID = ID AND DocType_ID = DocType AND (DocumentPersonalID = '0' OR DocumentPersonal_ID = DocumentPersonalID)
     ORDER BY dtCreate //
 
--- S11: notes, rows of the document store without a document path.
+-- Notes, rows of the document store without a document path.
 CREATE PROCEDURE cs4_InsertNotes(CLID VARCHAR(255), NoteType_ID INT, Title VARCHAR(100), Notes TEXT, Date DATETIME,
     User_ID VARCHAR(255))
 BEGIN
@@ -833,7 +835,7 @@ CREATE PROCEDURE cs4_GetNotes(CLID VARCHAR(255), NoteID VARCHAR(255))
     WHERE d.CLID = CLID AND d.sDocPath IS NULL AND (NoteID = '0' OR d.DocumentPersonal_ID = NoteID)
     ORDER BY d.dtCreate //
 
--- S12: the documents folder of a client (its name; the path comes from the user's settings).
+-- The documents folder of a client (its name; the path comes from the user's settings).
 CREATE PROCEDURE cs4_InsertDocumentsFolder(DocumentPersonalID VARCHAR(255), CLID VARCHAR(255), FolderName VARCHAR(255))
 BEGIN
     DECLARE NewID CHAR(36) DEFAULT COALESCE(NULLIF(DocumentPersonalID, ''), UUID());
@@ -849,7 +851,7 @@ CREATE PROCEDURE cs3_CheckIfFolderNameExists(FolderName VARCHAR(255), CLID VARCH
 CREATE PROCEDURE cs3_UpdateDocumentsFolder(FolderName VARCHAR(255), CLID VARCHAR(255))
     UPDATE T_DocumentsFolder f SET f.FolderName = FolderName WHERE f.CLID = CLID //
 
--- S13: duplicate a client for an archive. sp_CopyClientRows copies a table's rows of one client
+-- Duplicate a client for an archive. sp_CopyClientRows copies a table's rows of one client
 -- to another, giving each copy a new key (KeyColumn) unless KeyColumn is NULL.
 CREATE PROCEDURE sp_CopyClientRows(TableName VARCHAR(64), KeyColumn VARCHAR(64), OldClid CHAR(36), NewClid CHAR(36))
 BEGIN
@@ -917,7 +919,7 @@ CREATE PROCEDURE cs4_InsertArchiveRelationship(CLID VARCHAR(255), ArchiveCLID VA
     INSERT INTO T_ClientArchive (CLID, ArchiveCLID, ArchiveDesc, ArchiveComments, ArchiveDate)
     VALUES (CLID, ArchiveCLID, ArchiveDesc, ArchiveComments, ArchiveDate) //
 
--- S14: lead details, one row per activity.
+-- Lead details, one row per activity.
 CREATE PROCEDURE cs4_InsertLeadDetail(ActivityID VARCHAR(255), BusUntCD VARCHAR(2), LeadTypCD VARCHAR(2), SrcCD INT,
     PolTypCD VARCHAR(2), LeadNR INT, CollatSecurFlg VARCHAR(1), ClmAmt DOUBLE, DthDt DATETIME, SubmitDt DATETIME,
     BenAmt1 DOUBLE, BenTypCD1 VARCHAR(5), BenAmt2 DOUBLE, BenTypCD2 VARCHAR(5), BenAmt3 DOUBLE, BenTypCD3 VARCHAR(5),
@@ -962,7 +964,7 @@ CREATE PROCEDURE cs4_GetLeadCompleted(ActivityID VARCHAR(255))
     SELECT l.Activity_ID, a.CompletedDate FROM T_LeadDetail l INNER JOIN T_Activity a ON a.Activity_ID = l.Activity_ID
     WHERE l.Activity_ID = ActivityID AND a.CompletedDate IS NOT NULL //
 
--- S15: activities. Blank texts come as '' (NVarChar) and are kept as NULL; the database keeps
+-- Activities. Blank texts come as '' (NVarChar) and are kept as NULL; the database keeps
 -- LastUpdateDate. The lists leave deleted activities out and a blank filter out.
 CREATE PROCEDURE cs4_InsertActivity(User_CLID VARCHAR(255), CLID VARCHAR(255), Supplier_CLID VARCHAR(255),
     ParentActivity_ID VARCHAR(255), ActivityType_ID INT, Description TEXT, StartDate DATETIME, DueDate DATETIME,
