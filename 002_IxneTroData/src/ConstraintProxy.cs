@@ -31,7 +31,7 @@ namespace IxneTro.Data
         {
             get
             {
-                return (object)m_Constraint;
+                return m_Constraint;
             }
         }
         public IxneTro.Data.ConstraintType ConstraintType
@@ -50,7 +50,7 @@ namespace IxneTro.Data
             get
             {
                 // Built on first access and then reused, so repeated reads return the same proxy.
-                if (m_TableProxy == null) m_TableProxy = new DataTableProxy((object)m_Constraint.Table);
+                if (m_TableProxy == null) m_TableProxy = new DataTableProxy(m_Constraint.Table);
                 return m_TableProxy;
             }
         }

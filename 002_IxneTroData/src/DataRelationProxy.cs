@@ -36,7 +36,7 @@ namespace IxneTro.Data
             get { return m_DataRelation.ChildKeyConstraint == null ? null : new ForeignKeyConstraintProxy(m_DataRelation.ChildKeyConstraint); }
         }
         public IDataTableProxy ChildTable {
-            get { return new DataTableProxy((object)m_DataRelation.ChildTable); }
+            get { return new DataTableProxy(m_DataRelation.ChildTable); }
         }
         public string ParentColumns {
             get { return Utils.ColumnsToString(m_DataRelation.ParentColumns); }
@@ -45,7 +45,7 @@ namespace IxneTro.Data
             get { return m_DataRelation.ParentKeyConstraint == null ? null : new UniqueConstraintProxy(m_DataRelation.ParentKeyConstraint); }
         }
         public IDataTableProxy ParentTable {
-            get { return new DataTableProxy((object)m_DataRelation.ParentTable); }
+            get { return new DataTableProxy(m_DataRelation.ParentTable); }
         }
         /// <summary>
         /// The returned proxy's finalizer disposes this same DataSet when the proxy is collected.

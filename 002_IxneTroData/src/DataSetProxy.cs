@@ -120,19 +120,19 @@ namespace IxneTro.Data
         {
             // An index outside 0..TableCount-1 throws, whereas the name lookups return null for an
             // absent table.
-            return new DataTableProxy((object)m_DataSet.Tables[Index]);
+            return new DataTableProxy(m_DataSet.Tables[Index]);
         }
         public IDataTableProxy get_TableByName(string TableName)
         {
             DataTable dt = m_DataSet.Tables[TableName];
-            if(dt != null) return new DataTableProxy((object)dt);
+            if(dt != null) return new DataTableProxy(dt);
             return null;
         }
         public IDataTableProxy AddTable(string TableName) {
             // Tables.Add throws when the name is already in use.
             DataTable table = new DataTable(TableName);
             m_DataSet.Tables.Add(table);
-            return new DataTableProxy((object)table);
+            return new DataTableProxy(table);
         }
         public bool CanRemoveTable(object Table)
         {
