@@ -61,14 +61,14 @@ namespace IxneTro.Data.Firebird
 			
 			// Runs whatever was parsed last; after Clear this is null.
 			exec.Statements.AddRange(m_SqlStatements);
-			EventHandler<CommandExecutingEventArgs> hnd1 = null;
-			EventHandler<CommandExecutedEventArgs> hnd2 = null;
+			EventHandler<CommandExecutingEventArgs> executingHandler = null;
+			EventHandler<CommandExecutedEventArgs> executedHandler = null;
 			if (m_Events != null)
 			{
-				hnd1 = new EventHandler<CommandExecutingEventArgs>(DoCommandExecuting);
-				hnd2 = new EventHandler<CommandExecutedEventArgs>(DoCommandExecuted);
-				exec.CommandExecuting += hnd1;
-				exec.CommandExecuted += hnd2;
+				executingHandler = new EventHandler<CommandExecutingEventArgs>(DoCommandExecuting);
+				executedHandler = new EventHandler<CommandExecutedEventArgs>(DoCommandExecuted);
+				exec.CommandExecuting += executingHandler;
+				exec.CommandExecuted += executedHandler;
 			}
 			// The finally block removes the handlers even when a statement fails, so this batch
 			// object holds no references to the sink.
@@ -78,10 +78,10 @@ namespace IxneTro.Data.Firebird
 			}
 			finally
 			{
-				if (hnd1 != null)
-					exec.CommandExecuting -= hnd1;
-				if (hnd2 != null)
-					exec.CommandExecuted -= hnd2;
+				if (executingHandler != null)
+					exec.CommandExecuting -= executingHandler;
+				if (executedHandler != null)
+					exec.CommandExecuted -= executedHandler;
 			}
 		}
 		
