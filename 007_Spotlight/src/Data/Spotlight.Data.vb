@@ -255,18 +255,18 @@ Public Class DataHelper
     ''' <returns>String Login User Name</returns>
     ''' <remarks>Will only be used for logging</remarks>
     Friend Function GetLoginUserName() As String
-        Dim strPart3 As String
-        strPart3 = Me.GetPartOfToken(Me.EncryptedToken, 0)
-        Dim arr1 As String() = strPart3.Split(";"c)
-        If arr1.Length <> 0 Then
+        Dim strPart As String
+        strPart = Me.GetPartOfToken(Me.EncryptedToken, 0)
+        Dim arrEntries As String() = strPart.Split(";"c)
+        If arrEntries.Length <> 0 Then
             ' The user name is the ';'-separated entry that starts "user id=" or "uid=" (as
             ' SQLFunctions.BuildConnectionString writes them). The text between its first and
             ' second '=' is returned: for "dsn=d;uid=u;pwd=p;" the result is "u".
-            strPart3 = If(Array.Find(arr1, Function(e) e.Trim.ToLower.StartsWith("user id=") OrElse e.Trim.ToLower.StartsWith("uid=")), "")
-            If strPart3.Trim.Length > 0 Then
-                Dim arr2 As String() = strPart3.Split("="c)
-                If arr2.Length <> 0 Then
-                    Return (arr2(1).ToString)
+            strPart = If(Array.Find(arrEntries, Function(e) e.Trim.ToLower.StartsWith("user id=") OrElse e.Trim.ToLower.StartsWith("uid=")), "")
+            If strPart.Trim.Length > 0 Then
+                Dim arrNameValue As String() = strPart.Split("="c)
+                If arrNameValue.Length <> 0 Then
+                    Return arrNameValue(1)
                 Else
                     Return ""
                 End If
