@@ -1,9 +1,13 @@
 using System;
 using System.Collections.Generic;
 using System.Data;
+using System.Reflection;
 using IxneTro.Data;
 using IxneTro.Data.Odbc;
 using Xunit;
+
+// The jobs share one server; one test class at a time, as in 003 and 007.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
 
 namespace IxneTro.Data.Tests
 {
@@ -142,16 +146,14 @@ namespace IxneTro.Data.Tests
 			connection.Close();
 
 			// A collected proxy over the table's default view leaves that view to its other users.
-			ForgetDefaultViewProxy(table.Table);
-			GC.Collect();
-			GC.WaitForPendingFinalizers();
+			// Its finalizer is run here, as a collection would run it, without finalizing the
+			// other tests' ODBC objects on the finalizer thread.
+			DataViewProxy released = new DataViewProxy(table.Table, false);
+			released.MoveFirst();
+			GC.SuppressFinalize(released);
+			typeof(DataViewProxy).GetMethod("Finalize", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(released, null);
 			((DataTable)table.Table).Rows.Add(4, "Cog", 2);
 			Assert.Equal(3, ((DataTable)table.Table).DefaultView.Count);
-		}
-
-		static void ForgetDefaultViewProxy(object table)
-		{
-			new DataViewProxy(table, false).MoveFirst();
 		}
 
 		[Fact]
