@@ -11,7 +11,7 @@ Public Class DetailTests
         Dim objPerson As New Individual(strToken, False)
         Assert.True(objPerson.Refresh(GroupCLID, strCLID))
         Dim objAddress As Address = objPerson.Addresses.CreateAddress()
-        objAddress.AddressTypeID = 1 : objAddress.Line1 = "1 Main Road" : objAddress.Suburb = "Rondebosch" : objAddress.CountryID = SouthAfrica
+        objAddress.AddressTypeID = 1 : objAddress.Line1 = "1 Main Road" : objAddress.Suburb = "Rondebosch" : objAddress.CountryID = SouthAfrica : objAddress.OccupationDate = #3/1/2020#
         Assert.True(objPerson.Update())
         Dim objLoaded As New Address(strToken, False, strCLID)
         Assert.True(objLoaded.Refresh(objAddress.AddressID))
@@ -20,6 +20,8 @@ Public Class DetailTests
         Assert.True(objLoaded.Update())
         Dim strPostal As String = objLoaded.CreateAddress2(strCLID, 2, "PO Box 1")
         Assert.Equal({"2 Main Road", "PO Box 1"}, objLoaded.GetAddresses().Tables("Address").Rows.Cast(Of DataRow).Select(Function(r) r("szLine_1")))
+        Assert.True(objLoaded.Refresh(strPostal))
+        Assert.Equal(New Date(), objLoaded.OccupationDate)
         Assert.True(objLoaded.DeleteAddress(strPostal))
         Assert.Equal(1, objLoaded.GetAddresses().Tables(0).Rows.Count)
     End Sub

@@ -465,10 +465,12 @@ Namespace ClientServices.Client
                 Suburb = SQLFunctions.GetFieldValue(objDataRow, "szSuburb")
                 PostalCode = SQLFunctions.GetFieldValue(objDataRow, "szPostalCode")
                 MailMerge = SQLFunctions.GetFieldValue(objDataRow, "fMailMerge")
-                ' A NULL date is skipped, so OccupationDate keeps whatever it held before: Date's
-                ' default on a new object, or the previous address's date after Refresh.
+                ' A NULL date resets OccupationDate to Date's default, so no earlier value is kept
+                ' after Refresh.
                 If Not (objDataRow.Item("OccupationDate") Is System.DBNull.Value) Then
                     OccupationDate = CType(SQLFunctions.GetFieldValue(objDataRow, "OccupationDate"), Date)
+                Else
+                    OccupationDate = Nothing
                 End If
                 ' ToString keeps CountryID and State from being Nothing when the column value is
                 ' missing.
