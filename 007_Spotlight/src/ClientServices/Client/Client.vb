@@ -714,13 +714,13 @@ Partial Public Class Client
                 With ProviderType
                     If .Equals(Spotlight.data.ProviderType.SQL) Then
                         IDBDataParameter(0) = SQLFunctions.InitializeParameter("@PageSize", SqlDbType.Int, 4, PageSize)
-                        IDBDataParameter(1) = SQLFunctions.InitializeParameter("@ID", SqlDbType.VarChar, 255, strRecordTypes)
-                        IDBDataParameter(2) = SQLFunctions.InitializeParameter("@ID", SqlDbType.VarChar, 255, Include)
-                        IDBDataParameter(3) = SQLFunctions.InitializeParameter("@ID", SqlDbType.VarChar, 255, GroupID)
-                        IDBDataParameter(4) = SQLFunctions.InitializeParameter("@ID", SqlDbType.VarChar, 255, CLID)
-                        IDBDataParameter(5) = SQLFunctions.InitializeParameter("@ID", SqlDbType.VarChar, 255, DisplayName)
-                        IDBDataParameter(6) = SQLFunctions.InitializeParameter("@ID", SqlDbType.VarChar, 255, ReferenceNumber)
-                        IDBDataParameter(7) = SQLFunctions.InitializeParameter("@ID", SqlDbType.VarChar, 255, ClientCode)
+                        IDBDataParameter(1) = SQLFunctions.InitializeParameter("@RecordTypes", SqlDbType.VarChar, 255, strRecordTypes)
+                        IDBDataParameter(2) = SQLFunctions.InitializeParameter("@Include", SqlDbType.Bit, 1, Include)
+                        IDBDataParameter(3) = SQLFunctions.InitializeParameter("@GroupID", SqlDbType.VarChar, 255, GroupID)
+                        IDBDataParameter(4) = SQLFunctions.InitializeParameter("@CLID", SqlDbType.VarChar, 255, CLID)
+                        IDBDataParameter(5) = SQLFunctions.InitializeParameter("@DisplayName", SqlDbType.VarChar, 255, DisplayName)
+                        IDBDataParameter(6) = SQLFunctions.InitializeParameter("@RefNumber", SqlDbType.VarChar, 50, ReferenceNumber)
+                        IDBDataParameter(7) = SQLFunctions.InitializeParameter("@ClientCode", SqlDbType.VarChar, 50, ClientCode)
                     End If
                 End With
             End With
