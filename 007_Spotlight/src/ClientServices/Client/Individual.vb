@@ -1003,7 +1003,7 @@ Namespace ClientServices.Client
                     ' without a contact row is not returned. Rows with fdelete = 1 and record
                     ' types 7, 15 and 16 are left out, and only the clients of GroupCLID are
                     ' searched.
-                    strSQL &= "FROM T_Client " & _
+                    strSQL &= " FROM T_Client " & _
                     "INNER JOIN T_Contact ON T_Client.CLID = T_Contact.CLID LEFT OUTER JOIN " & _
                     "T_ClientCo ON T_Client.CLID = T_ClientCo.CLID " & _
                     "WHERE T_Client.fdelete <> 1 AND NOT T_Client.RecordType_ID IN (7,15,16) And T_Client.UserGroup_CLID = " & .PrepareGUIDForSP(GroupCLID)
@@ -1071,10 +1071,9 @@ Namespace ClientServices.Client
             Dim objDataSet As DataSet = Nothing
 
             Try
-                ' In Visual Basic a string compared with = Nothing is also equal when it is empty,
-                ' so two empty strings take the error branch here. Two values made only of spaces
-                ' are caught by the Trim test.
-                If FirstName = Nothing And Surname = Nothing OrElse FirstName.Trim.Length = 0 And Surname.Trim.Length = 0 Then
+                ' A name that is Nothing counts as empty, so two empty or missing names take the
+                ' error branch here. Two values made only of spaces are caught by the Trim test.
+                If (FirstName Is Nothing OrElse FirstName.Trim.Length = 0) AndAlso (Surname Is Nothing OrElse Surname.Trim.Length = 0) Then
 
                     strXML = "<XML><Error>No Firstname or Surname supplied for query.</Error></XML>"
 
