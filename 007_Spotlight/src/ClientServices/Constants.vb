@@ -21,7 +21,7 @@ Public Module Constants
     '************************************
     'ISODate
     '************************************
-    Public Const ISODate As String = "yyyy-MM-dd HH:nn:ss"
+    Public Const ISODate As String = "yyyy-MM-dd HH:mm:ss"
     Public Const NullString As String = ""
 
     '******************************************
