@@ -307,6 +307,9 @@ Namespace ClientServices.Documents
 
             Try
                 With SQLFunctions
+                    ' The flag is cleared first so that DeleteFolder only removes a folder made by
+                    ' this call.
+                    m_blnFolderCreated = False
                     strBaseFolder = GetDocumentsFolderPath()
                     If strBaseFolder.Trim.Length = 0 Then
                         Throw New Exception("Unable to retrieve Client Document Folder Path")
@@ -471,6 +474,7 @@ Namespace ClientServices.Documents
             Dim strOrigFolderName As String
             Try
                 blnReturn = False
+                m_blnFolderRenamed = False
                 ' Or does not short-circuit, so both ids are trimmed. A Nothing argument raises an
                 ' exception, which the catch wraps.
                 If CLID.Trim().Length = 0 Or GroupCLID.Trim().Length = 0 Then
@@ -492,6 +496,9 @@ Namespace ClientServices.Documents
                     'only update the windows folder name when the orig folder name it not the same as the current folder name for the unique client 
                     If (Trim(strOrigFolderName) <> "") Then
                         If Directory.Exists(strMainFolderPath + "\" + strOrigFolderName) = True Then
+                            If Not IsInsideBaseFolder(strMainFolderPath, strMainFolderPath + "\" + strCurrentFolderName) Then
+                                Throw New Exception("The folder name is not valid for the Client Document Folder Path")
+                            End If
                             'Check the current folder name is same as orig folder name due to same client type and same name. if so then will not update
                             If Directory.Exists(strMainFolderPath + "\" + strCurrentFolderName) = False Then
                                 Directory.Move(strMainFolderPath + "\" + strOrigFolderName, strMainFolderPath + "\" + strCurrentFolderName)
@@ -554,10 +561,12 @@ Namespace ClientServices.Documents
 
                 End With
             Catch ex As Exception
-                ' FolderName here still holds the name loaded before the rename, so this moves the
-                ' folder back. It also clears the rename flag before the caller's own rollback
-                ' runs.
-                RollBackFolderRename(FolderName, Folder)
+                ' After a rename, FolderName still holds the name loaded before it, so this moves the
+                ' folder back and clears the rename flag before the caller's own rollback runs. After
+                ' a create it already holds the new name, and nothing is moved.
+                If FolderName <> Folder Then
+                    RollBackFolderRename(FolderName, Folder)
+                End If
                 Throw New Exception(ex.ToString())
             End Try
             Return blnReturn
@@ -635,7 +644,7 @@ Namespace ClientServices.Documents
             Dim objClient As Client.Client
             Dim objClientPerson As Client.Individual
             Dim strReturnValue As String = ""
-            Dim strFolderName As String
+            Dim strFolderName As String = ""
             Try
                 'We now need to get the folder name for the client that is : Client name + (DOB)
                 If UseTransactions = True Then
