@@ -267,7 +267,7 @@ Namespace ClientServices.Utilities
                                 IsDirty = False
                             End If
                         Case ClassMode.Insert
-                            If CreateLogEvents(LogEventsID, LogEventTypeID, UserGroupCLID, AppName, LogEventDate, LogEventDayCount) Then
+                            If CreateLogEvents(m_strLogEventsID, LogEventTypeID, UserGroupCLID, AppName, LogEventDate, LogEventDayCount) Then
                                 blnRetVal = True
                                 IsDirty = False
                                 ClassMode = ClassMode.Edit
