@@ -1282,7 +1282,7 @@ Namespace ClientServices.Utilities
                 End If
 
                 If UseTransactions Then
-                    objDataSet = GetDataSet(Token, CommandType.Text, strSQL, Nothing, "RelationshipType")
+                    objDataSet = GetDataSet(CommandType.Text, strSQL, Nothing, "RelationshipType")
                 Else
                     objDataSet = GetDataSet(Token, CommandType.Text, strSQL, Nothing, "RelationshipType")
                 End If
