@@ -25,7 +25,7 @@ Public Class RulesTests
         Assert.Equal("null", PrepareGUIDForSP(""))
         Assert.Equal(CByte(1), PrepareBoolForSP(True))
         Assert.Equal("null", PrepareDateForSP(New DateTime(), False))
-        Assert.StartsWith("'1980-05-04 ", PrepareDateForSP(#5/4/1980 1:30:00 PM#, False))
+        Assert.Equal("'1980-05-04T13:30:00'", PrepareDateForSP(#5/4/1980 1:30:00 PM#, False))
     End Sub
 
 End Class

@@ -8,7 +8,7 @@ Imports ADODB
 Namespace Data
 Public Class SQLFunctions
 
-    Public Const ISOSQLDate As String = "yyyy-MM-dd hh:mm:ss tt"
+    Public Const ISOSQLDate As String = "yyyy-MM-ddTHH:mm:ss"
 
     Public Shared Function InitializeParameter(ByVal ParameterName As String, ByVal ParmaterType As System.Data.SqlDbType, ByVal Size As Integer, ByVal ParameterValue As Object, ByVal IsLookup As Boolean) As IDbDataParameter
 
@@ -209,20 +209,20 @@ Public Class SQLFunctions
             strGuid = strGuid.Replace("}", "")
 
             'javascript provides quotes
-            If strGuid.StartsWith("'") = False Then
+            If strGuid.StartsWith("'") Then
 
-                strGuid = "'" & strGuid
+                strGuid = strGuid.Substring(1)
 
             End If
 
             'javascript provides quotes
-            If strGuid.EndsWith("'") = False Then
+            If strGuid.EndsWith("'") Then
 
-                strGuid = strGuid & "'"
+                strGuid = strGuid.Substring(0, strGuid.Length - 1)
 
             End If
 
-            Return strGuid
+            Return "'" & CleanUpSQLParamStr(strGuid) & "'"
 
         End If
 
@@ -304,7 +304,7 @@ Public Class SQLFunctions
             strNewString = ("Provider=" & strProvider & ";Data source=" & strDatasource & ";" & strNewString)
 
             'Get Catalog from registry if not passed in
-            If (File.Exists(Datasource) = False) Then
+            If (File.Exists(strDatasource) = False) Then
                 Dim strInitialCatalog As String
                 If (Catalog.Trim.Length = 0) Then
 

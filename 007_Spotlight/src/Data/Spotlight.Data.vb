@@ -539,8 +539,6 @@ Public Class DataHelper
             If IDBCommand.CommandType = CommandType.Text Then
                 ' T-SQL "SET IDENTITY_INSERT table ON|OFF" is dropped: MariaDB takes a given key in an AUTO_INCREMENT column.
                 strText = Regex.Replace(strText, "\bSET\s+IDENTITY_INSERT\s+\S+\s+(ON|OFF)\b", "", RegexOptions.IgnoreCase).Trim
-                ' Date literals of SQLFunctions.ISOSQLDate ('yyyy-MM-dd hh:mm:ss AM') go in 24-hour form: MariaDB ignores AM/PM.
-                strText = Regex.Replace(strText, "'(\d{4}-\d\d-\d\d \d\d:\d\d:\d\d [AP]M)'", Function(m) "'" & DateTime.ParseExact(m.Groups(1).Value, SQLFunctions.ISOSQLDate, New System.Globalization.DateTimeFormatInfo).ToString("yyyy-MM-dd HH:mm:ss") & "'")
             End If
             Dim objExec As Match = Regex.Match(strText, "^EXEC(UTE)?\s+([\w.]+)\s*(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             Dim objIf As Match = Regex.Match(strText, "^IF\s+(.+?)\s+(SELECT\s.+?)\s+ELSE\s+(SELECT\s.+)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
