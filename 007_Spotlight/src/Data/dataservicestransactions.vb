@@ -600,7 +600,7 @@ Namespace Data
 
 		Public Sub Serialize(ByVal Filename As String)
 
-			Dim Writer As TextWriter
+			Dim Writer As TextWriter = Nothing
 			Dim Serializer As XmlSerializer
 
 			Try
@@ -617,6 +617,9 @@ Namespace Data
 			Catch ex As Exception
                 Throw New Exception(ex.ToString)
 			Finally
+				If Writer Is Nothing = False Then
+					Writer.Close()
+				End If
 				Writer = Nothing
 				Serializer = Nothing
 			End Try
@@ -639,6 +642,9 @@ Namespace Data
 			Catch ex As Exception
                 Throw New Exception(ex.ToString)
 			Finally
+				If Stream Is Nothing = False Then
+					Stream.Close()
+				End If
 				Stream = Nothing
 				Serializer = Nothing
 			End Try
@@ -1078,13 +1084,13 @@ Namespace Data
         Public Function GetDataSet(ByVal QueryType As CommandType, ByVal CommandText As String, ByVal CommandParameters() As System.Data.IDbDataParameter) As Boolean
             Dim blnResult As Boolean = False
 
-            ' This overload begins the missing transaction on the current helper's connection
-            ' instead of building a new helper.
+            ' Like the other overloads, this one builds a new helper, connection and transaction
+            ' when the transaction is missing.
             Try
                 'Ensure that we have a connection. 
                 If Me.Transaction Is Nothing = True Then
                     'The transaction was nolonger there, but the call is trying to use it.
-                    m_objTransaction = m_objDataHelper.Connection.BeginTransaction()
+                    Call InitialiseDataTransaction()
                 End If
 
                 'Ensure that the connection object is reset to prevent the previous dataset from being used. 
