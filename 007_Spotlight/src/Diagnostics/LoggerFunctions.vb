@@ -48,11 +48,14 @@ Namespace Diagnostics
             If Not System.Diagnostics.EventLog.Exists("Spotlight") Then
                 Key = LocalMachine
                 Key = Key.OpenSubKey("System\CurrentControlSet\Services\Eventlog", True)
+                Dim EventlogKey As RegistryKey = Key
                 Key = Key.CreateSubKey("Spotlight")
+                EventlogKey.Close()
                 ' * ----------------------------------------------------------------------
                 ' * Something pooped the reg out
                 ' * ----------------------------------------------------------------------
                 Key.SetValue("Sources", "REG_MULTI_SZ")
+                Key.Close()
             End If
 
             Dim myEventLog As New System.Diagnostics.EventLog("Spotlight")
@@ -71,6 +74,7 @@ Namespace Diagnostics
             ' * ----------------------------------------------------------------------
             ' * Clean up
             ' * ----------------------------------------------------------------------
+            myEventLog.Dispose()
             myEventLog = Nothing
 
         End Sub
@@ -97,7 +101,10 @@ Namespace Diagnostics
             If Not System.Diagnostics.EventLog.Exists("Spotlight") Then
                 Key = LocalMachine
                 Key = Key.OpenSubKey("System\CurrentControlSet\Services\Eventlog", True)
+                Dim EventlogKey As RegistryKey = Key
                 Key = Key.CreateSubKey("Spotlight")
+                EventlogKey.Close()
+                Key.Close()
             End If
 
             Dim myEventLog As New System.Diagnostics.EventLog("Spotlight")
@@ -114,6 +121,7 @@ Namespace Diagnostics
             ' * ----------------------------------------------------------------------
             ' * Clean up
             ' * ----------------------------------------------------------------------
+            myEventLog.Dispose()
             myEventLog = Nothing
 
         End Sub
