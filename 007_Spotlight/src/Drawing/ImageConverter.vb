@@ -7,6 +7,8 @@ Namespace Drawing
     ''' </summary>
     Public NotInheritable Class ImageConverter
 
+        Private Declare Function DestroyIcon Lib "user32.dll" (ByVal hIcon As IntPtr) As Boolean
+
 #Region "Static Methods"
 
         ''' <summary>
@@ -61,7 +63,14 @@ Namespace Drawing
                     Dim objBitmap As Bitmap = DirectCast(Sender, Bitmap)
                     ' The Icon is built from an unmanaged icon handle that GetHicon creates from
                     ' the bitmap.
-                    objIcon = Icon.FromHandle(objBitmap.GetHicon)
+                    Dim hIcon As IntPtr = objBitmap.GetHicon
+                    Try
+                        Using objTemp As Icon = Icon.FromHandle(hIcon)
+                            objIcon = DirectCast(objTemp.Clone, Icon)
+                        End Using
+                    Finally
+                        DestroyIcon(hIcon)
+                    End Try
                 ElseIf TypeOf Sender Is Icon Then
                     ' The same Icon instance comes back, not a copy.
                     objIcon = DirectCast(Sender, Icon)
