@@ -114,13 +114,14 @@ Public Class CommandLineRules
         Assert.Throws(Of System.Exception)(Function() New CommandLine("/Level:1 /level:2"))
         Assert.Throws(Of System.Exception)(Function() New CommandLine("/Level"))
         Dim objLine As New CommandLine("/Level:1")
-        Assert.Throws(Of System.Exception)(Sub() objLine("LEVEL") = "2")
+        objLine("LEVEL") = "2"
+        Assert.Equal("2", objLine.GetValue(1))
         Assert.Throws(Of IndexOutOfRangeException)(Function() objLine.GetValue(2))
     End Sub
 
     <Fact>
-    Public Sub AnEmptyValueTakesTheRestOfTheLine()
-        Assert.Equal("/A:/B:2 ", New CommandLine("/A: /B:2").StreamOut())
+    Public Sub AnEmptyValueLeavesTheNextParameters()
+        Assert.Equal("/A: /B:2 ", New CommandLine("/A: /B:2").StreamOut())
     End Sub
 
 End Class

@@ -97,9 +97,13 @@ Public NotInheritable Class CommandLine
                     .Name = Name
                     .Value = Value
                 End With
-                ' The name is the collection key, so setting a name that is already present throws
-                ' instead of replacing the value. Keys of a Visual Basic Collection ignore case.
-                m_colCommandLineParameters.Add(objNameValue, objNameValue.Name)
+                ' The name is the collection key, so setting a name that is already present
+                ' replaces the value in place. Keys of a Visual Basic Collection ignore case.
+                If m_colCommandLineParameters.Contains(objNameValue.Name) Then
+                    m_colCommandLineParameters.Item(objNameValue.Name).Value = Value
+                Else
+                    m_colCommandLineParameters.Add(objNameValue, objNameValue.Name)
+                End If
             Catch e As System.Exception
                 Throw New System.Exception(e.ToString())
             Finally
@@ -168,11 +172,11 @@ Public NotInheritable Class CommandLine
                 ' A value ends at the first space, so values cannot hold spaces.
                 ' "/FileName:huey.xml /Level:3" stores "huey.xml" and "3", both as strings.
                 foundSpace = CommandLine.IndexOf(" ")
-                ' A space at position 0, as after an empty value, is treated like no space: the
-                ' whole trimmed remainder becomes the value and the loop ends.
-                If foundSpace > 0 Then
+                ' A space at position 0, as after an empty value, gives an empty value and the
+                ' following parameters are still read.
+                If foundSpace >= 0 Then
                     objNameValue.Value = CommandLine.Substring(0, foundSpace)
-                Else ' * > 0
+                Else ' * >= 0
                     objNameValue.Value = CommandLine.Trim
                 End If
                 ' A repeated name, compared without case, makes Add throw because names are the
@@ -180,11 +184,11 @@ Public NotInheritable Class CommandLine
                 m_colCommandLineParameters.Add(objNameValue, objNameValue.Name)
                 objNameValue = Nothing
 
-                If foundSpace > 0 Then
+                If foundSpace >= 0 Then
                     ' Skips the value and its one separating space; extra spaces are passed over
                     ' by the next IndexOf("/").
                     CommandLine = CommandLine.Remove(0, foundSpace + 1)
-                Else ' * > 0
+                Else ' * >= 0
                     CommandLine = ""
                 End If
             End While
