@@ -43,10 +43,9 @@ Public NotInheritable Class ExceptionManager
           SPos = ExceptionString.IndexOf("  at System.")
           Do While SPos > 0
             Dim SPos2 As Int32
-            SPos2 = ExceptionString.IndexOf("  at System.", SPos + 1)
+            SPos2 = ExceptionString.IndexOf("  at ", SPos + 1)
             If SPos2 = -1 Then
-              SPos2 = ExceptionString.IndexOf("  at ", SPos + 1)
-              SPos2 = SPos2 + 2
+              SPos2 = ExceptionString.Length
             End If
             ExceptionString = ExceptionString.Remove(SPos, SPos2 - SPos)
             SPos = ExceptionString.IndexOf("  at System.")
