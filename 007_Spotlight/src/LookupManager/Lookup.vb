@@ -47,10 +47,10 @@ Namespace LookupManager
                         ds = GetDataSet(Token, CommandType.StoredProcedure, "LUM_GetList", IDBDataParameter, "List")
                     End If
                 End With
-            Catch ex As Exception
+            Catch ex As System.Exception
                 ' Callers can only catch Exception here. The original type is lost, but its full
                 ' text, including the stack trace, is kept in the message.
-                Throw New Exception(ex.ToString())
+                Throw New System.Exception(ex.ToString())
             End Try
             Return ds
         End Function
@@ -78,8 +78,8 @@ Namespace LookupManager
                     ds = GetDataSet(Token, CommandType.Text, strSQL, Nothing, "")
                 End If
 
-            Catch ex As Exception
-                Throw New Exception(ex.ToString())
+            Catch ex As System.Exception
+                Throw New System.Exception(ex.ToString())
             End Try
             Return ds
         End Function
@@ -115,8 +115,8 @@ Namespace LookupManager
                         End If
                     End If
                 End With
-            Catch ex As Exception
-                Throw New Exception(ex.ToString())
+            Catch ex As System.Exception
+                Throw New System.Exception(ex.ToString())
             End Try
             Return LocalLookupID
         End Function
@@ -152,8 +152,8 @@ Namespace LookupManager
 
                 End With
 
-            Catch ex As Exception
-                Throw New Exception(ex.ToString())
+            Catch ex As System.Exception
+                Throw New System.Exception(ex.ToString())
             End Try
 
             Return Inserted
@@ -189,8 +189,8 @@ Namespace LookupManager
 
                 End With
 
-            Catch ex As Exception
-                Throw New Exception(ex.ToString())
+            Catch ex As System.Exception
+                Throw New System.Exception(ex.ToString())
             End Try
 
             Return Updated
@@ -219,8 +219,8 @@ Namespace LookupManager
 
                 End With
 
-            Catch ex As Exception
-                Throw New Exception(ex.ToString())
+            Catch ex As System.Exception
+                Throw New System.Exception(ex.ToString())
             End Try
 
             Return Deleted
