@@ -22,6 +22,7 @@ Namespace Resources
             Catch SystemException As System.Exception
                 Throw New System.Exception(SystemException.ToString)
             Finally
+                If ResourceSetObject IsNot Nothing Then ResourceSetObject.Dispose()
                 ResourceSetObject = Nothing
             End Try
 
