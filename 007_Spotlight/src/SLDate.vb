@@ -23,8 +23,8 @@ Public NotInheritable Class SLDate
         ' A 29 February birth date moves to 28 February in a non-leap year.
         dtmBirthDate = dtmBirthDate.AddYears(Now.Year - dtmBirthDate.Year)
 
-        ' Ceiling turns a span just under whole years into that whole number. For example, 24
-        ' years with 6 leap days is 8766 days, and 8766 / 365.28 = 23.998, which gives 24.
+        ' The rounded-up years are counted in calendar years. For example, 24 years with 6 leap
+        ' days is 8766 days, which gives 24.
         lngAge = CLng(Spotlight.SLDate.GetYearsDifference(DateOfBirth, dtmBirthDate, False))
 
         ' Now includes the time, so on the birthday itself after midnight the day counts as
@@ -74,10 +74,17 @@ Public NotInheritable Class SLDate
                 Else
                     If FloorResult Then
                         ' 365.28 days count as one year. For example, 400 days gives 1 here
-                        ' and 2 with Ceiling.
+                        ' and 2 when rounded up.
                         lngAge = CType(Math.Floor(objTimeSpan.Days / 365.28), Int32)
                     Else
-                        lngAge = CType(Math.Ceiling(objTimeSpan.Days / 365.28), Int32)
+                        Dim intYears As Int32 = EndDate.Year - StartDate.Year
+                        If StartDate.AddYears(intYears) > EndDate Then
+                            intYears = intYears - 1
+                        End If
+                        If StartDate.AddYears(intYears) < EndDate Then
+                            intYears = intYears + 1
+                        End If
+                        lngAge = intYears
                     End If
                 End If
             End If

@@ -153,6 +153,7 @@ Public Class JobTests
     Public Sub AgesAndYearDifferences()
         Assert.Equal(1, Spotlight.SLDate.GetYearsDifference(#1/1/2000#, #2/4/2001#, True))
         Assert.Equal(2, Spotlight.SLDate.GetYearsDifference(#1/1/2000#, #2/4/2001#, False))
+        Assert.Equal(1, Spotlight.SLDate.GetYearsDifference(#3/1/2023#, #3/1/2024#, False))
         Assert.Equal(31L, Spotlight.SLDate.GetAgeAtNextBirthday(New Date(Today.Year - 30, Today.Month, 1)))
     End Sub
 
