@@ -55,7 +55,7 @@ Module UtilityFunctions
         If IsNothing(char_Renamed) Then
             char_Renamed = " "
         End If
-        If char_Renamed = "" Then
+        If CStr(char_Renamed) = "" Then
             char_Renamed = " "
         End If
         If IsNothing(Align) Then
@@ -76,12 +76,12 @@ Module UtilityFunctions
                 pad_Renamed = New String(PadChar, Length) ' Replicate char_Renamed
                 '' Append the pad string and extract the leftmost characters
                 PaddedString = Microsoft.VisualBasic.Left(Trim(CStr(S)) & pad_Renamed, Length)
-            Case PAD_CENTRE	'BUG_UF02
+            Case PAD_CENTRE
                 Dim OrigStringLength As Short
                 Dim PadLength As Short
                 OrigStringLength = CShort(Len(Trim(CStr(S)))) 'UPGRADE_WARNING: Couldn't resolve default property of object S. Click for more: 'ms-help://MS.VSCC.7.1033/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
 
-                PadLength = CShort((Length - OrigStringLength) / 2#) 'BUG_UF02
+                PadLength = CShort(Math.Max((Length - OrigStringLength) / 2#, 0#))
                 pad_Renamed = New String(PadChar, PadLength) ' Replicate char_Renamed
                 '' Centre the string left and right and crop to make same size as original.
                 PaddedString = Microsoft.VisualBasic.Left(pad_Renamed + S + pad_Renamed, Length)
