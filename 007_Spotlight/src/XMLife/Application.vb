@@ -153,6 +153,9 @@ Namespace XMLife
                         End If
                     End If
                 End If
+            Catch ex As SpotlightXMLifeDuplicatesException
+                XMLLifeFunctions.RollbackTransaction(objTransaction)
+                Throw ex
             Catch ex As SpotlightXMLifeWrongCodeException
                 ' objTransaction is still Nothing if the failure came before it was created.
                 ' Exceptions rethrown by the inner handler also arrive here, so
@@ -285,6 +288,8 @@ Namespace XMLife
             Dim blnSuccess As Boolean = False
             Try
                 blnSuccess = UpdateParty(Enums.PartyType.Person, XMLifeStream)
+            Catch ex As SpotlightXMLifeDuplicatesException
+                Throw ex
             Catch ex As SpotlightXMLifeWrongCodeException
                 Throw ex
             Catch ex As System.Exception
@@ -297,6 +302,8 @@ Namespace XMLife
             Dim blnSuccess As Boolean = False
             Try
                 blnSuccess = UpdateParty(Enums.PartyType.Institution, XMLifeStream)
+            Catch ex As SpotlightXMLifeDuplicatesException
+                Throw ex
             Catch ex As SpotlightXMLifeWrongCodeException
                 Throw ex
             Catch ex As System.Exception
