@@ -35,12 +35,14 @@ Public Class XMLifeImportTests
         Dim objBanking As XmlElement = objPerson.SelectSingleNode("OLifE/Holding/Banking")
         Assert.Equal({"7001", "1", "Second Bank"}, {objBanking("AccountNumber").InnerText, objBanking("BankAcctType").GetAttribute("tc"), objBanking("BankName").InnerText})
 
-        ' The exported document, edited, updates the person: a changed name and marital status, a new address.
+        ' The exported document, edited, updates the person: a changed name and marital status, a new address
+        ' and no birth date, which leaves the stored one as it is.
         objParty("Person")("FirstName").InnerText = "Anne"
         objParty("Person")("MarStat").SetAttribute("tc", "1")
         Dim objPostal As XmlElement = objPerson.CreateElement("Address")
         objPostal.InnerXml = "<AddressTypeCode tc='2'/><Line1>PO Box 9</Line1>"
         objParty.InsertAfter(objPostal, objParty("Address"))
+        objParty("Person").RemoveChild(objParty("Person")("BirthDate"))
         Assert.True(New Application(strToken, False).UpdatePerson(objPerson.OuterXml))
         objPerson = Load(New Application(strToken, False).GetPerson(strCLID))
         objParty = objPerson.SelectSingleNode("OLifE/Party")

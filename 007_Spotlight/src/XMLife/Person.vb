@@ -368,7 +368,7 @@ Namespace XMLife
                     'Here we calculate the retiement age
                     Dim intRetireAge As Integer = SLDate.GetYearsDifference(dteDateOfBirth, dteRetirementDate, False)
                     ' On insert, any result that is not above zero becomes 65. On update the
-                    ' computed value is stored as it is, even zero or negative.
+                    ' computed value is stored as it is when both dates are given.
                     If (ClassMode = Enums.ClassMode.Insert) Then
                         If (intRetireAge <> 65) And (intRetireAge > 0) Then
                             .RetirementAge = intRetireAge
@@ -377,7 +377,9 @@ Namespace XMLife
                         End If
 
                     Else
-                        .RetirementAge = intRetireAge
+                        If XMLLifeFunctions.HasElement(Me.FirstParty, "Person/EstRetireDate") AndAlso XMLLifeFunctions.HasElement(Me.FirstParty, "Person/BirthDate") Then
+                            .RetirementAge = intRetireAge
+                        End If
 
                     End If
 
@@ -404,7 +406,9 @@ Namespace XMLife
                     End If
 
                     'OLifE/Party/Person/BirthDate
-                    .DateOfBirth = dteDateOfBirth
+                    If (ClassMode = Enums.ClassMode.Insert) OrElse XMLLifeFunctions.HasElement(Me.FirstParty, "Person/BirthDate") Then
+                        .DateOfBirth = dteDateOfBirth
+                    End If
 
                     'OLifE/Party/Person/HighestEducationalLevel 'tc
                     If XMLLifeFunctions.HasElement(Me.FirstParty, "Person/HighestEducationalLevel", "tc") Then
