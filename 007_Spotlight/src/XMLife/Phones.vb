@@ -319,6 +319,10 @@ Namespace XMLife
 
                 Next
 
+            Catch exSL As SpotlightXMLifeWrongCodeException
+
+                Throw exSL
+
             Catch ex As Exception
 
                 Throw New Exception(ex.ToString)
