@@ -77,10 +77,9 @@ Public NotInheritable Class SLDate
                         ' and 2 when rounded up.
                         lngAge = CType(Math.Floor(objTimeSpan.Days / 365.28), Int32)
                     Else
+                        ' StartDate moved into the year before EndDate's always lies before
+                        ' EndDate, so the years are EndDate's year less StartDate's, or one more.
                         Dim intYears As Int32 = EndDate.Year - StartDate.Year
-                        If StartDate.AddYears(intYears) > EndDate Then
-                            intYears = intYears - 1
-                        End If
                         If StartDate.AddYears(intYears) < EndDate Then
                             intYears = intYears + 1
                         End If
