@@ -29,9 +29,10 @@ namespace IxneTro.Data
 		/// </summary>
 		~DbConnectionProxy()
 		{
-			// In the base class this setter throws NotImplementedException, and that exception
-			// escapes the finalizer. Subclasses with events override it.
-			EventHandler = null;
+			// Only a sink that is set is cleared: the base class's setter throws
+			// NotImplementedException, and an exception escaping the finalizer ends the process.
+			if (EventHandler != null)
+				EventHandler = null;
 			if (m_DbConnection != null)
 			{
 				m_DbConnection.Dispose();

@@ -15,8 +15,6 @@ namespace IxneTro.Data.Tests
 		public void WithoutConnectionOrCommandGettersAnswerDefaultsAndWorkFails()
 		{
 			DbConnectionProxy connection = new DbConnectionProxy();
-			// The base class's finalizer throws from its EventHandler setter.
-			GC.SuppressFinalize(connection);
 			Assert.Null(connection.Connection);
 			Assert.Equal("", connection.ConnectionString);
 			Assert.Equal("", connection.Database);
@@ -30,6 +28,10 @@ namespace IxneTro.Data.Tests
 			Assert.Equal((int)CommandType.Text, command.CommandType);
 			Assert.Equal("Command is not available.", Assert.Throws<Exception>(() => command.ExecuteNonQuery()).Message);
 			Assert.Throws<NullReferenceException>(() => command.ExecuteDataReader(0));
+			// The finalizer of a proxy without a sink must not throw.
+			connection = null;
+			GC.Collect();
+			GC.WaitForPendingFinalizers();
 		}
 
 		static IDataTableProxy Table(params string[] names)
