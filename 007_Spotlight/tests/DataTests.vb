@@ -26,6 +26,13 @@ Public Class DataTests
         objTransaction.Commit()
         objHelper.GetDataSet(CommandType.Text, strStatus)
         Assert.Equal("Committed", objHelper.DataSet.Tables(0).Rows(0)(0))
+        Dim strGroup As String = "Select UserGroup_CLID, BrokerStatus from T_UsersGroups Where UserGroup_CLID = '" & GroupCLID & "'"
+        objHelper.GetDataSet(CommandType.Text, strGroup)
+        objHelper.DataSet.Tables(0).Rows(0)("BrokerStatus") = "Saved"
+        objHelper.SaveDataSet(strToken, strGroup, objHelper.DataSet, "Table")
+        Assert.Equal(ConnectionState.Closed, objHelper.Connection.State)
+        objHelper.GetDataSet(CommandType.Text, strStatus)
+        Assert.Equal("Saved", objHelper.DataSet.Tables(0).Rows(0)(0))
 
         Assert.True(CheckifFieldExists(strToken, False, "T_Client", "Rem_CLID"))
         Assert.False(CheckifFieldExists(strToken, False, "T_Client", "NoSuchColumn"))

@@ -909,17 +909,28 @@ Public Class DataHelper
         Try
             Dim objIDbConnection As IDbConnection
             Dim objDbDataAdapter As DbDataAdapter
+            Dim objDbCommandBuilder As DbCommandBuilder
 
             'Check to see whether a Token was provided
             objIDbConnection = GetIDbConnection(DatabaseToken)
 
             'Get the valid data adapter object
             objDbDataAdapter = GetDbDataAdapter(SQLQuery, objIDbConnection)
+            'Build the update, insert and delete commands from the select
+            If TypeOf (objDbDataAdapter) Is OleDbDataAdapter Then
+                objDbCommandBuilder = New OleDbCommandBuilder(CType(objDbDataAdapter, OleDbDataAdapter))
+            ElseIf TypeOf (objDbDataAdapter) Is SqlDataAdapter Then
+                objDbCommandBuilder = New SqlCommandBuilder(CType(objDbDataAdapter, SqlDataAdapter))
+            ElseIf TypeOf (objDbDataAdapter) Is OdbcDataAdapter Then
+                objDbCommandBuilder = New OdbcCommandBuilder(CType(objDbDataAdapter, OdbcDataAdapter))
+            End If
 
             Try
                 'Get the datasource with the changes made ..
-                'Open the connection
-                Connection.Open()
+                'Open the connection, unless it is open already
+                If objIDbConnection.State <> ConnectionState.Open Then
+                    objIDbConnection.Open()
+                End If
 
                 ' Only rows in the Modified state are checked. A DataSet holding only added or
                 ' deleted rows returns at the next branch without calling Update.
