@@ -264,11 +264,11 @@ INSERT INTO T_ClientAssumptions (CLID, PlanType, AssumptionType, Value) VALUES
 -- Inserts SELECT the new key; updates and deletes must touch a row, as UpdateData counts rows.
 DELIMITER //
 
--- SQLFunctions.GetMasterFieldValue sends EXEC cs3_GetMasterData 'Column', '''RecordType'''
--- (the record type quoted as an SQL literal); the value is bound as a parameter.
+-- SQLFunctions.GetMasterFieldValue sends EXEC cs3_GetMasterData 'Column', 'RecordType'; the
+-- value is bound as a parameter.
 CREATE PROCEDURE cs3_GetMasterData(FieldType VARCHAR(255), RecordType VARCHAR(255))
 BEGIN
-    SET @cs3_RecordType = TRIM(BOTH '''' FROM RecordType);
+    SET @cs3_RecordType = RecordType;
     SET @cs3_Sql = CONCAT('SELECT `', REPLACE(FieldType, '`', '``'), '` FROM T_MasterData WHERE RecordType_ID = ?');
     PREPARE cs3_Stmt FROM @cs3_Sql;
     EXECUTE cs3_Stmt USING @cs3_RecordType;

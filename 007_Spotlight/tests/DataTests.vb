@@ -52,7 +52,7 @@ Public Class DataTests
         Assert.Equal(DBNull.Value, objRow("A"))
         Assert.Equal({1L, 0L}, {CLng(objRow("ANull")), CLng(objRow("BNull"))})
         Assert.True(objHelper.GetDataSet(CommandType.StoredProcedure, "sp_helplogins", {Par("@LoginNamePattern", Nothing)}))
-        Assert.True(objHelper.GetDataSet(CommandType.Text, "EXEC cs3_GetMasterData 'ClientType_ID', '''2'''"))
+        Assert.True(objHelper.GetDataSet(CommandType.Text, "EXEC cs3_GetMasterData 'ClientType_ID', '2'"))
         Assert.Equal(2, CInt(objHelper.DataSet.Tables(0).Rows(0)(0)))
         Assert.True(objHelper.GetDataSet(CommandType.Text, "if exists (select * from sysobjects where name = 'nothing') select 0 as X Else select 1 as X"))
         Assert.Equal(1, CInt(objHelper.DataSet.Tables(0).Rows(0)("X")))

@@ -664,7 +664,7 @@ Public Class SQLFunctions
         Try
 
 
-            strStatement = "EXEC cs3_GetMasterData " & PrepareStringForSP(FieldType) & ",''" & PrepareStringForSP(RecordType) & "''"
+            strStatement = "EXEC cs3_GetMasterData " & PrepareStringForSP(FieldType) & "," & PrepareStringForSP(RecordType)
 
             'Get the parent ID.
             If (dataHelper.GetDataSet(CommandType.Text, strStatement, Nothing)) Then
