@@ -18,12 +18,12 @@ Public Class ActivityTests
         Assert.Equal({4711L, 7L}, {objLead.LeadNR, objLead.SrcCD})
         Assert.Equal({1500.5, 100000, 5000}, {objLead.ClmAmt, objLead.BenAmt1, objLead.BenAmt5})
         Assert.Equal({#1/2/2024#, #3/4/2024#}, {objLead.DthDt, CDate(objLead.ApplicableDate(Nothing))})
-        objLead.CampaignNM = "Autumn" : objLead.BenTypCD5 = "RET"
+        objLead.CampaignNM = "Autumn" : objLead.BenTypCD5 = "RET" : objLead.ApplicableDate(Nothing) = #5/6/2024#
         Assert.True(objLead.Update())
         Dim objLoaded As New Lead(strToken, False)
         Assert.True(objLoaded.Refresh(strActivity))
         Assert.Equal({"Autumn", "RET", "P123456"}, {objLoaded.CampaignNM, objLoaded.BenTypCD5, objLoaded.PolNr})
-        Assert.Equal(#3/4/2024#, CDate(objLoaded.ApplicableDate(Nothing)))
+        Assert.Equal(#5/6/2024#, CDate(objLoaded.ApplicableDate(Nothing)))
         ' Completed once its activity is.
         Assert.Null(objLead.GetLeadCompleted(strActivity))
         Assert.True(objActivities.Refresh(strActivity))

@@ -107,7 +107,7 @@ Namespace ClientServices.Client
                 Return m_dtmApplicableDate
             End Get
             Set(ByVal Value As Object)
-                m_dtmApplicableDate = vData
+                m_dtmApplicableDate = Value
                 MyBase.IsDirty = True
             End Set
         End Property
