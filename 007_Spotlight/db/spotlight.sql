@@ -915,9 +915,9 @@ CREATE PROCEDURE sp_DuplicateTaxData(NewClid VARCHAR(255), OldClid VARCHAR(255),
     SELECT UUID(), NewClid, Description, TaxYear, Income, Tax FROM tblProposal
     WHERE ProposalID = OldProposalID AND ClientID = OldClid //
 CREATE PROCEDURE cs4_InsertArchiveRelationship(CLID VARCHAR(255), ArchiveCLID VARCHAR(255), ArchiveDesc VARCHAR(50),
-    ArchiveComments VARCHAR(255), ArchiveDate DATETIME)
-    INSERT INTO T_ClientArchive (CLID, ArchiveCLID, ArchiveDesc, ArchiveComments, ArchiveDate)
-    VALUES (CLID, ArchiveCLID, ArchiveDesc, ArchiveComments, ArchiveDate) //
+    ArchiveComments VARCHAR(255), ArchiveDate DATETIME, User_ID VARCHAR(255))
+    INSERT INTO T_ClientArchive (CLID, ArchiveCLID, ArchiveDesc, ArchiveComments, ArchiveDate, User_ID)
+    VALUES (CLID, ArchiveCLID, ArchiveDesc, ArchiveComments, ArchiveDate, User_ID) //
 
 -- Lead details, one row per activity.
 CREATE PROCEDURE cs4_InsertLeadDetail(ActivityID VARCHAR(255), BusUntCD VARCHAR(2), LeadTypCD VARCHAR(2), SrcCD INT,

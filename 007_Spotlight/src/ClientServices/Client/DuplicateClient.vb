@@ -500,7 +500,7 @@ Namespace ClientServices.Client
             Try
                 sysObj = SQLFunctions
 
-                strSQL = "if exists (select * from syscolumns where name = 'User_ID' and id = (select id from sysobjects where name = 'T_ClientArchive')) select 1 as fOldDBVersion Else select 0 as fOldDBVersion"
+                strSQL = "if exists (select * from syscolumns where name = 'User_ID' and id = (select id from sysobjects where name = 'T_ClientArchive')) select 0 as fOldDBVersion Else select 1 as fOldDBVersion"
 
                 ds = GetDataSet(Token, CommandType.Text, strSQL)
                 If Not ds Is Nothing Then
