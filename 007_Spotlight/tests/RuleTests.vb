@@ -163,6 +163,8 @@ Public Class ValueRules
     Public Sub HexKeepsTwoDigitsACharacterAndOnlyTheKeyDecrypts()
         Assert.Equal("410A", CryptUtilities.StringToHex("A" & vbLf))
         Assert.Equal("A" & vbLf, CryptUtilities.HexToString("410A"))
+        Dim bytHex() As Byte = Nothing : CryptUtilities.HexToArray("410A", bytHex)
+        Assert.Equal(New Byte() {&H41, &HA}, bytHex)
         Assert.NotEqual("Plain1", CryptUtilities.DecryptString(CryptUtilities.EncryptString("Plain1", "key1"), "key2"))
         Assert.False(CryptUtilities.IsEncrypted("Plain1"))
         Assert.True(CryptUtilities.IsEncrypted("Plain 1"))

@@ -166,7 +166,7 @@ Public NotInheritable Class CryptUtilities
     Dim OriginalStringLength As Integer
     OriginalStringLength = Len(SourceString)
 
-    ReDim DestinationArray(CInt(OriginalStringLength / 2))
+    ReDim DestinationArray(CInt(OriginalStringLength / 2) - 1)
     Try
       For N = 0 To CInt((OriginalStringLength / 2) - 1)
         DestinationArray(N) = CByte(Val("&H" & Mid(SourceString, ((N * 2) + 1), 2)))
