@@ -416,20 +416,20 @@ Namespace ClientServices.Client
 
                 If Relationship = 1 Or Relationship = 2 Or Relationship = 12 Then
                     ' get client data and add to partner
-                    ds = objPhone.GetPhones(CStr(1))
+                    ds = New Phone(Token, LogTrace, DepClid).GetPhones(CStr(1))
 
                     If ds Is Nothing Then
-                        ' get partner data
+                        ' get client data
                         ds1 = objPhone.GetPhones(CStr(1))
                         If Not ds1 Is Nothing Then
                             objPhone.CreatePhone("", DepClid, sysObj.GetFieldValue(ds1, "PhoneType_ID"), sysObj.GetFieldValue(ds1, "PhoneCode"), sysObj.GetFieldValue(ds1, "strPhoneNo"), sysObj.GetFieldValue(ds1, "Ext"), "")
                         End If
                     End If
 
-                    ds = objAddress.GetAddresses(CStr(1))
+                    ds = New Address(Token, LogTrace, DepClid).GetAddresses(CStr(1))
 
                     If ds Is Nothing Then
-                        ' get partner data
+                        ' get client data
                         ds1 = objAddress.GetAddresses(CStr(1))
                         If Not ds1 Is Nothing Then
                             objAddress.CreateAddress(DepClid, "", sysObj.GetFieldValue(ds1, "AddType_ID"), sysObj.GetFieldValue(ds1, "strLine_1"), sysObj.GetFieldValue(ds1, "strLine_2"), sysObj.GetFieldValue(ds1, "strLine_3"), sysObj.GetFieldValue(ds1, "strSuburb"), sysObj.GetFieldValue(ds1, "strPostalCode"), False, sysObj.GetFieldValue(ds1, "OccupationDate"), "", "")
