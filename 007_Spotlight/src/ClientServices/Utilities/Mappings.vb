@@ -153,7 +153,7 @@ Namespace ClientServices.Utilities
                 InitializeIDbDataParamters(1)
                 Select Case ProviderType
                     Case Data.ProviderType.SQL
-                        IDBDataParameter(0) = SQLFunctions.InitializeParameter("@LuSysID", SqlDbType.Int, 4, SysDesc)
+                        IDBDataParameter(0) = SQLFunctions.InitializeParameter("@LuSysID", SqlDbType.VarChar, 255, SysDesc)
                 End Select
                 drItem = GetDataSet(Token, CommandType.StoredProcedure, "cs4_GetLookupSystem", IDBDataParameter)
                 If SQLFunctions.HasData(drItem) Then
