@@ -671,10 +671,10 @@ Partial Public Class Client
                         IDBDataParameter(4) = SQLFunctions.InitializeParameter("@DisplayName", SqlDbType.VarChar, 255, DisplayName)
                         IDBDataParameter(5) = SQLFunctions.InitializeParameter("@RefNumber", SqlDbType.VarChar, 50, ReferenceNumber)
                         IDBDataParameter(6) = SQLFunctions.InitializeParameter("@ClientCode", SqlDbType.VarChar, 50, ClientCode)
-                        IDBDataParameter(7) = SQLFunctions.InitializeParameter("@ID", SqlDbType.VarChar, 255, RowCount)
-                        IDBDataParameter(8) = SQLFunctions.InitializeParameter("@ID", SqlDbType.VarChar, 255, Operation)
-                        IDBDataParameter(9) = SQLFunctions.InitializeParameter("@ID", SqlDbType.VarChar, 255, Name)
-                        IDBDataParameter(10) = SQLFunctions.InitializeParameter("@ID", SqlDbType.VarChar, 255, ClientTypes)
+                        IDBDataParameter(7) = SQLFunctions.InitializeParameter("@RowCount", SqlDbType.VarChar, 255, RowCount)
+                        IDBDataParameter(8) = SQLFunctions.InitializeParameter("@Operation", SqlDbType.VarChar, 255, Operation)
+                        IDBDataParameter(9) = SQLFunctions.InitializeParameter("@Name", SqlDbType.VarChar, 255, Name)
+                        IDBDataParameter(10) = SQLFunctions.InitializeParameter("@ClientTypes", SqlDbType.VarChar, 255, ClientTypes)
                     End If
                 End With
             End With
