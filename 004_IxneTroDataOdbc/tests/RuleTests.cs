@@ -1,5 +1,6 @@
 using System;
 using System.Data;
+using System.Reflection;
 using IxneTro.Data;
 using Xunit;
 
@@ -28,10 +29,9 @@ namespace IxneTro.Data.Tests
 			Assert.Equal((int)CommandType.Text, command.CommandType);
 			Assert.Equal("Command is not available.", Assert.Throws<Exception>(() => command.ExecuteNonQuery()).Message);
 			Assert.Throws<NullReferenceException>(() => command.ExecuteDataReader(0));
-			// The finalizer of a proxy without a sink must not throw.
-			connection = null;
-			GC.Collect();
-			GC.WaitForPendingFinalizers();
+			// Its finalizer, run here as a collection would run it, must not throw without a sink.
+			GC.SuppressFinalize(connection);
+			typeof(DbConnectionProxy).GetMethod("Finalize", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(connection, null);
 		}
 
 		static IDataTableProxy Table(params string[] names)
