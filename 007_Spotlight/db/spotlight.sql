@@ -268,10 +268,9 @@ DELIMITER //
 -- value is bound as a parameter.
 CREATE PROCEDURE cs3_GetMasterData(FieldType VARCHAR(255), RecordType VARCHAR(255))
 BEGIN
-    SET @cs3_RecordType = RecordType;
     SET @cs3_Sql = CONCAT('SELECT `', REPLACE(FieldType, '`', '``'), '` FROM T_MasterData WHERE RecordType_ID = ?');
     PREPARE cs3_Stmt FROM @cs3_Sql;
-    EXECUTE cs3_Stmt USING @cs3_RecordType;
+    EXECUTE cs3_Stmt USING RecordType;
     DEALLOCATE PREPARE cs3_Stmt;
 END //
 
